@@ -1,0 +1,15 @@
+''' <summary>
+''' Members number from zero, so an unset value means Sql.
+''' </summary>
+Public Enum DataProviderType
+    Sql
+    OleDb
+    Odbc
+End Enum
+
+Public Enum ReturnType
+    DataSetType
+    DataReaderType
+    XmlDocumnetType
+    DataScalarType
+End Enum

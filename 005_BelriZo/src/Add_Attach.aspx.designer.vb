@@ -1,0 +1,24 @@
+Option Strict On
+Option Explicit On
+
+Partial Public Class Add_Attach
+
+    '''<summary>
+    '''uploadfile control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents uploadfile As Global.System.Web.UI.HtmlControls.HtmlInputFile
+
+    '''<summary>
+    '''Literal1 control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents Literal1 As Global.System.Web.UI.WebControls.Literal
+
+End Class

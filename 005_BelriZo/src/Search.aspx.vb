@@ -1,0 +1,203 @@
+Imports LocalDataInterface
+Imports BrisaTo.Filter.RuleInfo
+
+Partial Class mailbox_Search
+    Inherits PageBaseMailbox
+
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+
+        ' The lists are filled only on the first request; on a postback they are restored from
+        ' view state.
+        If Not IsPostBack Then
+            With cboFromRel
+                .Items.Clear()
+                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CStr(0)))     '包含
+                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CStr(1)))     '不包含
+                .Items.Add(New ListItem(GetFieldValue("EQUAL"), CStr(2)))           '等于
+                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CStr(3)))           '不等于
+                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CStr(4)))           '开头是
+                .Items.Add(New ListItem(GetFieldValue("END_AS"), CStr(5)))                 '结尾是
+            End With
+
+            With cboFromNameRel
+                .Items.Clear()
+                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CStr(0)))     '包含
+                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CStr(1)))     '不包含
+                .Items.Add(New ListItem(GetFieldValue("EQUAL"), CStr(2)))           '等于
+                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CStr(3)))           '不等于
+                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CStr(4)))           '开头是
+                .Items.Add(New ListItem(GetFieldValue("END_AS"), CStr(5)))                 '结尾是
+            End With
+
+            With cboSubjectRel
+                .Items.Clear()
+                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CStr(0)))     '包含
+                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CStr(1)))     '不包含
+                .Items.Add(New ListItem(GetFieldValue("EQUAL"), CStr(2)))           '等于
+                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CStr(3)))           '不等于
+                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CStr(4)))           '开头是
+                .Items.Add(New ListItem(GetFieldValue("END_AS"), CStr(5)))                 '结尾是
+            End With
+
+            With cboDateRel
+                .Items.Clear()
+                .Items.Add(New ListItem(GetFieldValue("EQUAL"), CStr(2)))
+                .Items.Add(New ListItem(GetFieldValue("LESS_THAN"), CStr(6)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_LESS_THAN"), CStr(7)))
+            End With
+
+            With cboSizeRel
+                .Items.Clear()
+                .Items.Add(New ListItem(GetFieldValue("EQUAL"), CStr(2)))
+                .Items.Add(New ListItem(GetFieldValue("LESS_THAN"), CStr(6)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_LESS_THAN"), CStr(7)))
+            End With
+
+            With cboYear
+                Dim i, m, d As Integer
+                ' Years run from the fixed first year to five years past the current one.
+                For i = 2006 To Today.Year + 5
+                    cboYear.Items.Add(CStr(i))
+                Next
+
+                For m = 1 To 12
+                    cboMonth.Items.Add(CStr(m))
+                Next
+
+                For d = 1 To 31
+                    cboDay.Items.Add(CStr(d))
+                Next
+
+                ' These must follow the loops, because the selected value has to be among the
+                ' items already added.
+                cboYear.SelectedValue = CStr(Today.Year)
+                cboMonth.SelectedValue = CStr(Today.Month)
+                cboDay.SelectedValue = CStr(Today.Day)
+            End With
+
+            Dim DB As New LocalDataInterface
+            Dim dt As DataTable
+            dt = DB.GetTable("select * from tblUserFolder where u_id=" & UserID & " order by folder_name")
+            With ltrFolders
+                Dim i As Integer
+                ' The fixed folders 0 to -4 come first and every folder starts checked.
+                .Text &= "<input type=checkbox name=folder_id value=0 checked>" & GetFieldValue("INBOX")
+                .Text &= "&nbsp;&nbsp;<input type=checkbox name=folder_id value=-1 checked>" & GetFieldValue("DRAFT")
+                .Text &= "&nbsp;&nbsp;<input type=checkbox name=folder_id value=-2 checked>" & GetFieldValue("OUTBOX")
+                .Text &= "&nbsp;&nbsp;<input type=checkbox name=folder_id value=-3 checked>" & GetFieldValue("DELETED")
+                .Text &= "&nbsp;&nbsp;<input type=checkbox name=folder_id value=-4 checked>" & GetFieldValue("TRASH")
+                For i = 0 To dt.Rows.Count - 1
+                    ' Folder names are user text, so they are HTML-encoded before being written
+                    ' into the markup.
+                    .Text &= "&nbsp;&nbsp;<input type=checkbox name=folder_id value=" & dt.Rows(i)("ID") & " checked>" & Server.HtmlEncode(Convert.ToString(dt.Rows(i)("FOLDER_NAME")))
+                Next
+            End With
+            Button1.Text = GetFieldValue("QUERY")
+        Else
+            '有条件的搜索
+            Dim sql As String = ""
+            Dim Rel As RelationType
+            Dim size As Long = 0
+            Dim RevieDate As Date
+            Rel = CType(CInt(cboSubjectRel.SelectedValue), RelationType)
+            Try
+                ' An impossible date such as month 2, day 31 makes ParseExact throw, and the
+                ' search date then falls back to today.
+                RevieDate = Date.ParseExact(cboYear.SelectedValue & "/" & cboMonth.SelectedValue & "/" & cboDay.SelectedValue, "yyyy/M/d", Globalization.CultureInfo.InvariantCulture)
+            Catch ex As Exception
+                RevieDate = Today
+            End Try
+
+            Dim Subject, FromEmail, FromName, strSize As String
+            Subject = txtSubject.Text
+            FromEmail = txtFrom.Text
+            FromName = txtFromName.Text
+            strSize = txtSize.Text.Trim
+            ' If the text is not a whole number, size stays 0.
+            If strSize <> "" Then
+                Try
+                    size = Long.Parse(strSize)
+                Catch ex As Exception
+
+                End Try
+            End If
+            Dim Fd As String
+            Fd = Request("folder_id")
+
+            If Not BrisaTo.Fun.[Global].IsEmpty(Fd) Then
+                Dim arr() As String
+                ' Checked boxes that share a name arrive as one comma-joined value. Only numeric
+                ' pieces are kept and then rejoined, so "0,-1,abc,7" becomes "0,-1,7".
+                arr = Split(Fd, ",")
+                Fd = ""
+                Dim i As Integer
+                For i = 0 To UBound(arr)
+                    If IsNumeric(arr(i)) Then
+                        Fd &= arr(i) & ","
+                    End If
+                Next
+                If Fd <> "" Then
+                    Fd = Fd.Substring(0, Fd.Length - 1)
+                End If
+            Else
+                Fd = ""
+            End If
+            ' If no usable folder id is left, the response ends with a message and no query is
+            ' built.
+            If Fd = "" Then
+                EndOut("至少指定一个文件夹")
+                Exit Sub
+            End If
+            sql = "select * from tblMail where folder_id in (" & Fd & ")"
+            ' The names come in pairs and the loop steps by 2, reading the second of each pair.
+            ' For each name it reads the value from "v_" plus the name and the relation from "r_"
+            ' plus the name.
+            Dim query As String() = Split("subject,subject,from,from,fromname,fromname", ",")
+            Dim sqlWhere As String = ""
+            Dim j As Integer
+            Dim v As String = ""
+            For j = 0 To UBound(query) Step 2     '  开始循环
+                v = Request("v_" & query(j + 1))
+                If Not v Is Nothing And v <> "" Then
+                    sqlWhere &= IIf(sqlWhere <> "", " and ", "") & "[" & query(j + 1) & "] " & RelValue(CInt(Request("r_" & query(j + 1))), v)
+                End If
+            Next
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Rel 0 to 5 picks an operator from arrRel by position, so that list's order must not change.
+    ''' 6, 7 and 9 build LIKE patterns (starts with, contains, ends with), and any other value
+    ''' returns Nothing.
+    ''' </summary>
+    Private Function RelValue(ByVal Rel As Integer, ByVal Key As String) As String
+        Dim arrRel() As String = Split("=|>|<|>=|<=|<>", "|")    '关系，对应Access_sql数据表对应的关系
+        Key = SQLKey(Key)
+        Select Case Rel
+            Case Is <= 5
+                Return arrRel(Rel) & "'" & Key & "'"
+            Case 7
+                Return "like '%" & Key & "%'"
+            Case 6
+                Return "like '" & Key & "%'"
+            Case 9
+                Return "like '%" & Key & "'"
+        End Select
+        Return Nothing
+    End Function
+
+
+    ''' <summary>
+    ''' Doubling single quotes keeps the key inside its quoted literal. Bracketing % and spaces
+    ''' makes them match literally, so "it's 5%" becomes "it''s[ ]5[%]".
+    ''' </summary>
+    Private Function SQLKey(ByVal s As String) As String
+        s = s.Replace("'", "''")
+        s = s.Replace("%", "[%]")
+        s = s.Replace(" ", "[ ]")
+        Return s
+    End Function
+
+    Protected Sub cboMonth_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cboMonth.SelectedIndexChanged
+    End Sub
+End Class

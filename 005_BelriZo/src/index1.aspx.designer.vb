@@ -1,0 +1,2 @@
+Partial Public Class index1
+End Class

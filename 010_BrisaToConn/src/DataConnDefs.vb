@@ -1,0 +1,17 @@
+''' <summary>
+''' Sql is zero, so an unset provider field means Sql.
+''' </summary>
+Public Enum DataProviderType
+    Sql
+    OleDb
+    Odbc
+End Enum
+
+' Return types
+Public Enum ReturnType
+    DataSetType
+    DataReaderType
+    XmlDocumnetType
+    DataScalarType
+    DataTable
+End Enum
