@@ -12,4 +12,10 @@ Public Enum ReturnType
     DataReaderType
     XmlDocumnetType
     DataScalarType
+    DataSet = DataSetType
+    TableFirst = DataSetType
+    TypeDataSet = DataSetType
+    DataReader = DataReaderType
+    SingleValue = DataScalarType
+    XmlScalar = DataScalarType
 End Enum

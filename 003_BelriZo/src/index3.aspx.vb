@@ -18,9 +18,9 @@ Public Class Index3
     '''<summary>
     '''ApplicationInstance 属性。
     '''</summary>
-    Protected ReadOnly Overloads Property ApplicationInstance() As Global.ASP.global_asax
+    Protected ReadOnly Overloads Property ApplicationInstance() As Global.BelriZo.Global
         Get
-            Return CType(Context.ApplicationInstance, Global.ASP.global_asax)
+            Return CType(Context.ApplicationInstance, Global.BelriZo.Global)
         End Get
     End Property
 

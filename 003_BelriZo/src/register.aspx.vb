@@ -55,9 +55,9 @@ Public Class Register
     '''<summary>
     '''ApplicationInstance 属性。
     '''</summary>
-    Protected ReadOnly Overloads Property ApplicationInstance() As Global.ASP.global_asax
+    Protected ReadOnly Overloads Property ApplicationInstance() As Global.BelriZo.Global
         Get
-            Return CType(Context.ApplicationInstance, Global.ASP.global_asax)
+            Return CType(Context.ApplicationInstance, Global.BelriZo.Global)
         End Get
     End Property
 
@@ -170,7 +170,7 @@ Public Class Register
                                 RedirectURL = Page.ResolveUrl("../login.aspx")
                             End If
 
-                            sPass = BrisaTo.DES.Encrypt(sPass, "YOUR_KEY", "")
+                            sPass = BrisaTo.DES.Encrypt(sPass, "CHANGEME", "")
                             SqlParams.Add(New Pair("@pass", sPass))
                             SqlParams.Add(New Pair("@domain", sDomain))
                             SqlParams.Add(New Pair("@user", sUser))

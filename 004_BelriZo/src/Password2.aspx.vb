@@ -45,10 +45,10 @@ Partial Class Password2
         Dim data As LocalDataInterface
         data = New LocalDataInterface
 
-        If BrisaTo.DES.Encrypt(oldPass, "KEY_HERE", "") <> data.GetValue("select pass from tblDomain where domain='" + Me.DomainName + "'") Then
+        If BrisaTo.DES.Encrypt(oldPass, "CHANGEME", "") <> data.GetValue("select pass from tblDomain where domain='" + Me.DomainName + "'") Then
             EndOut(Me.GetFieldValue("OLD_PASSWORD_ERR"))
         Else
-            data.DalCommands.ExecuteNonQuery("Update tblDomain set pass=@pass where domain=@domain", CommandType.Text, New Pair("@pass", BrisaTo.DES.Encrypt(newPass, "KEY_HERE", "")), New Pair("@domain", Me.DomainName))
+            data.DalCommands.ExecuteNonQuery("Update tblDomain set pass=@pass where domain=@domain", CommandType.Text, New Pair("@pass", BrisaTo.DES.Encrypt(newPass, "CHANGEME", "")), New Pair("@domain", Me.DomainName))
             data = Nothing
             HintTo(Me.GetFieldValue("MODIFY_PASSWORD_OK"), VPath() + "/domain/main.aspx")
         End If

@@ -66,9 +66,9 @@ Public Class User_List
     '''<summary>
     '''ApplicationInstance 屬性。
     '''</summary>
-    Protected ReadOnly Property ApplicationInstance() As Global.ASP.global_asax
+    Protected ReadOnly Property ApplicationInstance() As Global.BelriZo.Global
         Get
-            Return CType(Me.Context.ApplicationInstance, Global.ASP.global_asax)
+            Return CType(Me.Context.ApplicationInstance, Global.BelriZo.Global)
         End Get
     End Property
 

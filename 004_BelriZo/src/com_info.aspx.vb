@@ -27,9 +27,9 @@ Public Class Com_Info
         End Get
     End Property
 
-    Protected Shadows ReadOnly Property ApplicationInstance() As Global.ASP.global_asax
+    Protected Shadows ReadOnly Property ApplicationInstance() As Global.BelriZo.Global
         Get
-            Return CType(Me.Context.ApplicationInstance, Global.ASP.global_asax)
+            Return CType(Me.Context.ApplicationInstance, Global.BelriZo.Global)
         End Get
     End Property
 

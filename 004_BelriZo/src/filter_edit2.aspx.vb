@@ -82,9 +82,9 @@ Public Class filter_edit2
     ''' <summary>
     ''' Typed access to the application object, cast to the site's global class.
     ''' </summary>
-    Protected ReadOnly Property ApplicationInstance() As ASP.global_asax
+    Protected ReadOnly Property ApplicationInstance() As BelriZo.Global
         Get
-            Return CType(Context.ApplicationInstance, ASP.global_asax)
+            Return CType(Context.ApplicationInstance, BelriZo.Global)
         End Get
     End Property
 

@@ -479,9 +479,9 @@ Partial Public Class User_Edit
     '''自动生成的属性提供程序。
     '''若要进行修改，请将此属性声明从设计器文件移到代码隐藏文件。
     '''</remarks>
-    Protected ReadOnly Property ApplicationInstance() As Global.ASP.global_asax
+    Protected ReadOnly Property ApplicationInstance() As Global.BelriZo.Global
         Get
-            Return CType(Me.Context.ApplicationInstance, Global.ASP.global_asax)
+            Return CType(Me.Context.ApplicationInstance, Global.BelriZo.Global)
         End Get
     End Property
 End Class

@@ -12,9 +12,9 @@ Partial Public Class Add_Attach
             Return MyBase.Context.Profile
         End Get
     End Property
-    Protected Shadows ReadOnly Property ApplicationInstance() As ASP.global_asax
+    Protected Shadows ReadOnly Property ApplicationInstance() As BelriZo.Global
         Get
-            Return CType(MyBase.Context.ApplicationInstance, ASP.global_asax)
+            Return CType(MyBase.Context.ApplicationInstance, BelriZo.Global)
         End Get
     End Property
     'This call is required by the Web Form Designer.

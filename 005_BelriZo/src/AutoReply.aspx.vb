@@ -21,9 +21,9 @@ Partial Class auto_reply
         End Get
     End Property
 
-    Protected Overloads ReadOnly Property ApplicationInstance() As ASP.global_asax
+    Protected Overloads ReadOnly Property ApplicationInstance() As BelriZo.Global
         Get
-            Return CType(Context.ApplicationInstance, ASP.global_asax)
+            Return CType(Context.ApplicationInstance, BelriZo.Global)
         End Get
     End Property
 

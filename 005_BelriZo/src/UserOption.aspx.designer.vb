@@ -207,9 +207,9 @@ Partial Public Class UserOption
     '''<remarks>
     '''自动生成的属性。
     '''</remarks>
-    Protected ReadOnly Property ApplicationInstance() As ASP.global_asax
+    Protected ReadOnly Property ApplicationInstance() As BelriZo.Global
         Get
-            Return CType(Me.Context.ApplicationInstance, ASP.global_asax)
+            Return CType(Me.Context.ApplicationInstance, BelriZo.Global)
         End Get
     End Property
 End Class

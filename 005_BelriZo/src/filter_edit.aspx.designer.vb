@@ -387,9 +387,9 @@ Partial Public Class filter_edit
     '''<remarks>
     '''Auto-generated property.
     '''</remarks>
-    Protected ReadOnly Property ApplicationInstance() As Global.ASP.global_asax
+    Protected ReadOnly Property ApplicationInstance() As Global.BelriZo.Global
         Get
-            Return CType(Context.ApplicationInstance, Global.ASP.global_asax)
+            Return CType(Context.ApplicationInstance, Global.BelriZo.Global)
         End Get
     End Property
 End Class

@@ -7,9 +7,9 @@ Partial Public Class index1
         End Get
     End Property
 
-    Protected Overloads ReadOnly Property ApplicationInstance() As ASP.global_asax
+    Protected Overloads ReadOnly Property ApplicationInstance() As BelriZo.Global
         Get
-            Return CType(Me.Context.ApplicationInstance, ASP.global_asax)
+            Return CType(Me.Context.ApplicationInstance, BelriZo.Global)
         End Get
     End Property
 

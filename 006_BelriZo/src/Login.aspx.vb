@@ -179,7 +179,7 @@ Public Class Login
 
             Exit Sub
         Else
-            If rsTmp.Rows(0).Item(0) <> BrisaTo.DES.Encrypt(strPass, "<DES_KEY>", "") Then
+            If rsTmp.Rows(0).Item(0) <> BrisaTo.DES.Encrypt(strPass, "CHANGEME", "") Then
                 Globals.EndOut(LangStr.GetFieldValue("pass_error"))
 
                 Exit Sub

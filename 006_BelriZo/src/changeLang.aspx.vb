@@ -23,7 +23,7 @@ Partial Class ChangeLang
 
         If tolang = "1" Then
             DBid = 1
-        ElseIf tolang = 2 Then
+        ElseIf tolang = "2" Then
             DBid = 2
         Else
             DBid = 0

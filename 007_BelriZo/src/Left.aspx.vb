@@ -18,9 +18,9 @@ Public Class Left
         End Get
     End Property
 
-    Protected ReadOnly Property ApplicationInstance() As ASP.global_asax
+    Protected ReadOnly Property ApplicationInstance() As BelriZo.Global
         Get
-            Return CType(Context.ApplicationInstance, ASP.global_asax)
+            Return CType(Context.ApplicationInstance, BelriZo.Global)
         End Get
     End Property
 

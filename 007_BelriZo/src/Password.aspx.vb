@@ -19,9 +19,9 @@ Public Class Password
         End Get
     End Property
 
-    Protected ReadOnly Property ApplicationInstance() As ASP.global_asax
+    Protected ReadOnly Property ApplicationInstance() As BelriZo.Global
         Get
-            Return CType(Context.ApplicationInstance, ASP.global_asax)
+            Return CType(Context.ApplicationInstance, BelriZo.Global)
         End Get
     End Property
 
@@ -60,12 +60,12 @@ Public Class Password
             Dim _lc As New LocalDataInterface
             Dim str As String = CStr(_lc.DalCommands.ExecuteQuery(ReturnType.XmlScalar, _
                                                         "select FieldValue from tblconfig where FieldName='admin_password'"))
-            If Not str = DES.Encrypt(old, "YOUR_DES_KEY", "") Then
+            If Not str = BrisaTo.DES.Encrypt(old, "CHANGEME", "") Then
                 EndOut(GetFieldValue("OLD_PASSWORD_ERR"))
             Else
                 _lc.DalCommands.ExecuteNonQuery( _
                            "update tblConfig Set FieldValue=@FieldValue where FieldName='admin_password'", _
-                           CommandType.Text, New Pair("@fieldvalue", DES.Encrypt(new1, "YOUR_DES_KEY", "")))
+                           CommandType.Text, New Pair("@fieldvalue", BrisaTo.DES.Encrypt(new1, "CHANGEME", "")))
                 HintTo(GetFieldValue("MODIFY_PASSWORD_OK"), VPath() & "/admin/main.aspx")
             End If
         End If

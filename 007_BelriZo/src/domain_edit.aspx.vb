@@ -64,9 +64,9 @@ Public Class domain_edit
         End Get
     End Property
 
-    Protected ReadOnly Property ApplicationInstance() As Global.ASP.global_asax
+    Protected ReadOnly Property ApplicationInstance() As Global.BelriZo.Global
         Get
-            Return CType(Me.Context.ApplicationInstance,Global.ASP.global_asax)
+            Return CType(Me.Context.ApplicationInstance,Global.BelriZo.Global)
         End Get
     End Property
 

@@ -9,9 +9,9 @@ Partial Class Domain_Share
         End Get
     End Property
 
-    Protected Shadows ReadOnly Property ApplicationInstance() As ASP.global_asax
+    Protected Shadows ReadOnly Property ApplicationInstance() As BelriZo.Global
         Get
-            Return CType(Context.ApplicationInstance, ASP.global_asax)
+            Return CType(Context.ApplicationInstance, BelriZo.Global)
         End Get
     End Property
 

@@ -31,9 +31,9 @@ Partial Public Class Domain_Admin
     '''<remarks>
     '''自动生成的属性。
     '''</remarks>
-    Protected ReadOnly Property ApplicationInstance() As Global.ASP.global_asax
+    Protected ReadOnly Property ApplicationInstance() As Global.BelriZo.Global
         Get
-            Return CType(MyBase.Context.ApplicationInstance, Global.ASP.global_asax)
+            Return CType(MyBase.Context.ApplicationInstance, Global.BelriZo.Global)
         End Get
     End Property
 End Class

@@ -130,9 +130,9 @@ Partial Public Class filter3
     '''<remarks>
     '''自动生成的属性。
     '''</remarks>
-    Protected ReadOnly Property ApplicationInstance() As Global.ASP.global_asax
+    Protected ReadOnly Property ApplicationInstance() As Global.BelriZo.Global
         Get
-            Return CType(MyBase.Context.ApplicationInstance, Global.ASP.global_asax)
+            Return CType(MyBase.Context.ApplicationInstance, Global.BelriZo.Global)
         End Get
     End Property
 End Class

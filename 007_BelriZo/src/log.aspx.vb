@@ -8,9 +8,9 @@ Partial Class Log
             Return CType(Context.Profile, System.Web.Profile.DefaultProfile)
         End Get
     End Property
-    Protected Shadows ReadOnly Property ApplicationInstance() As ASP.global_asax
+    Protected Shadows ReadOnly Property ApplicationInstance() As BelriZo.Global
         Get
-            Return CType(Context.ApplicationInstance, ASP.global_asax)
+            Return CType(Context.ApplicationInstance, BelriZo.Global)
         End Get
     End Property
 

@@ -10,9 +10,9 @@ Partial Public Class Message2
         End Get
     End Property
 
-    Protected Shadows ReadOnly Property ApplicationInstance() As ASP.global_asax
+    Protected Shadows ReadOnly Property ApplicationInstance() As BelriZo.Global
         Get
-            Return CType(Context.ApplicationInstance, ASP.global_asax)
+            Return CType(Context.ApplicationInstance, BelriZo.Global)
         End Get
     End Property
 

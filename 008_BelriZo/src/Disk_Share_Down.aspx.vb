@@ -14,9 +14,9 @@ Public Class Disk_Share_Down
         End Get
     End Property
 
-    Protected ReadOnly Property ApplicationInstance() As Global.ASP.global_asax
+    Protected ReadOnly Property ApplicationInstance() As Global.BelriZo.Global
         Get
-            Return CType(Me.Context.ApplicationInstance, Global.ASP.global_asax)
+            Return CType(Me.Context.ApplicationInstance, Global.BelriZo.Global)
         End Get
     End Property
 
@@ -41,7 +41,7 @@ Public Class Disk_Share_Down
         Dim sPath As String
 
         Try
-            sID = BrisaTo.DES.Decrypt(sID, "DES_KEY_PLACEHOLDER", "")
+            sID = BrisaTo.DES.Decrypt(sID, "CHANGEME", "")
         Catch ex As Exception
             Globals.EndOut("无效ID")
         End Try

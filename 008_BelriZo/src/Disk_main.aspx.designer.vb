@@ -174,9 +174,9 @@ Partial Public Class Disk_main
     '''<summary>
     '''Gets a strongly typed instance of the ApplicationInstance object.
     '''</summary>
-    Protected ReadOnly Property ApplicationInstance() As ASP.global_asax
+    Protected ReadOnly Property ApplicationInstance() As BelriZo.Global
         Get
-            Return CType(Me.Context.ApplicationInstance, ASP.global_asax)
+            Return CType(Me.Context.ApplicationInstance, BelriZo.Global)
         End Get
     End Property
 End Class

@@ -33,7 +33,7 @@ Public Class Disk_Share_Send
                             New Pair("@guid", id))
         Dim url As String
         If dr.Read Then
-            id = Encrypt(id, "YOUR_KEY", "")
+            id = Encrypt(id, "CHANGEME", "")
             url = "http://" & Request.ServerVariables("http_host") & Page.ResolveUrl("disk_share_down.aspx") & "?id=" & id
             Dim body As String = "我已共享文件 " & IO.Path.GetFileName(dr("filepath")) & ", 请在" & DateAdd(DateInterval.Day, 7, CDate(dr("createdate"))) & "前访问下面的链接下载此文件: <a href=""" & url & """>" & url & "</a>"
             dr.Close()

@@ -78,7 +78,7 @@ Public Class DataInterface
         Select Case Config.Provider
             Case DataProviderType.Odbc
                 mConnection = New System.Data.Odbc.OdbcConnection(Config.ConnectionString)
-            Case DataProviderType.Ole
+            Case DataProviderType.OleDb
                 mConnection = New System.Data.OleDb.OleDbConnection(Config.ConnectionString)
             Case DataProviderType.Sql
                 mConnection = New System.Data.SqlClient.SqlConnection(Config.ConnectionString)
@@ -106,7 +106,7 @@ Public Class DataInterface
                     Dim prm As New System.Data.Odbc.OdbcParameter(p.Name, p.Value)
                     mCommand.Parameters.Add(prm)
                 Next
-            Case DataProviderType.Ole
+            Case DataProviderType.OleDb
                 mCommand = New System.Data.OleDb.OleDbCommand(CommandText)
                 For Each p As Pair In Params
                     Dim prm As New System.Data.OleDb.OleDbParameter(p.Name, p.Value)
@@ -137,7 +137,7 @@ Public Class DataInterface
                     Dim prm As New System.Data.Odbc.OdbcParameter(p.Name, p.Value)
                     mCommand.Parameters.Add(prm)
                 Next
-            Case DataProviderType.Ole
+            Case DataProviderType.OleDb
                 mCommand = New System.Data.OleDb.OleDbCommand(CommandText)
                 For Each p As Pair In Params
                     Dim prm As New System.Data.OleDb.OleDbParameter(p.Name, p.Value)
@@ -160,7 +160,7 @@ Public Class DataInterface
         Select Case Config.Provider
             Case DataProviderType.Odbc
                 adapter = New System.Data.Odbc.OdbcDataAdapter(CType(mCommand, System.Data.Odbc.OdbcCommand))
-            Case DataProviderType.Ole
+            Case DataProviderType.OleDb
                 adapter = New System.Data.OleDb.OleDbDataAdapter(CType(mCommand, System.Data.OleDb.OleDbCommand))
             Case DataProviderType.Sql
                 adapter = New System.Data.SqlClient.SqlDataAdapter(CType(mCommand, System.Data.SqlClient.SqlCommand))

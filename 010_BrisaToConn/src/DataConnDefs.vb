@@ -13,5 +13,6 @@ Public Enum ReturnType
     DataReaderType
     XmlDocumnetType
     DataScalarType
+    [Long] = DataScalarType
     DataTable
 End Enum

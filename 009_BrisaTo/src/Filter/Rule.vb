@@ -129,7 +129,7 @@ Public Class Rule
                 Case RuleInfo.FieldTypes.From
                     ' Only the email address is compared, never the display name.
                     result = RI.isMatch(From.Email)
-                Case RuleInfo.FieldTypes.Recieve
+                Case RuleInfo.FieldTypes.Reciever
                     ' Any one recipient's email matching satisfies this criterion.
                     For Y = 0 To Recievers.Count - 1
 

@@ -114,7 +114,7 @@ Public Module [Global]
     Public Function UniteByte(ByVal Buf1() As Byte, ByVal Buf2() As Byte, Optional ByVal ignoreNull As Boolean = False) As Byte()
         Dim Endidx As Integer
         If ignoreNull Then
-            Endidx = BrisaTo.Fun.ByteIndexOf(Buf1, ControlChars.Null)
+            Endidx = BrisaTo.Fun.ByteIndexOf(Buf1, ControlChars.NullChar)
             If Endidx = 0 Then
                 ' A zero byte at the start returns the Buf2 array itself, not a new array.
                 Return Buf2
