@@ -41,6 +41,17 @@ Public Class [Global]
 
     Sub Application_BeginRequest(ByVal sender As Object, ByVal e As EventArgs)
         ' 在每个请求开始时激发
+        ' Links spell some pages in another case than their file: such a request goes to the file.
+        Dim file As String = Request.PhysicalPath
+        Dim folder As String = IO.Path.GetDirectoryName(file)
+        If IO.File.Exists(file) OrElse Not IO.Directory.Exists(folder) Then Return
+        For Each f As String In IO.Directory.GetFiles(folder)
+            If String.Compare(IO.Path.GetFileName(f), IO.Path.GetFileName(file), True) = 0 Then
+                Dim url As String = Request.FilePath
+                Context.RewritePath(url.Substring(0, url.LastIndexOf("/") + 1) & IO.Path.GetFileName(f), Request.PathInfo, Request.Url.Query.TrimStart("?"c))
+                Return
+            End If
+        Next
     End Sub
 
     Sub Application_AuthenticateRequest(ByVal sender As Object, ByVal e As EventArgs)

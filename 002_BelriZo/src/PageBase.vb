@@ -176,10 +176,9 @@ Public Class PageBase
     End Sub
 
     Private Function DefLang() As LangStr.LanguageType
-        Dim s As String = Request.ServerVariables("HTTP_ACCEPT_LANGUAGE")
+        ' The first tag of the header, such as "zh-cn" of "zh-CN,zh;q=0.9", picks the language.
+        Dim s As String = (Request.ServerVariables("HTTP_ACCEPT_LANGUAGE") & "").Split(","c, ";"c)(0).Trim().ToLower()
 
-        ' Each test compares the whole header to one lowercase tag, so a header such as
-        ' "zh-cn,en;q=0.5" ends up as English.
         If s = "zh-cn" Then
             Return LangStr.LanguageType.Chinese
         ElseIf s = "zh-sg" Then

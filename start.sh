@@ -1,0 +1,57 @@
+#!/bin/bash
+# Starts the mail system: builds if needed, prepares the data folder (binPath) and runs the site
+# (fastcgi-mono-server4 behind nginx) in the foreground. Ctrl-C stops everything it started.
+# PORT, FCGI_PORT, WEB and DATA may be set to run a second copy (the tests do).
+set -e
+ROOT="$(cd "$(dirname "$0")" && pwd)"
+PORT="${PORT:-8080}"
+FCGI_PORT="${FCGI_PORT:-9000}"
+WEB="${WEB:-$ROOT/web}"
+DATA="${DATA:-$ROOT/data}"
+export MONO_IOMAP=all
+
+dotnet build "$ROOT/BrisaTo.slnx" -v q -nologo > "$ROOT/build.log" 2>&1 || { cat "$ROOT/build.log"; exit 1; }
+[ "$WEB" = "$ROOT/web" ] || cp -r "$ROOT/web/bin" "$WEB/"
+
+mkdir -p "$DATA"/{mailbox,temp,queue,log,message,nginx}
+[ -f "$DATA/config.ini" ] || cp "$ROOT/config/config.ini" "$DATA/config.ini"
+
+cat > "$DATA/nginx/nginx.conf" <<CONF
+worker_processes 1;
+pid $DATA/nginx/nginx.pid;
+error_log $DATA/log/nginx-error.log;
+events { worker_connections 256; }
+http {
+  access_log off;
+  client_max_body_size 100m;
+  client_body_temp_path $DATA/nginx/body;
+  fastcgi_temp_path $DATA/nginx/fastcgi;
+  proxy_temp_path $DATA/nginx/proxy;
+  uwsgi_temp_path $DATA/nginx/uwsgi;
+  scgi_temp_path $DATA/nginx/scgi;
+  server {
+    listen 127.0.0.1:$PORT;
+    root $WEB;
+    location / {
+      fastcgi_index default.aspx;
+      fastcgi_pass 127.0.0.1:$FCGI_PORT;
+      include /etc/nginx/fastcgi_params;
+      fastcgi_param SCRIPT_FILENAME \$document_root\$fastcgi_script_name;
+      fastcgi_param PATH_INFO "";
+    }
+  }
+}
+CONF
+
+PIDS=()
+stop() { kill "${PIDS[@]}" 2>/dev/null; wait 2>/dev/null; exit 0; }
+trap stop INT TERM
+
+cd "$ROOT"
+fastcgi-mono-server4 --applications=/:"$WEB" --socket=tcp:127.0.0.1:$FCGI_PORT \
+  --logfile="$DATA/log/fastcgi.log" > "$DATA/log/fastcgi.out" 2>&1 &
+PIDS+=($!)
+nginx -c "$DATA/nginx/nginx.conf" -g 'daemon off;' &
+PIDS+=($!)
+echo "BrisaTo Mail System: http://127.0.0.1:$PORT/login.aspx"
+wait
