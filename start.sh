@@ -23,6 +23,7 @@ error_log $DATA/log/nginx-error.log;
 events { worker_connections 256; }
 http {
   access_log off;
+  charset utf-8;
   client_max_body_size 100m;
   client_body_temp_path $DATA/nginx/body;
   fastcgi_temp_path $DATA/nginx/fastcgi;

@@ -8,6 +8,7 @@ Public Class Browser
     Public AcceptLanguage As String
     Public Url As String
     Public Html As String
+    Public ContentType As String
     Public Redirects As New List(Of String)
 
     Public Function [Get](ByVal Path As String) As String
@@ -49,6 +50,7 @@ Public Class Browser
             End Try
             Using res
                 Url = Target
+                ContentType = res.ContentType
                 Html = New IO.StreamReader(res.GetResponseStream(), System.Text.Encoding.UTF8).ReadToEnd()
                 If CInt(res.StatusCode) = 200 Then Return Html
                 If CInt(res.StatusCode) \ 100 <> 3 Then Throw New Exception(Target & ": HTTP " & CInt(res.StatusCode) & vbLf & Html)

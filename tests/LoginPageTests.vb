@@ -27,6 +27,7 @@ Public Class LoginPageTests
     Public Sub BrowserLanguagePicksTheLanguage(ByVal Header As String, ByVal Language As String)
         Dim b As New Browser With {.AcceptLanguage = Header}
         Assert.Equal(Browser.Text(Language, "Login_caption"), Caption(b.Get("/login.aspx")))
+        Assert.Equal("text/html; charset=utf-8", b.ContentType)
     End Sub
 
     <Fact>
