@@ -1,14 +1,16 @@
 #!/bin/bash
 # Starts the mail system: builds if needed, prepares the data folder (binPath) and runs the site
 # (fastcgi-mono-server4 behind nginx) in the foreground. Ctrl-C stops everything it started.
-# PORT, FCGI_PORT, WEB and DATA may be set to run a second copy (the tests do).
+# The data folder is binPath of web.config (relative to this folder). PORT, FCGI_PORT and WEB
+# may be set to run a second copy (the tests do).
 set -e
 ROOT="$(cd "$(dirname "$0")" && pwd)"
 PORT="${PORT:-8080}"
 FCGI_PORT="${FCGI_PORT:-9000}"
 WEB="${WEB:-$ROOT/web}"
-DATA="${DATA:-$ROOT/data}"
 export MONO_IOMAP=all
+cd "$ROOT"
+DATA="$(realpath -m "$(sed -n 's/.*key="binPath" value="\([^"]*\)".*/\1/p' "$WEB/web.config")")"
 
 dotnet build "$ROOT/BrisaTo.slnx" -v q -nologo > "$ROOT/build.log" 2>&1 || { cat "$ROOT/build.log"; exit 1; }
 [ "$WEB" = "$ROOT/web" ] || cp -r "$ROOT/web/bin" "$WEB/"
@@ -48,7 +50,6 @@ PIDS=()
 stop() { kill "${PIDS[@]}" 2>/dev/null; wait 2>/dev/null; exit 0; }
 trap stop INT TERM
 
-cd "$ROOT"
 fastcgi-mono-server4 --applications=/:"$WEB" --socket=tcp:127.0.0.1:$FCGI_PORT \
   --logfile="$DATA/log/fastcgi.log" > "$DATA/log/fastcgi.out" 2>&1 &
 PIDS+=($!)

@@ -9,7 +9,7 @@ dotnet build BrisaTo.slnx -v q -nologo > build.log 2>&1 || { cat build.log; exit
 T="$(mktemp -d)"
 cp -r web "$T/web"
 sed -i "s#value=\"data#value=\"$T/data#" "$T/web/web.config"
-PORT=18080 FCGI_PORT=19000 WEB="$T/web" DATA="$T/data" ./start.sh > "$T/site.log" 2>&1 &
+PORT=18080 FCGI_PORT=19000 WEB="$T/web" ./start.sh > "$T/site.log" 2>&1 &
 SITE=$!
 for i in $(seq 1 90); do
   curl -s -o /dev/null http://127.0.0.1:18080/login.aspx && break
