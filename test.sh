@@ -8,7 +8,7 @@ dotnet build BrisaTo.slnx -v q -nologo > build.log 2>&1 || { cat build.log; exit
 
 T="$(mktemp -d)"
 cp -r web "$T/web"
-sed -i "s#value=\"data#value=\"$T/data#" "$T/web/web.config"
+sed -i -e "s#value=\"data#value=\"$T/data#" -e "s#127.0.0.1,1433;#127.0.0.1,11433;#" "$T/web/web.config"
 PORT=18080 FCGI_PORT=19000 WEB="$T/web" ./start.sh > "$T/site.log" 2>&1 &
 SITE=$!
 for i in $(seq 1 90); do
@@ -17,7 +17,7 @@ for i in $(seq 1 90); do
 done
 
 RUNNER="$(find "$(dotnet nuget locals global-packages -l | sed 's/^[^:]*: *//')"/xunit.runner.console/2.9.3/tools/net472 -name xunit.console.exe)"
-SITE_URL=http://127.0.0.1:18080 mono "$RUNNER" tests/bin/Debug/net48/Site.Tests.dll -noshadow -xml "$T/results.xml"
+SITE_URL=http://127.0.0.1:18080 SITE_WEB="$T/web" SITE_DB="$(sed -n 's/.*key="connString" value="\([^"]*\)".*/\1/p' "$T/web/web.config")" mono "$RUNNER" tests/bin/Debug/net48/Site.Tests.dll -noshadow -xml "$T/results.xml"
 RC=$?
 
 kill -TERM $SITE; wait $SITE 2>/dev/null
