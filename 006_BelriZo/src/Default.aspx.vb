@@ -22,8 +22,8 @@ Public Class _Default
 #End Region
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' Without a signed-in user id, every visit goes to login.
-        If Session("userid") Is Nothing Then
+        ' Without a signed-in user, every visit goes to login.
+        If Session("user") Is Nothing Then
             Response.Redirect("login.aspx")
         Else
             ' A missing user_type converts to 0 and falls through to login.
