@@ -29,6 +29,37 @@ Public Class Browser
         Return Send(New Uri(New Uri(Url), Web.HttpUtility.HtmlDecode(action)).ToString(), body)
     End Function
 
+    ''' <summary>Reads the digits of a verify-code image as a person does: each place is compared with
+    ''' the ten digits drawn the same way, and the closest wins.</summary>
+    Public Function ReadVerifyCode(ByVal Path As String) As String
+        Dim req As HttpWebRequest = WebRequest.Create(New Uri(New Uri(Site), Path))
+        req.CookieContainer = Cookies
+        Dim img As Drawing.Bitmap
+        Using res As WebResponse = req.GetResponse()
+            img = New Drawing.Bitmap(res.GetResponseStream())
+        End Using
+        Dim code As String = ""
+        For place As Integer = 0 To 3
+            Dim best As Integer, bestDiff As Integer = Integer.MaxValue
+            For digit As Integer = 0 To 9
+                Using g As New Drawing.Bitmap(60, 20), gr As Drawing.Graphics = Drawing.Graphics.FromImage(g), _
+                      f As New Drawing.Font(Drawing.FontFamily.GenericSansSerif, 11, Drawing.FontStyle.Bold)
+                    gr.Clear(Drawing.Color.White)
+                    gr.DrawString(digit.ToString(), f, Drawing.Brushes.Black, place * 14 + 2, 1)
+                    Dim diff As Integer = 0
+                    For x As Integer = place * 14 To place * 14 + 13
+                        For y As Integer = 0 To 19
+                            diff += Math.Abs(CInt(img.GetPixel(x, y).R) - g.GetPixel(x, y).R)
+                        Next
+                    Next
+                    If diff < bestDiff Then best = digit : bestDiff = diff
+                End Using
+            Next
+            code &= best
+        Next
+        Return code
+    End Function
+
     Private Function Send(ByVal Target As String, ByVal Body As String) As String
         Redirects.Clear()
         For i As Integer = 1 To 10
