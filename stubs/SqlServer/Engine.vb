@@ -300,7 +300,7 @@ Class Engine
         For Each c In SplitCommas(t.GetRange(i + 1, CloseParen(t, i) - i - 1))
             Dim col = c(0).Text
             If c(1).IsWord("as") Then
-                cols.Add("""" & col & """ nvarchar(256) GENERATED ALWAYS AS (" & Translate(c.Skip(2).ToList(), Nothing, Nothing) & ") VIRTUAL")
+                cols.Add("""" & col & """ nvarchar(256) COLLATE NOCASE GENERATED ALWAYS AS (" & Translate(c.Skip(2).ToList(), Nothing, Nothing) & ") VIRTUAL")
                 Continue For
             End If
             Dim type = c(1).Text.ToLowerInvariant()
@@ -405,7 +405,7 @@ Class Engine
             Next
             RunProcedure(name, names, values, vars, results)
         Else
-            Dim assign = first.IsWord("select") AndAlso s(1).Kind = TokenKind.Var AndAlso s(2).IsSym("=")
+            Dim assign = first.IsWord("select") AndAlso s.Count > 2 AndAlso s(1).Kind = TokenKind.Var AndAlso s(2).IsSym("=")
             If assign Then
                 Dim targets As New List(Of String)
                 Dim from = s.FindIndex(Function(x) x.IsWord("from"))
@@ -518,7 +518,7 @@ Class Engine
                 Case "datetime", "smalldatetime", "date", "datetime2" : c.Kind = ColumnKind.DateTime
                 Case "uniqueidentifier" : c.Kind = ColumnKind.Guid
                 Case "image", "varbinary", "binary" : c.Kind = ColumnKind.Binary
-                Case "nvarchar", "varchar", "nchar", "char", "ntext", "text", "sysname"
+                Case "nvarchar", "varchar", "nchar", "char", "ntext", "sysname"
                     c.Kind = ColumnKind.Text
                 Case Else
                     If values.Count > 0 AndAlso values.All(Function(x) TypeOf x Is Long) Then
@@ -536,7 +536,7 @@ Class Engine
             For Each row In t.Rows
                 row(i) = Convert(row(i), c.Kind)
             Next
-            c.Max = decl(i).Contains("max") OrElse baseType = "ntext" OrElse baseType = "text" OrElse
+            c.Max = decl(i).Contains("max") OrElse baseType = "ntext" OrElse
                 t.Rows.Any(Function(x) TypeOf x(i) Is String AndAlso CStr(x(i)).Length > 4000)
             t.Columns.Add(c)
         Next

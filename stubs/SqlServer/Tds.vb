@@ -50,6 +50,7 @@ Class TdsSession
         Do
             If Not ReadFull(header) Then Return Nothing
             type = header(0)
+            If (header(1) And 8) <> 0 Then Vars.Clear() ' connection reset
             Dim body((header(2) * 256 + header(3)) - 9) As Byte
             If Not ReadFull(body) Then Return Nothing
             data.Write(body, 0, body.Length)
@@ -137,6 +138,8 @@ Class TdsSession
             Engine.RunBatch(sql, Vars, results)
         Catch ex As SqlError
             failure = ex
+        Catch ex As Exception
+            failure = New SqlError(50000, ex.Message)
         End Try
         For i = 0 To results.Count - 1
             WriteResult(w, results(i), &HFD, i < results.Count - 1 OrElse failure IsNot Nothing)
@@ -184,6 +187,8 @@ Class TdsSession
             End If
         Catch ex As SqlError
             failure = ex
+        Catch ex As Exception
+            failure = New SqlError(50000, ex.Message)
         End Try
         For Each res In results
             WriteResult(w, res, &HFF, True)
