@@ -455,7 +455,7 @@ Public Class BrisatoUser
         End Set
     End Property
     Public Function ValidPass(ByVal Pass As String) As Boolean
-        Return (Pass = _Pass)
+        Return (DES.Encrypt(Pass, "CHANGEME", "") = _Pass)
     End Function
     Private Sub LoadUser(ByVal Dt As DataTable)
         If Dt.Rows.Count > 0 Then
@@ -463,7 +463,7 @@ Public Class BrisatoUser
             _Pass = Dt.Rows(0).Item("pass")
             _Email = Dt.Rows(0).Item("email")
             If _UseAddress = "" Then _UseAddress = _Email
-            _OutDate = Dt.Rows(0).Item("out_date")
+            _OutDate = IIf(IsDBNull(Dt.Rows(0).Item("out_date")), #6/6/2079#, Dt.Rows(0).Item("out_date"))
             _Save_Forward = Dt.Rows(0).Item("save_forward")
             _Enable_Forward = Dt.Rows(0).Item("enable_forward")
             _Auto_Reply = Dt.Rows(0).Item("auto_reply")

@@ -268,7 +268,7 @@ Namespace DB
         End Sub
 
         Public Function InBlackList(ByVal IP As String) As Boolean
-            Return (GetValue("select count(*) from tblBadSMTPIP where begin_ip>=" & Fun.Global.IPValue(IP) & " and end_ip<=" & Fun.Global.IPValue(IP)) > 0)
+            Return (GetValue("select count(*) from tblBadSMTPIP where begin_ip<=" & Fun.Global.IPValue(IP) & " and end_ip>=" & Fun.Global.IPValue(IP)) > 0)
         End Function
 
         Public Function IsBusySMTPIP(ByVal IP As String, ByVal MAX_CONN_PER_IP As Integer) As Boolean
@@ -319,7 +319,7 @@ Namespace DB
 
         Public Function IsTrustSMTPIP(ByVal IP As String) As Boolean
             ' True when any trust row matches the IP value.
-            Return (GetValue("select top 1 id from tblTrustSMTPIP where Begin_IP>=" & Fun.Global.IPValue(IP) & " and End_IP<=" & Fun.Global.IPValue(IP)) IsNot Nothing)
+            Return (GetValue("select top 1 id from tblTrustSMTPIP where Begin_IP<=" & Fun.Global.IPValue(IP) & " and End_IP>=" & Fun.Global.IPValue(IP)) IsNot Nothing)
         End Function
 
         Public Function IsBusyPOPIP(ByVal IP As String, ByVal MAX_CONN_PER_IP As Integer) As Boolean
@@ -330,7 +330,7 @@ Namespace DB
             Try
                 ExecuteNoQueryBySQL("delete from tblPOPIP where create_date<='" & Now.AddHours(-1) & "'")
                 Dim Conn As New SqlClient.SqlConnection(ConnStr())
-                Dim DA As New SqlClient.SqlDataAdapter("select update_date from tblBadPOPIP where begin_ip>=" & Fun.Global.IPValue(IP) & " and end_ip<=" & Fun.Global.IPValue(IP), Conn)
+                Dim DA As New SqlClient.SqlDataAdapter("select update_date from tblBadPOPIP where begin_ip<=" & Fun.Global.IPValue(IP) & " and end_ip>=" & Fun.Global.IPValue(IP), Conn)
                 Dim CB As New SqlClient.SqlCommandBuilder(DA)
 
                 Dim DS As New DataSet
@@ -405,7 +405,7 @@ Namespace DB
                 ' looked up.
                 ExecuteNoQueryBySQL("delete from " & tblIP & " where create_date<='" & Now.AddHours(-1) & "'")
                 Dim Conn As New SqlClient.SqlConnection(ConnStr())
-                Dim DA As New SqlClient.SqlDataAdapter("select update_date from " & tblBadIP & " where begin_ip>=" & Fun.Global.IPValue(IP) & " and end_ip<=" & Fun.Global.IPValue(IP), Conn)
+                Dim DA As New SqlClient.SqlDataAdapter("select update_date from " & tblBadIP & " where begin_ip<=" & Fun.Global.IPValue(IP) & " and end_ip>=" & Fun.Global.IPValue(IP), Conn)
                 Dim CB As New SqlClient.SqlCommandBuilder(DA)
 
                 Dim DS As New DataSet

@@ -76,9 +76,9 @@ Public Class Filter
     Dim _MessageSender As String
     Dim _MessageLength As Long
     ''' <summary>
-    ''' Returns the folder to file the message in. Returns 0 when any pass ended with a non-zero
-    ''' result; callers then read Refuse, Bounce, Return and Forwards. -255 means no rule chose a
-    ''' folder and becomes 0 at the end.
+    ''' Returns the folder to file the message in. Returns -65535 (do not store) when any pass ended
+    ''' with a non-zero result; callers then read Refuse, Bounce, Return and Forwards. -255 means no
+    ''' rule chose a folder and becomes 0 at the end.
     ''' </summary>
     Public Function CheckRule() As Long
         Dim X As Integer
@@ -117,7 +117,7 @@ Public Class Filter
         sre = CheckRule2(BrisaTo.Filter.Rule.RuleType.System)
         If Not sre = 0 Then
             mLogWriter.AddLog(Log.LogType.APP, "filtered by system")
-            Return 0
+            Return -65535
         End If
         Dim userSaveTo As Long
         ' CheckRule2 resets mSaveToFolder to -255, so the system pass folder must be saved before
@@ -126,7 +126,7 @@ Public Class Filter
         sre = CheckRule2(BrisaTo.Filter.Rule.RuleType.Domain)
         If Not sre = 0 Then
             mLogWriter.AddLog(Log.LogType.APP, "filtered by domain")
-            Return 0
+            Return -65535
         End If
         ' A system folder beats a domain folder. Example: system -255 and domain -3 gives -3;
         ' system -4 and domain -3 gives -4.
@@ -146,7 +146,7 @@ Public Class Filter
 
         If Not sre = 0 Then
             mLogWriter.AddLog(Log.LogType.APP, "filtered by user")
-            Return 0
+            Return -65535
 
         End If
         ' A system or domain folder overrides the user's choice. System -255, domain -3 and user 7

@@ -95,7 +95,7 @@ Namespace Filter
                 Case FieldTypes.AttachName, FieldTypes.BodyText, FieldTypes.From, FieldTypes.Reciever, FieldTypes.Sender, FieldTypes.Subject
                     Dim Pos As Integer
                     Dim S1 As String = Des
-                    If Not _Ignore Then
+                    If _Ignore Then
                         Pos = S1.ToLower.IndexOf(StringValue.ToLower)
                     Else
                         Pos = S1.IndexOf(StringValue)
@@ -104,7 +104,7 @@ Namespace Filter
                         Case RelationType.BeginAs
                             Return (Pos = 0)
                         Case RelationType.EndAs
-                            Return (Pos = S1.Length - StringValue.Length)
+                            Return If(_Ignore, S1.ToLower, S1).EndsWith(If(_Ignore, StringValue.ToLower, StringValue))
                         Case RelationType.Include
                             Return Not (Pos = -1)
                         Case RelationType.UnInclude

@@ -155,8 +155,8 @@ Namespace MailStore
             End If
             Dim System As BrisatoUser = New BrisatoUser
             System.Id = -1
-            System.Addr = mConfig.MAILER_DAEMON & "@" & GetDomain(mRCPT.UseAddress)
-            Dim ReturnMessage As String = CreateReturnMessage(mConfig.ReturnMsgSubject, mConfig.ReturnTemplet, mRCPT.UseAddress & ": " & ErrorMsg, GetDomain(mRCPT.UseAddress), mFrom.Addr, mMessageFile, mConfig.MAILER_DAEMON, mCharset)
+            System.Addr = mConfig.MAILER_DAEMON & "@" & Fun.Global.GetDomain(mRCPT.UseAddress)
+            Dim ReturnMessage As String = CreateReturnMessage(mConfig.ReturnMsgSubject, mConfig.ReturnTemplet, mRCPT.UseAddress & ": " & ErrorMsg, Fun.Global.GetDomain(mRCPT.UseAddress), mFrom.Addr, mMessageFile, mConfig.MAILER_DAEMON, mCharset)
             Try
                 If mFrom.Id = 0 Then
                     Dim al As New ArrayList
@@ -274,7 +274,7 @@ Namespace MailStore
             End If
             Dim MailID As Long
             Dim lngMailSize As Long
-            lngMailSize = Message.Size + StrSize(Header)
+            lngMailSize = Message.Size + IIf(Header = "", 0, StrSize(Header & vbCrLf))
             Try
                 ' The record is created first because its id names the file. If the write then
                 ' throws, 5 is returned without removing the record.
@@ -369,7 +369,7 @@ Namespace MailStore
         ''' Takes the domain from From and addresses the bounce to From itself.
         ''' </summary>
         Public Shared Function CreateReturnMessage(ByVal Subject As String, ByVal Templet As String, ByVal strErr As String, ByVal From As String, ByVal OriginalFile As String, ByVal Mailer_Daemon As String, ByVal Charset As String) As String
-            Return CreateReturnMessage(Subject, Templet, strErr, GetDomain(From), From, OriginalFile, Mailer_Daemon, Charset)
+            Return CreateReturnMessage(Subject, Templet, strErr, Fun.Global.GetDomain(From), From, OriginalFile, Mailer_Daemon, Charset)
         End Function
         Public Shared Function CreateReturnMessage(ByVal Subject As String, ByVal Templet As String, ByVal strErr As String, ByVal Domain As String, ByVal [To] As String, ByVal OriginalFile As String, ByVal Mailer_Daemon As String, ByVal Charset As String) As String
             Dim Message As New MIMEConstructor
@@ -400,12 +400,12 @@ Namespace MailStore
             Dim TempFile As String
             With Message
                 .Charset = Charset
-                .From = New Address(Mailer_Daemon & Mid(From, InStr(From, "@")), Mailer_Daemon & "@" & GetDomain(From))
+                .From = New Address(Mailer_Daemon & Mid(From, InStr(From, "@")), Mailer_Daemon & "@" & Fun.Global.GetDomain(From))
                 .Subject = Subject
                 Dim add(0) As Address
                 add(0) = New Address(From)
                 .TO = add
-                .Body = Templet.Replace("%ERR%", strErr).Replace("%DOMAIN%", GetDomain(From)).Replace("%PASSEDTIME%", strPassedTime).Replace("%RECEIVETIME%", strReceiveTime).Replace("%GIVEUPTIME%", strGiveUpTime)
+                .Body = Templet.Replace("%ERR%", strErr).Replace("%DOMAIN%", Fun.Global.GetDomain(From)).Replace("%PASSEDTIME%", strPassedTime).Replace("%RECEIVETIME%", strReceiveTime).Replace("%GIVEUPTIME%", strGiveUpTime)
                 Dim f As New BrisaTo.Mime.Attachment(OriginalFile, True)
                 .Attachments.Add(f)
                 TempFile = GetTempEmlFile("R_")
@@ -437,7 +437,7 @@ Namespace MailStore
                         If i > 0 Then
                             ReDim Preserve Adds(i)
                         End If
-                        Adds(i) = New Address(Message(i).Name, Message(i).Email)
+                        Adds(i) = New Address(Message.To(i).Name, Message.To(i).Email)
                     Next
                 End If
                 .From = New Address(From)
