@@ -1,9 +1,9 @@
 #!/bin/bash
 # Starts the mail system: builds if needed, prepares the data folder (binPath) and runs the SQL
-# Server stand-in and the site (fastcgi-mono-server4 behind nginx) in the foreground. Ctrl-C stops
-# everything it started. The data folder is binPath of web.config (relative to this folder), the
-# database port that of its connString. PORT, FCGI_PORT and WEB may be set to run a second copy
-# (the tests do).
+# Server and SMTP stand-ins and the site (fastcgi-mono-server4 behind nginx) in the foreground.
+# Ctrl-C stops everything it started. The data folder is binPath of web.config (relative to this
+# folder), the database port that of its connString, the SMTP port that of config.ini. PORT,
+# FCGI_PORT and WEB may be set to run a second copy (the tests do).
 set -e
 ROOT="$(cd "$(dirname "$0")" && pwd)"
 PORT="${PORT:-8080}"
@@ -12,7 +12,8 @@ WEB="${WEB:-$ROOT/web}"
 export MONO_IOMAP=all
 cd "$ROOT"
 DATA="$(realpath -m "$(sed -n 's/.*key="binPath" value="\([^"]*\)".*/\1/p' "$WEB/web.config")")"
-SQL_PORT="$(sed -n 's/.*Data Source=[^,;"]*,\([0-9]*\).*/\1/p' "$WEB/web.config")"
+CONN="$(sed -n 's/.*key="connString" value="\([^"]*\)".*/\1/p' "$WEB/web.config")"
+SQL_PORT="$(echo "$CONN" | sed -n 's/.*Data Source=[^,;]*,\([0-9]*\).*/\1/p')"
 
 dotnet build "$ROOT/BrisaTo.slnx" -v q -nologo > "$ROOT/build.log" 2>&1 || { cat "$ROOT/build.log"; exit 1; }
 [ "$WEB" = "$ROOT/web" ] || cp -r "$ROOT/web/bin" "$WEB/"
@@ -56,6 +57,8 @@ dotnet "$ROOT/stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll" port="$SQL_PORT" 
   schema="$ROOT/db/BrisaTo.sql" > "$DATA/log/sqlserver.log" 2>&1 &
 PIDS+=($!)
 for i in $(seq 1 60); do (exec 3<>"/dev/tcp/127.0.0.1/$SQL_PORT") 2>/dev/null && break; sleep 0.5; done
+mono "$ROOT/stubs/Smtp/bin/Debug/net48/Smtp.exe" bin="$DATA" conn="$CONN" > "$DATA/log/smtp.out" 2>&1 &
+PIDS+=($!)
 
 fastcgi-mono-server4 --applications=/:"$WEB" --socket=tcp:127.0.0.1:$FCGI_PORT \
   --logfile="$DATA/log/fastcgi.log" > "$DATA/log/fastcgi.out" 2>&1 &
