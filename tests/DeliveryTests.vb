@@ -3,7 +3,7 @@ Public Class DeliveryTests
     <Fact>
     Public Sub MessageToALocalMailboxLandsInTheInbox()
         Dim sender As String = Db.NewMailbox("secret1"), rcpt As String = Db.NewMailbox("secret2")
-        Dim smtp As BrisaTo.SMTP.SMTP = Mail.Send(sender, "secret1", rcpt, "Hello there")
+        Dim smtp As BrisaTo.SMTP.SMTP = Mail.Send(sender, "secret1", rcpt, "Hello there", "Hello" & vbCrLf & "." & vbCrLf & "after the dot")
         Assert.Equal(1, smtp.RcptOK)
         Assert.Equal({"0:Hello there"}, Mail.Mails(rcpt))
         Dim id As Object = Db.Run("select m.id from tblMail m join tblUser u on u.id=m.u_id where u.email=@p0", rcpt)
@@ -11,6 +11,7 @@ Public Class DeliveryTests
         Assert.True(IO.File.Exists(file))
         Assert.Equal(New IO.FileInfo(file).Length, CLng(Db.Run("select used from tblUser where email=@p0", rcpt)))
         Assert.Equal("Hello there", New BrisaTo.Mime.MimeParser(file).Subject)
+        Assert.Contains("after the dot", New BrisaTo.Mime.MimeParser(file).BodyText)
     End Sub
 
     <Fact>
