@@ -208,7 +208,7 @@ Class Engine
             If t.IsSym("(") Then depth += 1
             If t.IsSym(")") Then depth -= 1
             If depth = 0 AndAlso cur.Count > 0 AndAlso Not (cur(0).IsWord("create") AndAlso cur.Count > 1 AndAlso cur(1).IsWord("proc", "procedure", "function")) Then
-                Dim starts = t.IsWord("create", "insert", "delete", "declare", "return", "exec", "execute", "update")
+                Dim starts = t.IsWord("create", "insert", "delete", "declare", "return", "update")
                 If t.IsWord("select") Then
                     starts = Not cur.Last().IsWord("union", "all", "except", "intersect") AndAlso
                         Not (cur(0).IsWord("insert") AndAlso Not cur.Any(Function(x) x.IsWord("values", "select")))
@@ -392,18 +392,6 @@ Class Engine
             CreateTable(s)
         ElseIf first.IsWord("create") Then
             Define(s)
-        ElseIf first.IsWord("begin", "commit", "rollback") Then
-        ElseIf first.IsWord("exec", "execute") Then
-            Dim i = 1
-            Dim name = ReadName(s, i)
-            Dim names As New List(Of String), values As New List(Of Object)
-            For Each arg In SplitCommas(s.Skip(i).ToList())
-                If arg.Count = 0 Then Continue For
-                Dim named = arg.Count > 2 AndAlso arg(0).Kind = TokenKind.Var AndAlso arg(1).IsSym("=")
-                names.Add(If(named, arg(0).Text, ""))
-                values.Add(Scalar(If(named, arg.Skip(2).ToList(), arg), vars))
-            Next
-            RunProcedure(name, names, values, vars, results)
         Else
             Dim assign = first.IsWord("select") AndAlso s.Count > 2 AndAlso s(1).Kind = TokenKind.Var AndAlso s(2).IsSym("=")
             If assign Then
