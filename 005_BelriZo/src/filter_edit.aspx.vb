@@ -61,39 +61,39 @@ Partial Class filter_edit
                 ' Item values are RelationType members, and the casts in Button1_Click read them
                 ' back. All four lists must keep the same values so a stored relation selects the
                 ' right item.
-                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), RuleInfo.RelationType.contain))
-                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), RuleInfo.RelationType.not_contain))
-                .Items.Add(New ListItem(GetFieldValue("EQUAL"), RuleInfo.RelationType.eq))
-                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), RuleInfo.RelationType.not_eq))
-                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), RuleInfo.RelationType.begin_))
-                .Items.Add(New ListItem(GetFieldValue("END_AS"), RuleInfo.RelationType.end_))
+                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), RuleInfo.RelationType.Include))
+                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), RuleInfo.RelationType.UnInclude))
+                .Items.Add(New ListItem(GetFieldValue("EQUAL"), RuleInfo.RelationType.Equal))
+                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), RuleInfo.RelationType.UnEqual))
+                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), RuleInfo.RelationType.BeginAs))
+                .Items.Add(New ListItem(GetFieldValue("END_AS"), RuleInfo.RelationType.EndAs))
             End With
             With Me.cboReceiverRel
                 .Items.Clear()
-                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), RuleInfo.RelationType.contain))
-                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), RuleInfo.RelationType.not_contain))
-                .Items.Add(New ListItem(GetFieldValue("EQUAL"), RuleInfo.RelationType.eq))
-                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), RuleInfo.RelationType.not_eq))
-                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), RuleInfo.RelationType.begin_))
-                .Items.Add(New ListItem(GetFieldValue("END_AS"), RuleInfo.RelationType.end_))
+                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), RuleInfo.RelationType.Include))
+                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), RuleInfo.RelationType.UnInclude))
+                .Items.Add(New ListItem(GetFieldValue("EQUAL"), RuleInfo.RelationType.Equal))
+                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), RuleInfo.RelationType.UnEqual))
+                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), RuleInfo.RelationType.BeginAs))
+                .Items.Add(New ListItem(GetFieldValue("END_AS"), RuleInfo.RelationType.EndAs))
             End With
             With Me.cboSubjectRel
                 .Items.Clear()
-                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), RuleInfo.RelationType.contain))
-                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), RuleInfo.RelationType.not_contain))
-                .Items.Add(New ListItem(GetFieldValue("EQUAL"), RuleInfo.RelationType.eq))
-                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), RuleInfo.RelationType.not_eq))
-                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), RuleInfo.RelationType.begin_))
-                .Items.Add(New ListItem(GetFieldValue("END_AS"), RuleInfo.RelationType.end_))
+                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), RuleInfo.RelationType.Include))
+                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), RuleInfo.RelationType.UnInclude))
+                .Items.Add(New ListItem(GetFieldValue("EQUAL"), RuleInfo.RelationType.Equal))
+                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), RuleInfo.RelationType.UnEqual))
+                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), RuleInfo.RelationType.BeginAs))
+                .Items.Add(New ListItem(GetFieldValue("END_AS"), RuleInfo.RelationType.EndAs))
             End With
             With Me.cboAttachNameRel
                 .Items.Clear()
-                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), RuleInfo.RelationType.contain))
-                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), RuleInfo.RelationType.not_contain))
-                .Items.Add(New ListItem(GetFieldValue("EQUAL"), RuleInfo.RelationType.eq))
-                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), RuleInfo.RelationType.not_eq))
-                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), RuleInfo.RelationType.begin_))
-                .Items.Add(New ListItem(GetFieldValue("END_AS"), RuleInfo.RelationType.end_))
+                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), RuleInfo.RelationType.Include))
+                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), RuleInfo.RelationType.UnInclude))
+                .Items.Add(New ListItem(GetFieldValue("EQUAL"), RuleInfo.RelationType.Equal))
+                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), RuleInfo.RelationType.UnEqual))
+                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), RuleInfo.RelationType.BeginAs))
+                .Items.Add(New ListItem(GetFieldValue("END_AS"), RuleInfo.RelationType.EndAs))
             End With
             chkRefuse.Text = GetFieldValue("REFUSE")
             chkForwardEnabled.Text = GetFieldValue("FORWARD_TO")
@@ -150,26 +150,26 @@ Partial Class filter_edit
                     ' an earlier one.
                     Do
                         Select Case CInt(dt.Rows(i)("field_type"))
-                            Case Filter.RuleInfo.FieldTypes.sender
+                            Case RuleInfo.FieldTypes.From
                                 chkFromEnabled.Checked = dt.Rows(i)("enabled2")
                                 txtFromValue.Text = CheckNull(dt.Rows(i)("field_value"))
                                 cboFromRel.SelectedValue = dt.Rows(i)("relation")
                                 chkFromMatch.Checked = dt.Rows(i)("must_q")
-                            Case Filter.RuleInfo.FieldTypes.attachname
+                            Case RuleInfo.FieldTypes.attachname
                                 chkAttachnameEnabled.Checked = dt.Rows(i)("enabled2")
                                 txtAttachNameValue.Text = CheckNull(dt.Rows(i)("field_value"))
                                 cboAttachNameRel.SelectedValue = dt.Rows(i)("relation")
                                 chkAttachnameMatch.Checked = dt.Rows(i)("must_q")
-                            Case Filter.RuleInfo.FieldTypes.receiver
+                            Case RuleInfo.FieldTypes.Reciever
                                 chkReceiverEnabled.Checked = dt.Rows(i)("enabled2")
                                 txtReceiverValue.Text = CheckNull(dt.Rows(i)("field_value"))
                                 cboReceiverRel.SelectedValue = dt.Rows(i)("relation")
                                 chkReceiverMatch.Checked = dt.Rows(i)("must_q")
-                            Case Filter.RuleInfo.FieldTypes.size
+                            Case RuleInfo.FieldTypes.size
                                 chkSizeEnabled.Checked = dt.Rows(i)("enabled2")
                                 txtSizeValue.Text = CheckNull(dt.Rows(i)("field_value"))
                                 cboSizeRel.SelectedValue = dt.Rows(i)("relation")
-                            Case Filter.RuleInfo.FieldTypes.subject
+                            Case RuleInfo.FieldTypes.subject
                                 chkSubjectEnabled.Checked = dt.Rows(i)("enabled2")
                                 txtSubjectValue.Text = CheckNull(dt.Rows(i)("field_value"))
                                 cboSubjectRel.SelectedValue = dt.Rows(i)("relation")
@@ -237,7 +237,7 @@ Partial Class filter_edit
         ri = New RuleInfo()
         ri.Value = txtFromValue.Text.Trim
         ri.Enabled = chkFromEnabled.Checked
-        ri.FieldType = RuleInfo.FieldTypes.sender
+        ri.FieldType = RuleInfo.FieldTypes.From
         ri.Relation = CType(cboFromRel.SelectedValue, RuleInfo.RelationType)
         ' Ignore is the inverse of the match box, and must_q is stored as Not Ignore, so a checked
         ' box round-trips to a checked box on reload.
@@ -246,7 +246,7 @@ Partial Class filter_edit
         ri = New RuleInfo()
         ri.Value = txtReceiverValue.Text.Trim
         ri.Enabled = chkReceiverEnabled.Checked
-        ri.FieldType = RuleInfo.FieldTypes.receiver
+        ri.FieldType = RuleInfo.FieldTypes.Reciever
         ri.Relation = CType(cboReceiverRel.SelectedValue, RuleInfo.RelationType)
         ri.Ignore = Not chkReceiverMatch.Checked
         rulelist.Add(ri)

@@ -21,7 +21,7 @@ Partial Class user_info
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         '在此处放置用户代码以初始化页面
-        Dim db As New BrisaTo.LocalDataInterface
+        Dim db As New LocalDataInterface
         ' Only the first request fills the page. Every postback, whichever control raised it,
         ' takes the save branch below, and there is no check of which button was pressed.
         If Not Me.IsPostBack Then
@@ -48,10 +48,10 @@ Partial Class user_info
             With cboGender
                 .Items.Clear()
                 ' The unknown choice carries an empty value so it can be told apart from a real
-                ' gender.
+                ' gender; the others are the values of the gender bit.
                 .Items.Add(New ListItem(Me.GetFieldValue("UNKNOW"), ""))
-                .Items.Add(New ListItem(Me.GetFieldValue("MALE"), "MALE"))
-                .Items.Add(New ListItem(Me.GetFieldValue("FEMALE"), "FEMALE"))
+                .Items.Add(New ListItem(Me.GetFieldValue("MALE"), "1"))
+                .Items.Add(New ListItem(Me.GetFieldValue("FEMALE"), "0"))
             End With
             With cboMarital
                 .Items.Clear()
@@ -88,7 +88,7 @@ Partial Class user_info
             Me.txtCardID.Text = Globals.CheckNull(dtUser.Rows(0).Item("id_no"))
             '性别
             If IsDBNull(dtUser.Rows(0).Item("gender")) Then
-                Me.cboGender.SelectedValue = -1
+                Me.cboGender.SelectedValue = ""
             Else
                 Me.cboGender.SelectedValue = IIf(dtUser.Rows(0).Item("gender"), 1, 0)
             End If
@@ -174,21 +174,21 @@ Partial Class user_info
                   "education=@education" & _
                   " where id=" & Me.UserID, _
                   CommandType.Text _
-                  , New BrisaTo.Pair("@user_name", Me.txtUsername.Text) _
-                  , New BrisaTo.Pair("@id_no", Me.txtCardID.Text) _
-                  , New BrisaTo.Pair("@gender", IIf(Me.cboGender.SelectedIndex = 0, DBNull.Value, Me.cboGender.SelectedValue)) _
-                  , New BrisaTo.Pair("@birthday", birthDate) _
-                  , New BrisaTo.Pair("@marital", Me.cboMarital.SelectedValue) _
-                  , New BrisaTo.Pair("@country", Me.txtCountry.Text) _
-                  , New BrisaTo.Pair("@province", Me.txtProvince.Text) _
-                  , New BrisaTo.Pair("@addr", Me.txtAddress.Text) _
-                  , New BrisaTo.Pair("@postal", Me.txtZip.Text) _
-                  , New BrisaTo.Pair("@tel", Me.txtTel.Text) _
-                  , New BrisaTo.Pair("@mobile", Me.txtMobile.Text) _
-                  , New BrisaTo.Pair("@fax", Me.txtFax.Text) _
-                  , New BrisaTo.Pair("@dept", Me.txtDept.Text) _
-                  , New BrisaTo.Pair("@education", Me.txtEducation.Text) _
-                  , New BrisaTo.Pair("@pos", Me.txtPosition.Text))
+                  , New Pair("@user_name", Me.txtUsername.Text) _
+                  , New Pair("@id_no", Me.txtCardID.Text) _
+                  , New Pair("@gender", IIf(Me.cboGender.SelectedIndex = 0, DBNull.Value, Me.cboGender.SelectedValue)) _
+                  , New Pair("@birthday", birthDate) _
+                  , New Pair("@marital", Me.cboMarital.SelectedValue) _
+                  , New Pair("@country", Me.txtCountry.Text) _
+                  , New Pair("@province", Me.txtProvince.Text) _
+                  , New Pair("@addr", Me.txtAddress.Text) _
+                  , New Pair("@postal", Me.txtZip.Text) _
+                  , New Pair("@tel", Me.txtTel.Text) _
+                  , New Pair("@mobile", Me.txtMobile.Text) _
+                  , New Pair("@fax", Me.txtFax.Text) _
+                  , New Pair("@dept", Me.txtDept.Text) _
+                  , New Pair("@education", Me.txtEducation.Text) _
+                  , New Pair("@pos", Me.txtPosition.Text))
             ' The session name is refreshed before leaving, so other pages show the new name.
             ' Redirect ends this request.
             Session("username") = Me.txtUsername.Text
