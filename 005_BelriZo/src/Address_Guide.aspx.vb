@@ -174,18 +174,18 @@ Partial Class mailbox_Address_Guide
                         iState = 12 '至此一定是前一个状态的那个右引号
                     End If
                 End If
-                buf = Input(1, fRead) '再取
+                If iState <> 21 Then buf = Input(1, fRead) '再取
             Case 12
                 If buf = """" Then '如果又取到一个引号
                     buf = Input(1, fRead)
                 End If
                 iState = 11 '不是连续的第二个引号
             Case 21
-                ' Only a CR LF or LF CR pair is taken as one break. Any other next character, or a
-                ' repeat of the same break character, gets a one-byte seek back.
-                If buf <> vbLf And buf <> vbCr Or CornerChar = buf Then
+                ' Only a CR LF or LF CR pair is taken as one break: the next character is read
+                ' only when it is the other break character.
+                If ChrW(fRead.Peek) <> CornerChar And (fRead.Peek = 10 Or fRead.Peek = 13) Then
                     '如果行分隔符是回车换行,处理第二个符号
-                    fRead.BaseStream.Seek(-1 * 1, IO.SeekOrigin.Current)
+                    Input(1, fRead)
                 End If
                 Exit While
             End Select

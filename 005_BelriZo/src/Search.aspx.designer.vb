@@ -136,6 +136,15 @@ Partial Public Class mailbox_Search
     Protected WithEvents Button1 As Global.System.Web.UI.WebControls.Button
 
     '''<summary>
+    '''ltrResult control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents ltrResult As Global.System.Web.UI.WebControls.Literal
+
+    '''<summary>
     '''form1 control.
     '''</summary>
     '''<remarks>

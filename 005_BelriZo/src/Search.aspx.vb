@@ -148,48 +148,77 @@ Partial Class mailbox_Search
                 EndOut("至少指定一个文件夹")
                 Exit Sub
             End If
-            sql = "select * from tblMail where folder_id in (" & Fd & ")"
-            ' The names come in pairs and the loop steps by 2, reading the second of each pair.
-            ' For each name it reads the value from "v_" plus the name and the relation from "r_"
-            ' plus the name.
-            Dim query As String() = Split("subject,subject,from,from,fromname,fromname", ",")
+            ' Inbox mail is in tblMail and the other folders' mail in tblMail3.
+            sql = "select * from (select * from tblMail union all select * from tblMail3) as a where u_id=" & UserID & " and folder_id in (" & Fd & ")"
+            ' The names come in pairs: the field of the form, then its column. The value of each
+            ' field is in the same place of values and its relation in rels.
+            Dim query As String() = Split("subject,title,from,from_address,fromname,from_name", ",")
+            Dim values() As String = {Subject, FromEmail, FromName}
+            Dim rels() As String = {cboSubjectRel.SelectedValue, cboFromRel.SelectedValue, cboFromNameRel.SelectedValue}
             Dim sqlWhere As String = ""
             Dim j As Integer
             Dim v As String = ""
             For j = 0 To UBound(query) Step 2     '  开始循环
-                v = Request("v_" & query(j + 1))
+                v = values(j \ 2)
                 If Not v Is Nothing And v <> "" Then
-                    sqlWhere &= IIf(sqlWhere <> "", " and ", "") & "[" & query(j + 1) & "] " & RelValue(CInt(Request("r_" & query(j + 1))), v)
+                    sqlWhere &= " and [" & query(j + 1) & "] " & RelValue(CInt(rels(j \ 2)), v)
                 End If
+            Next
+            ' The date is compared by whole days and the size by whole kilobytes.
+            sqlWhere &= " and " & RangeValue(CInt(cboDateRel.SelectedValue), "create_date", "date")
+            If strSize <> "" Then sqlWhere &= " and " & RangeValue(CInt(cboSizeRel.SelectedValue), "[size]", "size")
+            Dim dt As DataTable = New LocalDataInterface().GetTable(sql & sqlWhere & " order by create_date desc", CommandType.Text, _
+                New Pair("@date0", RevieDate), New Pair("@date1", RevieDate.AddDays(1)), New Pair("@size0", size * 1024), New Pair("@size1", (size + 1) * 1024))
+            ltrResult.Text = "<tr><td colspan=4>" & GetFieldValue("TOTAL") & ": " & dt.Rows.Count & "</td></tr>"
+            For Each row As DataRow In dt.Rows
+                ltrResult.Text &= "<tr><td>" & PrintDate(row("create_date")) & "</td><td>" & Server.HtmlEncode(CheckNull(row("from_name")) & " <" & CheckNull(row("from_address")) & ">") & _
+                    "</td><td><a href=""read.aspx?folder=" & row("folder_id") & "&id=" & row("id") & """>" & Server.HtmlEncode(CheckNull(row("title"))) & "</a></td><td>" & FormatSize(row("size")) & "</td></tr>"
             Next
         End If
     End Sub
 
     ''' <summary>
-    ''' Rel 0 to 5 picks an operator from arrRel by position, so that list's order must not change.
-    ''' 6, 7 and 9 build LIKE patterns (starts with, contains, ends with), and any other value
-    ''' returns Nothing.
+    ''' Rel is a RuleInfo relation: 0 contains, 1 does not contain, 2 equals, 3 does not equal,
+    ''' 4 begins with and 5 ends with; any other value returns Nothing.
     ''' </summary>
     Private Function RelValue(ByVal Rel As Integer, ByVal Key As String) As String
-        Dim arrRel() As String = Split("=|>|<|>=|<=|<>", "|")    '关系，对应Access_sql数据表对应的关系
+        Dim s As String = "'" & Key.Replace("'", "''") & "'"
         Key = SQLKey(Key)
         Select Case Rel
-            Case Is <= 5
-                Return arrRel(Rel) & "'" & Key & "'"
-            Case 7
+            Case RelationType.Include
                 Return "like '%" & Key & "%'"
-            Case 6
+            Case RelationType.UnInclude
+                Return "not like '%" & Key & "%'"
+            Case RelationType.Equal
+                Return "=" & s
+            Case RelationType.UnEqual
+                Return "<>" & s
+            Case RelationType.BeginAs
                 Return "like '" & Key & "%'"
-            Case 9
+            Case RelationType.EndAs
                 Return "like '%" & Key & "'"
         End Select
         Return Nothing
     End Function
 
+    ''' <summary>
+    ''' Rel 6 (less than) and 7 (not less than) compare the column with the start of a unit,
+    ''' @Name0; any other value (2, equal) asks for the column within the unit, up to @Name1.
+    ''' </summary>
+    Private Function RangeValue(ByVal Rel As Integer, ByVal Column As String, ByVal Name As String) As String
+        Select Case Rel
+            Case RelationType.LessThan
+                Return Column & "<@" & Name & "0"
+            Case RelationType.NotLessThan
+                Return Column & ">=@" & Name & "0"
+        End Select
+        Return Column & ">=@" & Name & "0 and " & Column & "<@" & Name & "1"
+    End Function
+
 
     ''' <summary>
     ''' Doubling single quotes keeps the key inside its quoted literal. Bracketing % and spaces
-    ''' makes them match literally, so "it's 5%" becomes "it''s[ ]5[%]".
+    ''' makes them match literally in a LIKE pattern, so "it's 5%" becomes "it''s[ ]5[%]".
     ''' </summary>
     Private Function SQLKey(ByVal s As String) As String
         s = s.Replace("'", "''")

@@ -57,20 +57,21 @@ Partial Public Class User_Sign
             If txtSignName.Text = "" Or txtSignature.Text = "" Then EndOut(GetFieldValue("SIGN_NAME_CON_REQ"))
             Dim id& = CLng(lblID.Text)
             If id = 0 Then
-                ' The test is strictly greater than 500, so at exactly 500 existing rows one more
-                ' insert still goes ahead.
-                If objDal.GetValue("select count(*) from tblUserSign where u_id=" & UserID) > 500 Then
+                ' A user keeps at most 500 signatures.
+                If objDal.GetValue("select count(*) from tblUserSign where u_id=" & UserID) >= 500 Then
                     EndOut(GetFieldValue("TOO_MANY_SIGN"))
-                ElseIf objDal.Exists("select * from tblUserSign where sign_name=@sign_name", CommandType.Text, New Pair("@sign_name", txtSignName.Text)) Then
+                ElseIf objDal.Exists("select * from tblUserSign where u_id=" & UserID & " and sign_name=@sign_name", CommandType.Text, New Pair("@sign_name", txtSignName.Text)) Then
                     EndOut(String.Format(GetFieldValue("KEY_EXIST"), txtSignName.Text))
                 End If
                 ' Only the content is trimmed before it is stored. The name is stored as typed.
                 objDal.DalCommands.ExecuteNonQuery("Insert into tblUsersign (u_id,sign_name,sign_content,isDefault) values(@u_id,@sign_name,@signature,@isDefault)", CommandType.Text, New Pair("@signature", txtSignature.Text.Trim), New Pair("@sign_name", txtSignName.Text), New Pair("@isDefault", chkDefault.Checked), New Pair("@u_id", UserID))
             Else
                 ' Excluding the row being edited lets a signature keep its own name.
-                If objDal.Exists("select * from tblUserSign where id<>" & id & " and sign_name=@sign_name", CommandType.Text, New Pair("@sign_name", txtSignName.Text)) Then EndOut(String.Format(GetFieldValue("KEY_EXIST"), txtSignName.Text))
+                If objDal.Exists("select * from tblUserSign where u_id=" & UserID & " and id<>" & id & " and sign_name=@sign_name", CommandType.Text, New Pair("@sign_name", txtSignName.Text)) Then EndOut(String.Format(GetFieldValue("KEY_EXIST"), txtSignName.Text))
                 objDal.DalCommands.ExecuteNonQuery("update tblUsersign set sign_name=@sign_name,sign_content=@signature,isDefault=@isDefault where id=" & id & " and u_id=" & UserID, CommandType.Text, New Pair("@signature", txtSignature.Text.Trim), New Pair("@sign_name", txtSignName.Text), New Pair("@isDefault", chkDefault.Checked))
             End If
+            ' A user has one default signature, the one Compose inserts.
+            If chkDefault.Checked Then objDal.DalCommands.ExecuteNonQuery("update tblUserSign set isDefault=0 where u_id=" & UserID & " and sign_name<>@sign_name", CommandType.Text, New Pair("@sign_name", txtSignName.Text))
             ' Both the insert and the update paths end on the list page.
             Response.Redirect("User_Sign_List.aspx")
         End If
