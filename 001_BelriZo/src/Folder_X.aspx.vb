@@ -70,7 +70,7 @@ Partial Public Class Folder_X
                 If Not dr.Read Then
                     EndOut(String.Format(GetFieldValue("NO_EXIST_FOLDER"), fname))
                 End If
-                dr = d.GetReader("select sum(size) from tblMail3 where u_id=" & UserID)
+                dr = d.GetReader("select sum(size) from tblMail3 where u_id=" & UserID & " and folder_id=" & folderID)
                 If dr.Read Then
                     ' SUM gives NULL when the user has no mail rows, which counts as zero here.
                     used = CLng(IIf(IsDBNull(dr.Item(0)), 0, dr.Item(0)))
@@ -81,7 +81,7 @@ Partial Public Class Folder_X
                 d.DalCommands.ExecuteNonQuery("delete from tblMail3 where u_id=" & UserID & " and folder_id=" & folderID)
                 d.DalCommands.ExecuteNonQuery("delete from tblUserFolder where id=" & folderID)
                 If used > 0 Then
-                    d.DalCommands.ExecuteNonQuery("update tblUser set used=used+" & used & " where id=" & UserID)
+                    d.DalCommands.ExecuteNonQuery("update tblUser set used=used-" & used & " where id=" & UserID)
                 End If
                 ' The existence check avoids an exception when the directory is missing, and the
                 ' recursive delete also removes its files and subdirectories.

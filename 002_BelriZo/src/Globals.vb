@@ -46,7 +46,7 @@ Public Module Globals
         Return VPath()
     End Function
     Public Sub EndTo(ByVal Msg As String, ByVal URL As String, Optional ByVal _top As Boolean = False)
-        HttpContext.Current.Response.Redirect(VPath + "/error.aspx?err=" + Msg.Replace("&", "&amp;").Replace("/", "%2F").Replace(vbCrLf, " ") + "&rd=" + URL + "&_top=" & IIf(_top, "1", "0"), False)
+        HttpContext.Current.Response.Redirect(VPath + "/error.aspx?err=" + HttpContext.Current.Server.UrlEncode(Msg.Replace(vbCrLf, " ")) + "&rd=" + HttpContext.Current.Server.UrlEncode(URL) + "&_top=" & IIf(_top, "1", "0"), False)
         HttpContext.Current.Response.End()
     End Sub
     Function AttachTempPath() As String

@@ -5,6 +5,8 @@ Public Class PageBaseMailbox
     Private _DomainName As String
     Public ReadOnly Property Password() As String
         Get
+            ' An administrator's view of a mailbox keeps that mailbox's password apart.
+            If Session("user_type") <> 3 Then Return Session("admin_user_password")
             Return Session("password")
         End Get
     End Property

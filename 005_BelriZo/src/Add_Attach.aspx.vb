@@ -90,7 +90,7 @@ Partial Public Class Add_Attach
         Dim del As String = Me.Request("del")
         Dim folder As String = Globals.AttachTempPath
         If del <> Nothing Then
-            Dim items() As String = Split(del, ", ")
+            Dim items() As String = Split(del, ",")
             Dim i As Integer
             For i = 0 To UBound(items)
                 items(i) = items(i).Replace("|", ",")
@@ -108,7 +108,7 @@ Partial Public Class Add_Attach
             ' An empty or missing upload has length 0 and is ignored.
             If .PostedFile.ContentLength > 0 Then
                 ' Only the file name part is kept, whatever path the browser sends.
-                Dim fn As String = Path.GetFileName(.PostedFile.FileName)
+                Dim fn As String = IO.Path.GetFileName(.PostedFile.FileName)
                 If Globals.ValidFilename(fn) Then
                     Dim folder As String = Globals.AttachTempPath
                     If System.IO.Directory.Exists(folder) = False Then

@@ -31,6 +31,8 @@ Partial Class Compose
         If IsPostBack Then Return
         Dim db As New LocalDataInterface
         ZeroMargin()
+        ' A new message starts with no attachments: files left by an earlier one are removed.
+        If Directory.Exists(Globals.AttachTempPath) Then Directory.Delete(Globals.AttachTempPath, True)
 
         btnSend.Text = GetFieldValue("SEND_NOW")
         btnSend2.Text = btnSend.Text
@@ -305,8 +307,8 @@ Partial Class Compose
         End If
 
 
-        ' Every file in the attachment temp folder is attached. Of the handlers here, only Cancel
-        ' deletes that folder.
+        ' Every file in the attachment temp folder is attached. Opening the form anew and Cancel
+        ' delete that folder.
         Dim attachedfiles As String = Globals.AttachTempPath
         Dim filePath As String
 
@@ -320,14 +322,14 @@ Partial Class Compose
         End If
 
 
-        ' The message is relayed through the local server on port 25, authenticating with the
-        ' user's own mailbox address and password.
+        ' The message is relayed through the local server on the SMTP port of config.ini,
+        ' authenticating with the user's own mailbox address and password.
         server.Account = Me.Email
         server.Password = Me.Password
 
         server.Name = "127.0.0.1"
-        server.AuthMode = SMTP.SMTPServer.AuthModeEnum.NeedAuth
-        server.Port = 25
+        server.AuthMode = SMTP.SMTPServer.AuthModeEnum.AuthLogin
+        server.Port = New BrisaTo.Config.SMTP(Globals.GetAppSetting("binPath", "") + "\config.ini").Port
         client.SMTPServers.Add(server)
         client.From.Email = Me.Email
 
@@ -360,7 +362,7 @@ Partial Class Compose
             ' as HTML.
             For i = 0 To client.Rcpts.Count - 1
                 If Not client.Rcpts(i).Success Then
-                    message &= IIf(message <> "", "<br>", "") & Server.HtmlEncode(client.Rcpts(i).Address) & ": " & Server.HtmlEncode(client.Rcpts(i).Message)
+                    message &= IIf(message <> "", "<br>", "") & Me.Server.HtmlEncode(client.Rcpts(i).Address) & ": " & Me.Server.HtmlEncode(client.Rcpts(i).Message)
                 End If
             Next
 
@@ -400,8 +402,8 @@ Partial Class Compose
             Else
                 Globals.HintTo(GetFieldValue("SEND_MAIL_OK") & "<br><br>" & message, Page.ResolveUrl("inbox.aspx"))
             End If
-        Catch ex As Exception
-            Globals.EndOut2(GetFieldValue("SEND_MAIL_FAILED") & Server.HtmlEncode(ex.Message))
+        Catch ex As Exception When Not TypeOf ex Is Threading.ThreadAbortException
+            Globals.EndOut2(GetFieldValue("SEND_MAIL_FAILED") & Me.Server.HtmlEncode(ex.Message))
         Finally
             File.Delete(filepathname)
         End Try

@@ -17,10 +17,14 @@ Public Class Mail_Source
 #End Region
 
     ''' <summary>
-    ''' Empty, so nothing is set up here and the page output comes from markup alone.
+    ''' Writes the raw message folder/id of the user's store (read.aspx links here) as plain text.
     ''' </summary>
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-
+        Dim file As String = Path & "\" & CLng(Request("folder")) & "\" & CLng(Request("id")) & ".eml"
+        If Not IO.File.Exists(file) Then EndOut(GetFieldValue("NOT_EXIST"))
+        Response.ContentType = "text/plain"
+        Response.WriteFile(file)
+        Response.End()
     End Sub
 
 End Class

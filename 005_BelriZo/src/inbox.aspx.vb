@@ -2,7 +2,7 @@ Imports System.IO
 
 Imports BrisaTo.Mime
 
-Partial Class Inbox
+Partial Public Class Inbox
     Inherits PageBaseMailbox
     Implements System.Web.SessionState.IRequiresSessionState
 
@@ -95,6 +95,7 @@ Partial Class Inbox
             End If
             sSql = "select * from tblMail3 where u_id=" & UserID & " and folder_id=" & _Folder
         End If
+        If Request.Form("act") <> "" Then DoAction(Request.Form("act"))
 
         If Request("orderby") <> "" Then
             If (Request("orderby").ToLower() = _OrderBy.ToLower()) Then
@@ -247,6 +248,41 @@ Partial Class Inbox
 
         ClientScript.RegisterHiddenField("folder", _Folder)
         ClientScript.RegisterHiddenField("page", _Page)
+    End Sub
+
+    ''' <summary>
+    ''' Delete (to Deleted), Kill, Empty and Move To, posted as act by the page's script (Empty also
+    ''' by folder.aspx). The Inbox is tblMail and every other folder tblMail3: a move between the two
+    ''' takes a new row, and so a new id, in the other table. The file follows its row; only Kill
+    ''' and Empty free quota.
+    ''' </summary>
+    Private Sub DoAction(ByVal Act As String)
+        Dim db As New LocalDataInterface()
+        Dim sql As String = "select * from " & IIf(_Folder = 0, "tblMail", "tblMail3") & " where u_id=" & UserID & " and folder_id=" & _Folder
+        If Act <> "empty" Then
+            If Request.Form("id") = "" Then Return
+            sql &= " and id in (" & String.Join(",", Array.ConvertAll(Request.Form("id").Split(","c), Function(x) CLng(x).ToString())) & ")"
+        End If
+        Dim target As Long = IIf(Act = "move", CLng(toFolder.SelectedValue), -3)
+        For Each r As DataRow In db.GetTable(sql).Rows
+            Dim eml As String = Me.Path & "\" & _Folder & "\" & r("id") & ".eml"
+            Dim id As Long = r("id")
+            If Act = "kill" OrElse Act = "empty" Then
+                BrisaTo.DB.BrisatoMail.DelMail(UserID, id, r("size"), _Folder)
+                If File.Exists(eml) Then File.Delete(eml)
+            ElseIf target <> _Folder Then
+                If (target = 0) <> (_Folder = 0) Then
+                    id = BrisaTo.DB.BrisatoMail.NewMail(UserID, r("size"), target, Globals.CheckNull(r("title")), Globals.CheckNull(r("from_name")), Globals.CheckNull(r("from_address")), r("attach"))
+                    db.DalCommands.ExecuteNonQuery("update " & IIf(target = 0, "tblMail", "tblMail3") & " set isread=@isread,create_date=@create_date where id=" & id, _
+                        CommandType.Text, New Pair("@isread", r("isread")), New Pair("@create_date", r("create_date")))
+                    BrisaTo.DB.BrisatoMail.DeleteMail(r("id"), _Folder = 0)
+                Else
+                    db.DalCommands.ExecuteNonQuery("update tblMail3 set folder_id=" & target & " where id=" & id)
+                End If
+                Directory.CreateDirectory(Me.Path & "\" & target)
+                If File.Exists(eml) Then File.Move(eml, Me.Path & "\" & target & "\" & id & ".eml")
+            End If
+        Next
     End Sub
 
     Private Sub GetFolderList()
@@ -439,7 +475,7 @@ Partial Class Inbox
     End Function
 
     Private Function LeftStr(ByVal S As String, ByVal n As Integer) As String
-        S = Left(S, n)
+        S = Microsoft.VisualBasic.Left(S, n)
         While System.Text.Encoding.Default.GetBytes(S).Length > n
             S = S.Substring(0, S.Length - 1)
         End While

@@ -1,0 +1,2 @@
+<%@ Page Language="C#" Inherits="BelriZo.Mail_Source" %>
+<form id="Form1" runat="server"></form>
