@@ -23,6 +23,11 @@ Public Class MailboxSettingsTests
         Return Regex.Match(Html, "<input id=""" & Id & """[^>]*>").Value.Contains("checked")
     End Function
 
+    ''' <summary>The HTML body in compose's editor.</summary>
+    Private Shared Function Editor(ByVal Html As String) As String
+        Return Web.HttpUtility.HtmlDecode(Regex.Match(Html, "<textarea name=""htmlEditor""[^>]*>([^<]*)</textarea>").Groups(1).Value)
+    End Function
+
     Private Shared Function Field(ByVal Email As String, ByVal Column As String) As Object
         Return Db.Run("select " & Column & " from tblUser where email=@p0", Email)
     End Function
@@ -80,6 +85,38 @@ Public Class MailboxSettingsTests
     End Sub
 
     <Fact>
+    Public Sub ComposeAndTheInboxFollowTheSavedOptions()
+        Dim email As String = Nothing
+        Dim b As Browser = NewUser(email)
+        Dim bob As String = Db.NewMailbox("secret2")
+        For Each subject As String In {"one", "two", "three"}
+            Mail.Send(bob, "secret2", email, subject)
+        Next
+        b.Get("/mailbox/user_info.aspx")
+        b.Submit("txtUsername=Ann Lee", "btnOK=OK")
+        b.Get("/mailbox/UserOption.aspx")
+        b.Submit("txtViewCount=2", "txtRePrefix=AW: ", "delgo=optDelGoFolder", "notice=optNotice0", "chkViewName=on", "Button1=OK")
+        Assert.Equal(2, Regex.Matches(b.Get("/mailbox/inbox.aspx"), "read.aspx\?folder=0").Count)
+        Dim html As String = b.Get("/mailbox/compose.aspx?act=reply&headerto=" & bob & "&headersubject=Hi&useHtmlTag=on&message=original")
+        Assert.Equal("AW: Hi", Text(html, "headersubject"))
+        Assert.Equal("", Editor(html))
+        Assert.DoesNotContain("address_list.aspx", html)
+        Assert.False(Checked(html, "chkSave_sentmsg"))
+        b.Submit("chkHTML=on", "headerto=" & bob, "headersubject=AW: Hi", "htmlEditor=thanks", "btnSend=Send")
+        Assert.Empty(Mail.Mails(email).Where(Function(m) m.StartsWith("-2:")))
+        Dim id As Object = Db.Run("select m.id from tblMail m join tblUser u on u.id=m.u_id where u.email=@p0", bob)
+        Assert.Equal("Ann Lee", New BrisaTo.Mime.MimeParser(IO.Path.Combine(Mail.BinPath, "mailbox", bob.Substring(4), "ann", "0", id & ".eml")).From.Name)
+        b.Get("/mailbox/UserOption.aspx")
+        b.Submit("txtViewCount=15", "txtRePrefix=Re: ", "chkSaveSent=on", "chkAddOrigin=on", "chkShowAddress=on", "Button1=OK")
+        html = b.Get("/mailbox/compose.aspx?act=reply&headersubject=Hi&useHtmlTag=on&message=original")
+        Assert.Equal("Re: Hi", Text(html, "headersubject"))
+        Assert.Equal("original", Editor(html))
+        Assert.Contains("address_list.aspx", html)
+        Assert.True(Checked(html, "chkSave_sentmsg"))
+        Assert.Equal(3, Regex.Matches(b.Get("/mailbox/inbox.aspx"), "read.aspx\?folder=0").Count)
+    End Sub
+
+    <Fact>
     Public Sub AutoReplyNeedsItsTextAndThenAnswersMail()
         Dim email As String = Nothing
         Dim b As Browser = NewUser(email)
@@ -125,6 +162,7 @@ Public Class MailboxSettingsTests
         SaveSign(b, work, "Work", True)
         Assert.Equal("Work", Db.Run("select sign_name from tblUserSign where isDefault=1 and u_id=@p0", uid))
         Assert.Equal("-- Work", Db.Run("select sign_content from tblUserSign where id=@p0", work))
+        Assert.Equal("-- Work", Regex.Match(b.Get("/mailbox/compose.aspx?act=new"), "<textarea[^>]*name=""txtEditor""[^>]*>([^<]*)</textarea>").Groups(1).Value.Trim())
     End Sub
 
     <Fact>

@@ -24,6 +24,8 @@ Public Class SearchTests
 
         Assert.Equal({"Monthly report", "Old report", "Report 100% done"}, Search(b, all.Concat({"cboSubjectRel=0", "txtSubject=report"}).ToArray()))
         Assert.Equal({"Monthly report", "Report 100% done"}, Search(b, "folder_id=0", "cboSubjectRel=0", "txtSubject=report"))
+        b.Get("/mailbox/" & Regex.Match(b.Html, "read.aspx\?folder=0&id=\d+(?="">Monthly report<)").Value)
+        Assert.Contains("Monthly report", b.Html)
         Assert.Equal({"Report 100% done"}, Search(b, all.Concat({"cboSubjectRel=0", "txtSubject=100% d"}).ToArray()))
         Assert.Equal({"Lunch plans"}, Search(b, all.Concat({"cboSubjectRel=1", "txtSubject=report"}).ToArray()))
         Assert.Equal({"Report 100% done"}, Search(b, all.Concat({"cboSubjectRel=4", "txtSubject=Report 1"}).ToArray()))
