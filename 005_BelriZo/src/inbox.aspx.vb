@@ -258,30 +258,34 @@ Partial Public Class Inbox
     ''' </summary>
     Private Sub DoAction(ByVal Act As String)
         Dim db As New LocalDataInterface()
-        Dim sql As String = "select * from " & IIf(_Folder = 0, "tblMail", "tblMail3") & " where u_id=" & UserID & " and folder_id=" & _Folder
+        Dim sql As String = "select * from " & IIf(_Folder = 0, "tblMail", "tblMail3") & " where u_id=@u_id and folder_id=@folder_id"
+        Dim ids() As String = {"0"}
         If Act <> "empty" Then
             If Request.Form("id") = "" Then Return
-            sql &= " and id in (" & String.Join(",", Array.ConvertAll(Request.Form("id").Split(","c), Function(x) CLng(x).ToString())) & ")"
+            sql &= " and id=@id"
+            ids = Request.Form("id").Split(","c)
         End If
         Dim target As Long = IIf(Act = "move", CLng(toFolder.SelectedValue), -3)
-        For Each r As DataRow In db.GetTable(sql).Rows
-            Dim eml As String = Me.Path & "\" & _Folder & "\" & r("id") & ".eml"
-            Dim id As Long = r("id")
-            If Act = "kill" OrElse Act = "empty" Then
-                BrisaTo.DB.BrisatoMail.DelMail(UserID, id, r("size"), _Folder)
-                If File.Exists(eml) Then File.Delete(eml)
-            ElseIf target <> _Folder Then
-                If (target = 0) <> (_Folder = 0) Then
-                    id = BrisaTo.DB.BrisatoMail.NewMail(UserID, r("size"), target, Globals.CheckNull(r("title")), Globals.CheckNull(r("from_name")), Globals.CheckNull(r("from_address")), r("attach"))
-                    db.DalCommands.ExecuteNonQuery("update " & IIf(target = 0, "tblMail", "tblMail3") & " set isread=@isread,create_date=@create_date where id=" & id, _
-                        CommandType.Text, New Pair("@isread", r("isread")), New Pair("@create_date", r("create_date")))
-                    BrisaTo.DB.BrisatoMail.DeleteMail(r("id"), _Folder = 0)
-                Else
-                    db.DalCommands.ExecuteNonQuery("update tblMail3 set folder_id=" & target & " where id=" & id)
+        For Each s As String In ids
+            For Each r As DataRow In db.GetTable(sql, CommandType.Text, New Pair("@u_id", UserID), New Pair("@folder_id", _Folder), New Pair("@id", CLng(s))).Rows
+                Dim eml As String = Me.Path & "\" & _Folder & "\" & r("id") & ".eml"
+                Dim id As Long = r("id")
+                If Act = "kill" OrElse Act = "empty" Then
+                    BrisaTo.DB.BrisatoMail.DelMail(UserID, id, r("size"), _Folder)
+                    If File.Exists(eml) Then File.Delete(eml)
+                ElseIf target <> _Folder Then
+                    If (target = 0) <> (_Folder = 0) Then
+                        id = BrisaTo.DB.BrisatoMail.NewMail(UserID, r("size"), target, Globals.CheckNull(r("title")), Globals.CheckNull(r("from_name")), Globals.CheckNull(r("from_address")), r("attach"))
+                        db.DalCommands.ExecuteNonQuery("update " & IIf(target = 0, "tblMail", "tblMail3") & " set isread=@isread,create_date=@create_date where id=@id", _
+                            CommandType.Text, New Pair("@isread", r("isread")), New Pair("@create_date", r("create_date")), New Pair("@id", id))
+                        BrisaTo.DB.BrisatoMail.DeleteMail(r("id"), _Folder = 0)
+                    Else
+                        db.DalCommands.ExecuteNonQuery("update tblMail3 set folder_id=@folder_id where id=@id", CommandType.Text, New Pair("@folder_id", target), New Pair("@id", id))
+                    End If
+                    Directory.CreateDirectory(Me.Path & "\" & target)
+                    If File.Exists(eml) Then File.Move(eml, Me.Path & "\" & target & "\" & id & ".eml")
                 End If
-                Directory.CreateDirectory(Me.Path & "\" & target)
-                If File.Exists(eml) Then File.Move(eml, Me.Path & "\" & target & "\" & id & ".eml")
-            End If
+            Next
         Next
     End Sub
 

@@ -16,10 +16,11 @@ Public Class Read
         ' The Inbox is tblMail, every other folder tblMail3.
         Dim tblName As String = IIf(folder = 0, "tblMail", "tblMail3")
         Dim db As New LocalDataInterface
-        Dim dt As DataTable = db.GetTable("select create_date from " & tblName & " where id=" & id & " and folder_id=" & folder & " and u_id=" & UserID)
+        Dim dt As DataTable = db.GetTable("select create_date from " & tblName & " where id=@id and folder_id=@folder_id and u_id=@u_id", _
+            CommandType.Text, New Pair("@id", id), New Pair("@folder_id", folder), New Pair("@u_id", UserID))
         Dim file As String = Path & "\" & folder & "\" & id & ".eml"
         If dt.Rows.Count = 0 OrElse Not IO.File.Exists(file) Then EndOut(GetFieldValue("NOT_EXIST"))
-        db.DalCommands.ExecuteNonQuery("update " & tblName & " set isread=1 where id=" & id)
+        db.DalCommands.ExecuteNonQuery("update " & tblName & " set isread=1 where id=@id", CommandType.Text, New Pair("@id", id))
 
         Dim m As MimeKit.MimeMessage = MimeKit.MimeMessage.Load(file)
         lblFrom.Text = Server.HtmlEncode(m.From.ToString())
