@@ -19,6 +19,9 @@ dotnet build "$ROOT/BrisaTo.slnx" -v q -nologo > "$ROOT/build.log" 2>&1 || { cat
 [ "$WEB" = "$ROOT/web" ] || cp -r "$ROOT/web/bin" "$WEB/"
 
 mkdir -p "$DATA"/{mailbox,temp,queue,log,message,nginx}
+# The site's registry (service control) lives in the data folder, with the mail services installed.
+export MONO_REGISTRY_PATH="$DATA/registry"
+mkdir -p "$MONO_REGISTRY_PATH/LocalMachine/system/currentcontrolset/services/"{lanusmtp,lanupop3}
 [ -f "$DATA/config.ini" ] || cp "$ROOT/config/config.ini" "$DATA/config.ini"
 
 cat > "$DATA/nginx/nginx.conf" <<CONF

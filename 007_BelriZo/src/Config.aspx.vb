@@ -71,11 +71,13 @@ Partial Class admin_Config
             Next
             SMTP_HeloDomain.Text = ConfigSMTP.HELO_Domain
 
-            ' The RBL hosts are joined with a dot after each one, and the last dot is cut off
-            ' below. {"x","y"} becomes "x.y".
-            For i = 0 To ConfigSMTP.RBLHosts.Length - 1
-                SMTP_RblHost.Text &= ConfigSMTP.RBLHosts(i) & "."
-            Next
+            ' The RBL hosts are joined with a comma after each one, and the last comma is cut off
+            ' below. {"x","y"} becomes "x,y". With no RblHost key there are none.
+            If Not ConfigSMTP.RBLHosts Is Nothing Then
+                For i = 0 To ConfigSMTP.RBLHosts.Length - 1
+                    SMTP_RblHost.Text &= ConfigSMTP.RBLHosts(i) & ","
+                Next
+            End If
             If SMTP_RblHost.Text <> "" Then
                 SMTP_RblHost.Text = SMTP_RblHost.Text.Substring(0, SMTP_RblHost.Text.Length - 1)
             End If
@@ -95,10 +97,6 @@ Partial Class admin_Config
     Private Sub SaveIni()
         Dim AppPath As String = Globals.GetAppSetting("binPath", "")
         Dim INI As BrisaTo.Profile.INIFile = New BrisaTo.Profile.INIFile(AppPath & "\config.ini")
-        ' These two readers are used only for the log path checks below. All other values come
-        ' from the form.
-        Dim Config As BrisaTo.Config.POP3 = New BrisaTo.Config.POP3(AppPath & "\config.ini")
-        Dim ConfigSMTP As BrisaTo.Config.SMTP = New BrisaTo.Config.SMTP(AppPath & "\config.ini")
         ' Only the domain and connection string are trimmed; the other text fields are stored
         ' exactly as typed.
         INI.SetValue("Common", "domain", Common_Domain.Text.Trim)
@@ -108,7 +106,7 @@ Partial Class admin_Config
         INI.SetValue("Common", "Note_Size", Common_Note_Size.Text)
         INI.SetValue("Common", "AntivirusType", Common_AntivirusType.SelectedValue)
         INI.SetValue("Common", "AntivirusPath", Common_AntivirusPath.Text)
-        INI.SetValue("Common", "ScanAttach", Common_ScanAttach.Checked)
+        INI.SetValue("Common", "ScanAttachment", Common_ScanAttach.Checked)
         INI.SetValue("Common", "MaxScanSize", Common_MaxScanSize.Text)
 
         INI.SetValue("POP3", "Port", Pop3_Port.Text)
@@ -116,10 +114,9 @@ Partial Class admin_Config
         INI.SetValue("POP3", "Max_Error", Pop3_MaxError.Text)
         INI.SetValue("POP3", "Max_Wait", Pop3_MaxWait.Text)
         INI.SetValue("POP3", "LogToText", Pop3_LogToText.Checked)
-        ' The POP3 log path is written only when the path already in the file differs, ignoring
-        ' case and surrounding spaces, from the log folder under binPath. With binPath "C:\mail"
-        ' and a stored "c:\mail\log", an edited path is not saved.
-        If Config.LogPath.Trim.ToLower <> (AppPath & "\log").ToLower Then
+        ' The POP3 log path is written only when the path in the form differs, ignoring case and
+        ' surrounding spaces, from the log folder under binPath, which is the default.
+        If Pop3_LogPath.Text.Trim.ToLower <> (AppPath & "\log").ToLower Then
             INI.SetValue("POP3", "LogPath", Pop3_LogPath.Text)
         End If
         INI.SetValue("POP3", "Max_Login_Count", Pop3_Max_Login_Count.Text)
@@ -131,9 +128,8 @@ Partial Class admin_Config
         INI.SetValue("SMTP", "Max_Wait", SMTP_MaxWait.Text)
         INI.SetValue("SMTP", "LogToText", SMTP_LogToText.Checked)
         INI.SetValue("SMTP", "LogExToText", SMTP_LogExToText.Checked)
-        ' Same rule as for POP3: the comparison uses the SMTP log path read from the file, not the
-        ' text box.
-        If ConfigSMTP.LogPath.Trim.ToLower <> (AppPath & "\log").ToLower Then
+        ' Same rule as for POP3.
+        If SMTP_LogPath.Text.Trim.ToLower <> (AppPath & "\log").ToLower Then
             INI.SetValue("SMTP", "LogPath", SMTP_LogPath.Text)
         End If
         INI.SetValue("SMTP", "Max_Login_Count", SMTP_Max_Login_Count.Text)
@@ -155,7 +151,7 @@ Partial Class admin_Config
         ' Line breaks in the templates are stored as the literal characters \r\n, so a multi-line
         ' template fits on one INI line.
         INI.SetValue("SMTP", "ReturnTemplet", SMTP_ReturnTemplet.Text.Replace(vbCrLf, "\r\n"))
-        INI.SetValue("SMTP", "WarningMsgSubject", SMTP_WarningMsgSubject.Text)
+        INI.SetValue("SMTP", "WarningSubject", SMTP_WarningMsgSubject.Text)
         INI.SetValue("SMTP", "WarningTemplet", SMTP_WarningTemplet.Text.Replace(vbCrLf, "\r\n"))
         INI.SetValue("SMTP", "VirusTemplet", SMTP_VirusTemplet.Text.Replace(vbCrLf, "\r\n"))
 

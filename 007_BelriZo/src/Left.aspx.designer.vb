@@ -1,7 +1,7 @@
 Option Strict On
 Option Explicit On
 
-Partial Public Class Left
+Partial Public Class admin_Left
 
     '''<summary>
     '''A1 control.

@@ -2,7 +2,7 @@ Imports System.Web.Profile
 Imports System.Security.Cryptography
 Imports BrisaTo
 
-Public Class Left
+Public Class admin_Left
     Inherits BelriZo.PageBaseAdmin
 
 

@@ -118,7 +118,7 @@ Public Class domain_edit
             If dName <> "" Then
                 'edit domain
                 Dim dt As DataTable
-                Dim localDal As New BrisaTo.LocalDataInterface
+                Dim localDal As New LocalDataInterface
                 dt = CType(localDal.DalCommands.ExecuteQuery(ReturnType.TypeDataSet, "select * from tblDomain where [domain]=@domain", CommandType.Text, New Pair("@domain", dName)), DataSet).Tables(0)
                 If dt.Rows.Count > 0 Then
                     txtDomain.Text = dt.Rows(0)("domain")
@@ -208,7 +208,7 @@ Public Class domain_edit
             If outDate = "" Then outDate = "2079/6/6"
 
 
-            Dim dal As New BrisaTo.LocalDataInterface
+            Dim dal As New LocalDataInterface
 
             Dim alParam As New ArrayList
             '为企业用户更新信息

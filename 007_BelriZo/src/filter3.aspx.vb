@@ -161,8 +161,8 @@ Public Class filter3
                     Case 5 : s2 = GetFieldValue("END_AS")
                     Case 2 : s2 = GetFieldValue("EQUAL")
                     Case 0 : s2 = GetFieldValue("INCLUDE")
-                    Case 6 : s2 = GetFieldValue("NOT_LESS_THAN")
-                    Case 7 : s2 = GetFieldValue("MORE_THAN")
+                    Case 6 : s2 = GetFieldValue("LESS_THAN")
+                    Case 7 : s2 = GetFieldValue("NOT_LESS_THAN")
                     Case 3 : s2 = GetFieldValue("NOT_EQUAL")
                     Case 1 : s2 = GetFieldValue("NOT_INCLUDE")
                     Case Else : s2 = GetFieldValue("INVALID_RELATION")
@@ -195,7 +195,7 @@ Public Class filter3
     ''' </summary>
     Private Function PrintRule(ByVal ruleID As Long, ByVal ruleName As String, ByVal Condition As String, ByVal Result As String, ByVal useNext As Boolean, ByVal Enabled As Boolean)
         Dim s As String
-        s = "<tr><td>{0}</td><td>{1}</td><td>{2}</td><td align=""center"">{3}</td><td align=""center"">{4}</td><TD align=""center""><a href=# onclick='post({5},""del"");'><img src=../images/menu/del.gif border=0 alt=""" & GetFieldValue("DELETE") & """></a>&nbsp;<a href=# onclick='edit(""{5}"");'><img src=../images/menu/edit.gif border=0 alt=""" & GetFieldValue("EDIT") & """></a>&nbsp;<a href=# onclick='post({5},""down"");'><img src=../images/menu/down.gif border=0 alt=""" & GetFieldValue("MOVE_UP") & """></a>&nbsp;<a href=# onclick='post({5},""up"");'><img src=../images/menu/up.gif border=0 alt=""" & GetFieldValue("MOVE_DOWN") & """></a></TD></tr>"
+        s = "<tr><td>{0}</td><td>{1}</td><td>{2}</td><td align=""center"">{3}</td><td align=""center"">{4}</td><TD align=""center""><a href=# onclick='post({5},""del"");'><img src=../images/menu/del.gif border=0 alt=""" & GetFieldValue("DELETE") & """></a>&nbsp;<a href=# onclick='edit(""{5}"");'><img src=../images/menu/edit.gif border=0 alt=""" & GetFieldValue("EDIT") & """></a>&nbsp;<a href=# onclick='post({5},""down"");'><img src=../images/menu/down.gif border=0 alt=""" & GetFieldValue("MOVE_DOWN") & """></a>&nbsp;<a href=# onclick='post({5},""up"");'><img src=../images/menu/up.gif border=0 alt=""" & GetFieldValue("MOVE_UP") & """></a></TD></tr>"
         Return String.Format(s, Server.HtmlEncode(ruleName), Condition, Result, IIf(Not Enabled, GetFieldValue("NO"), GetFieldValue("YES")), IIf(useNext, GetFieldValue("YES"), GetFieldValue("NO")), ruleID)
     End Function
 
@@ -206,7 +206,7 @@ Public Class filter3
         If chkInbound.Checked Then
             Me.Response.Redirect("Filter_edit.aspx")
         Else
-            Me.Response.Redirect("Filter_edit2.aspx")
+            Me.Response.Redirect("Filter_edit2.aspx?inbound=0")
         End If
     End Sub
 

@@ -343,7 +343,7 @@ Partial Class filter_edit3
         mruleinfo = New BrisaTo.Filter.RuleInfo
         mruleinfo.Value = Me.txtFromValue.Text.Trim()
         mruleinfo.Enabled = Me.chkFromEnabled.Checked
-        mruleinfo.FieldType = Filter.RuleInfo.FieldTypes.Sender
+        mruleinfo.FieldType = Filter.RuleInfo.FieldTypes.From
         mruleinfo.Relation = CInt(Me.cboFromRel.SelectedValue)
         ' Ignore is the inverse of the checkbox. The insert below stores Not Ignore as must_q, so
         ' a checked box is saved as must_q = True, which matches the NOT_IGNORE_CASE caption.
@@ -353,7 +353,7 @@ Partial Class filter_edit3
         mruleinfo = New BrisaTo.Filter.RuleInfo
         mruleinfo.Value = Me.txtReceiverValue.Text.Trim()
         mruleinfo.Enabled = Me.chkReceiverEnabled.Checked
-        mruleinfo.FieldType = Filter.RuleInfo.FieldTypes.Receiver
+        mruleinfo.FieldType = Filter.RuleInfo.FieldTypes.Reciever
         mruleinfo.Relation = CInt(Me.cboReceiverRel.SelectedValue)
         mruleinfo.Ignore = Not Me.chkReceiverMatch.Checked
         mlstRuleInfo.Add(mruleinfo)
@@ -364,6 +364,14 @@ Partial Class filter_edit3
         mruleinfo.FieldType = Filter.RuleInfo.FieldTypes.Subject
         mruleinfo.Relation = CInt(Me.cboSubjectRel.SelectedValue)
         mruleinfo.Ignore = Not Me.chkSubjectMatch.Checked
+        mlstRuleInfo.Add(mruleinfo)
+
+        mruleinfo = New BrisaTo.Filter.RuleInfo
+        mruleinfo.Value = Me.txtSenderValue.Text.Trim()
+        mruleinfo.Enabled = Me.chkSenderEnabled.Checked
+        mruleinfo.FieldType = Filter.RuleInfo.FieldTypes.Sender
+        mruleinfo.Relation = CInt(Me.cboSenderRel.SelectedValue)
+        mruleinfo.Ignore = Not Me.chkSenderMatch.Checked
         mlstRuleInfo.Add(mruleinfo)
 
         mruleinfo = New BrisaTo.Filter.RuleInfo

@@ -26,9 +26,9 @@ Partial Class filter_edit_sys2
     ''' to ViewState for the save handler.
     ''' </summary>
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Me.chkInbound.Checked = False
         '在此处放置用户代码以初始化页面
         If Not Me.IsPostBack Then
+            Me.chkInbound.Checked = False
             Me.lblTitle.Text = GetFieldValue("DOMAIN_FILTER") & " (" & GetFieldValue("OUTBOUND") & ")"
             Me.lblEditFilter1.Text = GetFieldValue("EDIT_FILER_1")
             Me.lblEditFilter2.Text = GetFieldValue("EDIT_FILTER_2")
@@ -292,6 +292,15 @@ RePoint:
         info.FieldType = 2
         info.Relation = Me.cboSubjectRel.SelectedValue
         info.Ignore = Not Me.chkSubjectMatch.Checked
+        infoes.Add(info)
+
+        'sender
+        info = New BrisaTo.Filter.RuleInfo
+        info.Value = Me.txtSenderValue.Text.Trim
+        info.Enabled = Me.chkSenderEnabled.Checked
+        info.FieldType = 5
+        info.Relation = Me.cboSenderRel.SelectedValue
+        info.Ignore = Not Me.chkSenderMatch.Checked
         infoes.Add(info)
 
         'BodyText

@@ -15,20 +15,32 @@ Partial Class Log
     End Property
 
     ''' <summary>
-    ''' Builds the log path as binPath + a type prefix + the date as six-digit yyMMdd + ".log". It
+    ''' Shows the log of the day, class and type chosen in the form (today when no date is given).
+    ''' </summary>
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        If Request("class") <> "" Then
+            Dim dt As Date = Today
+            If Request("date") <> "" Then dt = CDate(Request("date"))
+            form1.Controls.Add(New LiteralControl("<pre>" & Server.HtmlEncode(ShowLog(dt, CInt(Request("class")), CInt(Request("type")))) & "</pre>"))
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Builds the log path as binPath\log\ + a type prefix + the date as six-digit yyMMdd + ".log", as
+    ''' LogWriter writes it. It
     ''' returns one line per matching entry. An unmatched LogClass adds no prefix.
     ''' </summary>
     Private Function ShowLog(ByVal Dt As Date, ByVal Lt As LogWriter.LogClass, ByVal LogType As BrisaTo.Log.LogType) As String
-        Dim s As String = Globals.GetAppSetting("binPath", "")
+        Dim s As String = Globals.GetAppSetting("binPath", "") & "\log\"
         Select Case Lt
-            Case LogWriter.LogClass.SYSTEM_EXCEPTION
-                s += "Ex"
-            Case LogWriter.LogClass.SMTP_CONNECTION
-                s += "smtp"
-            Case LogWriter.LogClass.POP3_CONNECTION
-                s += "pop"
-            Case LogWriter.LogClass.IMAP_CONNECTION
-                s += "imap"
+            Case LogWriter.LogClass.EX
+                s += "EX"
+            Case LogWriter.LogClass.SMTP
+                s += "SMTP"
+            Case LogWriter.LogClass.POP3
+                s += "POP"
+            Case LogWriter.LogClass.IMAP
+                s += "IMAP"
         End Select
 
         s += Dt.ToString("yyMMdd") + ".log"
@@ -41,10 +53,9 @@ Partial Class Log
         While Not IsNothing(l)
             d = Split(l, " ")
             ' Only entries whose third space-separated field equals the LogType name,
-            ' case-insensitively, are kept. Only the fifth field is output, so any text after its
-            ' next space is dropped.
-            If d(2).ToLower = LogType.ToString.ToLower Then
-                sb.Append(d(4) + Chr(13) + Chr(10))
+            ' case-insensitively, are kept, and their message, the fields after it, is output.
+            If d.Length > 2 AndAlso d(2).ToLower = LogType.ToString.ToLower Then
+                sb.Append(String.Join(" ", d, 3, d.Length - 3) + Chr(13) + Chr(10))
             End If
             l = sr.ReadLine()
         End While

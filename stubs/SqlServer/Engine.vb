@@ -577,11 +577,18 @@ Class Engine
                     Dim f = Functions(name)
                     Dim e = CloseParen(t, i + 1)
                     Dim args = SplitCommas(t.GetRange(i + 2, e - i - 2))
+                    ' A bare column argument names the outer row, so it is qualified with the table of
+                    ' the statement's UPDATE or FROM: inside the body it would name the body's table.
+                    Dim outer = t.FindIndex(Function(x) x.IsWord("update", "from"))
                     Dim body As New List(Of Token) From {New Token(TokenKind.Sym, "(")}
                     For Each b In f.Body
                         Dim p = f.Params.FindIndex(Function(x) String.Equals(x, b.Text, StringComparison.OrdinalIgnoreCase))
                         If b.Kind = TokenKind.Var AndAlso p >= 0 Then
                             body.Add(New Token(TokenKind.Sym, "("))
+                            If args(p).Count = 1 AndAlso args(p)(0).Kind = TokenKind.Word AndAlso outer >= 0 AndAlso outer + 1 < t.Count Then
+                                body.Add(t(outer + 1))
+                                body.Add(New Token(TokenKind.Sym, "."))
+                            End If
                             body.AddRange(args(p))
                             body.Add(New Token(TokenKind.Sym, ")"))
                         Else

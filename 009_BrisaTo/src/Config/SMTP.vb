@@ -451,10 +451,9 @@ Public Class SMTP
         _RBLAction = _IniFile.GetValue("smtp", "RblAction", 1)
 
         ' Defaults are 5, 10, 20 and 30, then 240 (60 * 4) for Warning and 1440 (60 * 24) for
-        ' GiveUp. The second key is read as "sencond", so the file must use that spelling for it
-        ' to take effect.
+        ' GiveUp.
         _DeliveryInterval.First = _IniFile.GetValue("delivery", "first", 5)
-        _DeliveryInterval.Second = _IniFile.GetValue("delivery", "sencond", 10)
+        _DeliveryInterval.Second = _IniFile.GetValue("delivery", "second", 10)
         _DeliveryInterval.Third = _IniFile.GetValue("delivery", "third", 20)
         _DeliveryInterval.Others = _IniFile.GetValue("delivery", "others", 30)
         _DeliveryInterval.Warning = _IniFile.GetValue("delivery", "warning", 60 * 4)

@@ -1,0 +1,2 @@
+<%@ Page Language="C#" Inherits="BelriZo.Domain_Admin" %>
+<form id="Form1" runat="server"></form>

@@ -1,0 +1,2 @@
+<%@ Page Language="C#" Inherits="BelriZo.domain_del" %>
+<form id="Form1" runat="server"></form>
