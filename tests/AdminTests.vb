@@ -362,6 +362,22 @@ Public Class AdminTests
     End Sub
 
     <Fact>
+    Public Sub BroadcastReachesTheInboxOfEveryUser()
+        Dim one As String = Db.NewMailbox("secret1"), two As String = Db.NewMailbox("secret2")
+        Dim subject As String = "Notice " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim b As Browser = Admin()
+        b.Get("/admin/message.aspx")
+        Click(b, "txtSubject=" & subject, "txtBody=Maintenance tonight", "Button1=x")
+        Assert.Equal(Browser.Text("English", "BROAD_MSG_OK"), SignInTests.Message(b.Html))
+        For i As Integer = 1 To 100
+            If Mail.Mails(one).Count > 0 AndAlso Mail.Mails(two).Count > 0 Then Exit For
+            Threading.Thread.Sleep(300)
+        Next
+        Assert.Equal({"0:" & subject}, Mail.Mails(one))
+        Assert.Equal({"0:" & subject}, Mail.Mails(two))
+    End Sub
+
+    <Fact>
     Public Sub FeedbackPageOpens()
         Dim b As Browser = Admin()
         Assert.Contains(">Feedback<", b.Get("/admin/Feedback.aspx"))

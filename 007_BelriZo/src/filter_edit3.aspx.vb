@@ -40,7 +40,7 @@ Partial Class filter_edit3
             Dim mblnIsEdit As Boolean
             Dim dt As DataTable
             ''标题
-            Me.lblTitle.Text = Me.GetFieldValue("DOMAIN_FILTER") & " (" & Me.GetFieldValue("OUTBOUND") & ")"
+            Me.lblTitle.Text = Me.GetFieldValue("DOMAIN_FILTER") & " (" & Me.GetFieldValue("INBOUND") & ")"
             ''子标题
             Me.lblEditFilter1.Text = Me.GetFieldValue("EDIT_FILER_1")
             Me.lblEditFilter2.Text = Me.GetFieldValue("EDIT_FILTER_2")
