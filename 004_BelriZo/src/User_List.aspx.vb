@@ -80,9 +80,10 @@ Public Class User_List
         '設計工具需要這個呼叫。
         InitializeComponent()
     End Sub
-    Dim FIELDS() As String = Split("USERNAME,user,NAME,username,DEPT,dept,SIZE,size,NET_DISK_SIZE,disk_size,CREATE_DATE,create_date,LAST_LOGIN,last_login,ENABLED,enabled,SEND_LIMIT,sendLimit,RECEIVE_LIMIT,receiveLimit", ",")
+    Dim FIELDS() As String = Split("USERNAME,user,NAME,user_name,DEPT,dept,SIZE,size,NET_DISK_SIZE,disk_size,CREATE_DATE,create_date,LAST_LOGIN,last_login,ENABLED,enabled,SEND_LIMIT,sendLimit,RECEIVE_LIMIT,receiveLimit", ",")
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
+        Page.ClientScript.RegisterHiddenField("_DEL_CONFIRM", GetFieldValue("DEL_USER_CONFIRM"))
         If IsPostBack Then Exit Sub
 
         btnFind.Text = GetFieldValue("QUERY")
@@ -90,7 +91,6 @@ Public Class User_List
         lblOrderBy.Text = GetFieldValue("ORDER_BY")
         chkDesc.Text = GetFieldValue("DESC")
         lblQuery.Text = GetFieldValue("QUERY")
-        Page.ClientScript.RegisterHiddenField("_DEL_CONFIRM", GetFieldValue("DEL_USER_CONFIRM"))
 
         Dim i As Integer
 
@@ -164,9 +164,9 @@ Public Class User_List
     End Sub
     Private Function RelValue(ByVal Rel As Integer, ByVal Key As String) As String
         Dim a() As String = Split("=|>|<|>=|<=|<>", "|")
-        Key = SQLKey(Key)
+        If Rel > 5 Then Key = SQLKey(Key)
         If Rel <= 5 Then
-            RelValue = a(Rel) & "'" & Key & "'"
+            RelValue = a(Rel) & "'" & Replace(Key, "'", "''") & "'"
         ElseIf Rel = 7 Then
             RelValue = "like '%" & Key & "%'"
         ElseIf Rel = 6 Then

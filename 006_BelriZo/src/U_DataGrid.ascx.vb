@@ -493,6 +493,9 @@ Public Class UGrid
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim OutputObj As New toExcel.DataGridToCSV()
+        ' The columns are added in code, so they are bound again here, every row on one page.
+        DataGrid1.AllowPaging = False
+        DataGridDataBind()
         ' The file name is the grid's ID plus ".xls".
         OutputObj.GenerateFile(Me.Page, Me.DataGrid1, DataGrid1.ID & ".xls")
     End Sub

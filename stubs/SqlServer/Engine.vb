@@ -447,7 +447,7 @@ Class Engine
                         count = r.RecordsAffected
                         Return Nothing
                     End If
-                    Return ReadTable(r, typed)
+                    Return ReadTable(r, typed, Aliases(s))
                 End Using
             Catch ex As SqliteException
                 Console.Error.WriteLine(ex.Message & ": " & sql)
@@ -473,7 +473,16 @@ Class Engine
         Return s
     End Function
 
-    Private Shared Function ReadTable(r As SqliteDataReader, typed As Boolean) As ResultTable
+    ' Names the statement gives its columns: the name after AS, or a bracketed name right after another.
+    Private Shared Function Aliases(s As List(Of Token)) As HashSet(Of String)
+        Dim r As New HashSet(Of String)
+        For i = 1 To s.Count - 1
+            If s(i - 1).IsWord("as") OrElse (s(i).Kind = TokenKind.Quoted AndAlso s(i - 1).Kind = TokenKind.Quoted) Then r.Add(s(i).Text)
+        Next
+        Return r
+    End Function
+
+    Private Shared Function ReadTable(r As SqliteDataReader, typed As Boolean, aliases As HashSet(Of String)) As ResultTable
         Dim t As New ResultTable
         Dim decl(r.FieldCount - 1) As String
         While r.Read()
@@ -487,7 +496,7 @@ Class Engine
         If Not typed Then Return t
         For i = 0 To r.FieldCount - 1
             Dim c As New ResultColumn With {.Name = r.GetName(i)}
-            If c.Name.IndexOfAny({"("c, " "c}) >= 0 Then c.Name = ""
+            If c.Name.IndexOfAny({"("c, " "c}) >= 0 AndAlso Not aliases.Contains(c.Name) Then c.Name = ""
             If decl(i) Is Nothing Then
                 Try
                     decl(i) = r.GetDataTypeName(i).ToLowerInvariant()
