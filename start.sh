@@ -26,6 +26,7 @@ mkdir -p "$MONO_REGISTRY_PATH/LocalMachine/system/currentcontrolset/services/"{l
 
 cat > "$DATA/nginx/nginx.conf" <<CONF
 worker_processes 1;
+user $(id -un);
 pid $DATA/nginx/nginx.pid;
 error_log $DATA/log/nginx-error.log;
 events { worker_connections 256; }
