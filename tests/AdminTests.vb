@@ -56,7 +56,8 @@ Public Class AdminTests
         Next
         b.Get("/admin/" & links(links.Count - 1).Groups(1).Value)
         b.Get("/admin/main.aspx")
-        Assert.EndsWith("/login.aspx", b.Url)
+        Assert.Contains("/error.aspx", b.Url)
+        Assert.Contains("rd=/login.aspx", b.Url)
     End Sub
 
     <Fact>
@@ -233,6 +234,27 @@ Public Class AdminTests
     End Sub
 
     <Fact>
+    Public Sub DomainListPagesSearchesAndExportsEveryDomain()
+        Dim token As String = Guid.NewGuid().ToString("N").Substring(0, 6)
+        For i As Integer = 10 To 35
+            Db.Run("insert into tblDomain ([domain], pass) values (@p0, 'x')", "l" & i & token & ".test")
+        Next
+        Dim total As Integer = CInt(Db.Run("select count(*) from tblDomain"))
+        Dim names = Function(Html As String) Regex.Matches(Html, "<a href=""domain_edit.aspx\?domain=([^""]*)""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToArray()
+        Dim b As Browser = Admin()
+        Assert.Equal(25, names(b.Get("/admin/domain_list.aspx")).Length)
+        Assert.Contains("of " & total & ", page 1 of " & ((total + 24) \ 25), b.Html)
+        Assert.Contains("domain_del.aspx?domain=" & names(b.Html)(0) & """ onclick=""return delDomain();""", b.Html)
+        Assert.DoesNotContain(names(b.Html)(0), names(Click(b, "__EVENTTARGET=DataGrid1$LBtnNext")))
+        Dim csv() As String = Click(b, "DataGrid1$Button1=Excel").Trim().Split({vbCrLf}, StringSplitOptions.None)
+        Assert.Equal(total + 1, csv.Length)
+        Assert.Single(csv, Function(l) l.StartsWith("l35" & token & ".test,"))
+        b.Get("/admin/domain_list.aspx")
+        Click(b, "Button1=x")
+        Assert.Equal(Enumerable.Range(10, 25).Select(Function(i) "l" & i & token & ".test").ToArray(), names(Click(b, "v_domain=" & token, "R_domain=7", "cboOrder=domain", "btnFind=x")))
+    End Sub
+
+    <Fact>
     Public Sub DomainIsDeletedWithItsUsersAliasesRulesAndFolder()
         Dim email As String = Db.NewMailbox("secret1")
         Dim domain As String = email.Substring(4)
@@ -375,6 +397,17 @@ Public Class AdminTests
         Next
         Assert.Equal({"0:" & subject}, Mail.Mails(one))
         Assert.Equal({"0:" & subject}, Mail.Mails(two))
+    End Sub
+
+    <Fact>
+    Public Sub QueueListsEveryQueuedRecipient()
+        Dim sender As String = Db.NewMailbox("secret1")
+        Dim rcpt As String = "q" & Guid.NewGuid().ToString("N").Substring(0, 8) & "@example.org"
+        Mail.Send(sender, "secret1", rcpt, "Away")
+        Dim b As Browser = Admin()
+        b.Get("/admin/queue.aspx")
+        Dim csv() As String = Click(b, "Grid1$Button1=Excel").Split({vbCrLf}, StringSplitOptions.None)
+        Assert.Single(csv, Function(l) l.Contains("," & sender & "," & rcpt & ",0,"))
     End Sub
 
     <Fact>
