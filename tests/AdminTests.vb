@@ -264,7 +264,9 @@ Public Class AdminTests
         Dim folder As String = IO.Path.Combine(Mail.BinPath, "mailbox", domain)
         Assert.True(IO.Directory.Exists(folder))
         Dim b As Browser = Admin()
-        b.Get("/admin/domain_del.aspx?domain=" & domain)
+        b.Get("/admin/domain_edit.aspx?domain=" & domain)
+        Click(b, "btnDelete=x")
+        Assert.Contains("/admin/domain_del.aspx?domain=" & domain, b.Redirects(0))
         Assert.Equal(Browser.Text("English", "DELETE_OK"), SignInTests.Message(b.Html))
         For Each table As String In {"tblDomain", "tblUser", "tblDomainCName", "tblDomainRule"}
             Assert.Equal(0, CInt(Db.Run("select count(*) from " & table & " where [domain]=@p0", domain)))
