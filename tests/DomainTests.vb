@@ -30,4 +30,29 @@ Public Class DomainTests
         Assert.Equal(31, lines.Length)
         Assert.StartsWith("u10,u10,", lines(1))
     End Sub
+
+    ''' <summary>Waits up to 20 seconds for at least Count mails stored for a user.</summary>
+    Private Shared Function MailsSoon(ByVal Email As String, ByVal Count As Integer) As List(Of String)
+        For i As Integer = 1 To 40
+            If Mail.Mails(Email).Count >= Count Then Exit For
+            Threading.Thread.Sleep(500)
+        Next
+        Return Mail.Mails(Email)
+    End Function
+
+    <Fact>
+    Public Sub BroadcastReachesEveryInboxAndAnotherCanFollow()
+        Dim domain As String = Nothing
+        Dim b As Browser = SignedIn(domain, "ann", "bob")
+        b.Get("/domain/message.aspx")
+        b.Submit("txtSubject=Office closed", "txtBody=On Friday", "Button1=Send")
+        Assert.Contains("/Hint.aspx", b.Url)
+        Assert.Equal({"0:Office closed"}, MailsSoon("ann@" & domain, 1))
+        Assert.Equal({"0:Office closed"}, MailsSoon("bob@" & domain, 1))
+        Assert.IsType(Of DateTime)(Db.Run("select finish_date from tblBroadcastMsg where [domain]=@p0", domain))
+        b.Get("/domain/message.aspx")
+        b.Submit("txtSubject=Open again", "txtBody=On Monday", "Button1=Send")
+        Assert.Contains("/Hint.aspx", b.Url)
+        Assert.Equal(2, MailsSoon("ann@" & domain, 2).Count)
+    End Sub
 End Class

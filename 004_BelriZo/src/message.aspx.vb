@@ -85,8 +85,8 @@ Public Class Message
         ElseIf Not IO.Directory.Exists(sFile & "\message") Then
             IO.Directory.CreateDirectory(sFile & "\message")
         End If
-        ' Any row for this domain with finish_date set triggers the BROAD_MSG_ALERT_1 message.
-        If oLocal.GetValue("select top 1 id from tblBroadcastMsg where domain=@domain and finish_date is not null", _
+        ' A row for this domain not yet finished (no finish_date) triggers the BROAD_MSG_ALERT_1 message.
+        If oLocal.GetValue("select top 1 id from tblBroadcastMsg where domain=@domain and finish_date is null", _
             CommandType.Text, New Pair("@domain", DomainName)) IsNot Nothing Then EndOut(Me.GetFieldValue("BROAD_MSG_ALERT_1"))
         Dim msg As New MIMEConstructor
         ' The sender address is always SYSTEM@domain. Only the display name comes from the form.

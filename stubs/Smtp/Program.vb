@@ -1,7 +1,9 @@
 ' Stand-in for the mail system's own SMTP service (the Windows service lanusmtp, not in this code).
 ' It receives mail on 127.0.0.1 and hands each message to the BrisaTo library as that service would:
 ' local recipients through MailStore.Mailbox (filters, auto-reply, forward, return, quota, store),
-' the others to the outbound queue through MailStore.ExMail.
+' the others to the outbound queue through MailStore.ExMail. Every two seconds it also delivers the
+' pending broadcast messages (DB.BrisatoMail.GetBroadcastMSG) to the enabled users of their domain
+' and marks them finished.
 ' Settings (arguments name=value): bin (the data folder, binPath), conn (the connection string),
 ' port (default: the port of [smtp] in bin\config.ini, 25).
 Module Program
@@ -19,11 +21,44 @@ Module Program
         Dim listener As New TcpListener(Net.IPAddress.Loopback, port)
         listener.Start()
         Console.WriteLine("SMTP stand-in on 127.0.0.1:" & port)
+        Dim broadcasts As New Threading.Thread(AddressOf DeliverBroadcasts)
+        broadcasts.IsBackground = True
+        broadcasts.Start()
         Do
             Dim client As TcpClient = listener.AcceptTcpClient()
             Dim t As New Threading.Thread(AddressOf New Session(client).Run)
             t.IsBackground = True
             t.Start()
+        Loop
+    End Sub
+
+    ''' <summary>
+    ''' Delivers each pending broadcast, the file bin\message\b&lt;id&gt;.eml of a tblBroadcastMsg row with
+    ''' no finish_date, to the Inbox of every enabled user of the row's domain, then marks it finished.
+    ''' A file not yet written (or written in the last second) waits for the next round.
+    ''' </summary>
+    Sub DeliverBroadcasts()
+        Do
+            Try
+                For Each row As DataRow In DB.BrisatoMail.GetBroadcastMSG().Rows
+                    Dim file As String = BrisaTo.Global.BinPath & "\message\b" & row("id") & ".eml"
+                    If Not IO.File.Exists(file) OrElse IO.File.GetLastWriteTime(file) > Now.AddSeconds(-1) Then Continue For
+                    Dim Log As New LogWriter(LogWriter.LogClass.SMTP, Config.LogPath)
+                    Dim message As New BrisaTo.Mime.MimeParser(file)
+                    Dim sender As New BrisatoUser()
+                    sender.Addr = message.From.Email
+                    For Each user As DataRow In DB.BrisatoMail.GetEnabledUsers(CStr(row("domain"))).Rows
+                        Dim box As New Mailbox(sender, New BrisatoUser(CLng(user("id"))), file, message, Log, False, Config)
+                        box.Type = Mailbox.MailType.System
+                        box.Save()
+                    Next
+                    DB.BrisatoMail.FinishBroadcastMSG(row("id"))
+                    If Log.LogMessage <> "" Then Log.Flush()
+                Next
+            Catch ex As Exception
+                Console.Error.WriteLine("broadcast: " & ex.Message)
+            End Try
+            Threading.Thread.Sleep(2000)
         Loop
     End Sub
 End Module
