@@ -155,7 +155,7 @@ Public Class AdminTests
     End Sub
 
     <Fact>
-    Public Sub ConfigWithNoIniFileShowsTheDefaultsAndSavesANewFile()
+    Public Sub ConfigWithNoIniFileOpensAndSavesANewFile()
         Dim original As String = IO.File.ReadAllText(IniFile)
         Try
             Dim b As Browser = Admin()
