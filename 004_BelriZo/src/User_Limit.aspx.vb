@@ -35,6 +35,17 @@ Partial Class User_Limit
                 txtUser.Text = CType(tblu.Rows(0)("user"), String)
                 chkSendLimit.Checked = CType(tblu.Rows(0)("sendLimit"), Boolean)
                 chkReceiveLimit.Checked = CType(tblu.Rows(0)("receiveLimit"), Boolean)
+                With cboReceiveLimitDefault
+                    .Items.Clear()
+                    .Items.Add(New ListItem(Me.GetFieldValue("ONLY_IN_LIST"), 1))
+                    .Items.Add(New ListItem(Me.GetFieldValue("EXCEPT_IN_LIST"), 0))
+                End With
+
+                With cboSendLimitDefault
+                    .Items.Clear()
+                    .Items.Add(New ListItem(Me.GetFieldValue("ONLY_IN_LIST"), 1))
+                    .Items.Add(New ListItem(Me.GetFieldValue("EXCEPT_IN_LIST"), 0))
+                End With
                 If tblu.Rows(0)("sendLimitDefault") = 0 Then
                     cboSendLimitDefault.SelectedIndex = 1
                 Else
@@ -71,17 +82,6 @@ Partial Class User_Limit
                 chkSendLimit.Text = chkReceiveLimit.Text
                 lblUser.Text = Me.GetFieldValue("USERNAME")
 
-                With cboReceiveLimitDefault
-                    .Items.Clear()
-                    .Items.Add(New ListItem(Me.GetFieldValue("ONLY_IN_LIST"), 1))
-                    .Items.Add(New ListItem(Me.GetFieldValue("EXCEPT_IN_LIST"), 0))
-                End With
-
-                With cboSendLimitDefault
-                    .Items.Clear()
-                    .Items.Add(New ListItem(Me.GetFieldValue("ONLY_IN_LIST"), 1))
-                    .Items.Add(New ListItem(Me.GetFieldValue("EXCEPT_IN_LIST"), 0))
-                End With
             End If
 
             tblu.Dispose()

@@ -28,6 +28,18 @@ Public Class Domain_Limit2
         chkSendLimit.Checked = dt.Rows(0)("sendLimit")
         chkReceiveLimit.Checked = dt.Rows(0)("receiveLimit")
 
+        '整数大于0表示该整数类型在list中生效，整数小于等于0表示该整数类型在list中无效。
+        With cboReceiveLimitDefault
+            .Items.Clear()
+            .Items.Add(New ListItem(Me.GetFieldValue("ONLY_IN_LIST"),1))
+            .Items.Add(New ListItem(Me.GetFieldValue("EXCEPT_IN_LIST"),0))
+        End With
+        With cboSendLimitDefault
+            .Items.Clear()
+            .Items.Add(New ListItem(Me.GetFieldValue("ONLY_IN_LIST"),1))
+            .Items.Add(New ListItem(Me.GetFieldValue("EXCEPT_IN_LIST"),0))
+        End With
+
         If dt.Rows(0)("sendLimitDefault") = 0 Then
             cboSendLimitDefault.SelectedIndex = 1   '1 means only send to the hostname in the list;0 means cannot send to the hostname in the list.
         Else
@@ -63,17 +75,6 @@ Public Class Domain_Limit2
         chkReceiveLimit.Text = Me.GetFieldValue("ENABLED")
         chkSendLimit.Text = chkReceiveLimit.Text
 
-        '整数大于0表示该整数类型在list中生效，整数小于等于0表示该整数类型在list中无效。
-        With cboReceiveLimitDefault
-            .Items.Clear()
-            .Items.Add(New ListItem(Me.GetFieldValue("ONLY_IN_LIST"),1))
-            .Items.Add(New ListItem(Me.GetFieldValue("EXCEPT_IN_LIST"),0))
-        End With
-        With cboSendLimitDefault
-            .Items.Clear()
-            .Items.Add(New ListItem(Me.GetFieldValue("ONLY_IN_LIST"),1))
-            .Items.Add(New ListItem(Me.GetFieldValue("EXCEPT_IN_LIST"),0))
-        End With
 
     End Sub
 #End Region
@@ -121,7 +122,7 @@ Public Class Domain_Limit2
             End If
         Next
 
-        Globals.HintTo(Me.GetFieldValue("SAVE_OK"),Globals.VPath & "/domain_limit.aspx")
+        Globals.HintTo(Me.GetFieldValue("SAVE_OK"),Globals.VPath & "/domain/domain_limit.aspx")
 
     End Sub
 #End Region

@@ -104,7 +104,7 @@ Public Class filter_edit2
         ' ViewState keeps the user's edits instead of overwriting them.
         If Not IsPostBack Then
             '载入语言信息
-            lblTitle.Text = GetFieldValue("DOMAIN_FILTER") & " (" & GetFieldValue("OUTBOUND") & ")"
+            lblTitle.Text = GetFieldValue("DOMAIN_FILTER") & " (" & GetFieldValue(IIf(Request("inbound") = "0", "OUTBOUND", "INBOUND")) & ")"
             lblEditFilter1.Text = GetFieldValue("EDIT_FILER_1")
             lblEditFilter2.Text = GetFieldValue("EDIT_FILTER_2")
             btnReturn.Text = GetFieldValue("CANCEL")
@@ -136,69 +136,74 @@ Public Class filter_edit2
             cboFromRel.Items.Clear()
             With cboFromRel
                 .Items.Clear()
-                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CType(RuleInfo.RelationType.Contains, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CType(RuleInfo.RelationType.NotContains, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CType(RuleInfo.RelationType.Include, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CType(RuleInfo.RelationType.UnInclude, Integer)))
                 .Items.Add(New ListItem(GetFieldValue("EQUAL"), CType(RuleInfo.RelationType.Equal, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CType(RuleInfo.RelationType.NotEqual, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CType(RuleInfo.RelationType.StartWith, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("END_AS"), CType(RuleInfo.RelationType.EndWith, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("MATCH_REGEX"), CType(RuleInfo.RelationType.RegularExpressions, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_MATCH_REGEX"), CType(RuleInfo.RelationType.NotRegularExpressions, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CType(RuleInfo.RelationType.UnEqual, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CType(RuleInfo.RelationType.BeginAs, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("END_AS"), CType(RuleInfo.RelationType.EndAs, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("MATCH_REGEX"), CType(RuleInfo.RelationType.IsRegex, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_MATCH_REGEX"), CType(RuleInfo.RelationType.IsNotRegex, Integer)))
             End With
             With cboReceiverRel
                 .Items.Clear()
-                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CType(RuleInfo.RelationType.Contains, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CType(RuleInfo.RelationType.NotContains, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CType(RuleInfo.RelationType.Include, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CType(RuleInfo.RelationType.UnInclude, Integer)))
                 .Items.Add(New ListItem(GetFieldValue("EQUAL"), CType(RuleInfo.RelationType.Equal, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CType(RuleInfo.RelationType.NotEqual, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CType(RuleInfo.RelationType.StartWith, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("END_AS"), CType(RuleInfo.RelationType.EndWith, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("MATCH_REGEX"), CType(RuleInfo.RelationType.RegularExpressions, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_MATCH_REGEX"), CType(RuleInfo.RelationType.NotRegularExpressions, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CType(RuleInfo.RelationType.UnEqual, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CType(RuleInfo.RelationType.BeginAs, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("END_AS"), CType(RuleInfo.RelationType.EndAs, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("MATCH_REGEX"), CType(RuleInfo.RelationType.IsRegex, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_MATCH_REGEX"), CType(RuleInfo.RelationType.IsNotRegex, Integer)))
             End With
             With cboSubjectRel
                 .Items.Clear()
-                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CType(RuleInfo.RelationType.Contains, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CType(RuleInfo.RelationType.NotContains, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CType(RuleInfo.RelationType.Include, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CType(RuleInfo.RelationType.UnInclude, Integer)))
                 .Items.Add(New ListItem(GetFieldValue("EQUAL"), CType(RuleInfo.RelationType.Equal, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CType(RuleInfo.RelationType.NotEqual, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CType(RuleInfo.RelationType.StartWith, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("END_AS"), CType(RuleInfo.RelationType.EndWith, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("MATCH_REGEX"), CType(RuleInfo.RelationType.RegularExpressions, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_MATCH_REGEX"), CType(RuleInfo.RelationType.NotRegularExpressions, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CType(RuleInfo.RelationType.UnEqual, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CType(RuleInfo.RelationType.BeginAs, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("END_AS"), CType(RuleInfo.RelationType.EndAs, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("MATCH_REGEX"), CType(RuleInfo.RelationType.IsRegex, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_MATCH_REGEX"), CType(RuleInfo.RelationType.IsNotRegex, Integer)))
             End With
             With cboAttachNameRel
                 .Items.Clear()
-                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CType(RuleInfo.RelationType.Contains, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CType(RuleInfo.RelationType.NotContains, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CType(RuleInfo.RelationType.Include, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CType(RuleInfo.RelationType.UnInclude, Integer)))
                 .Items.Add(New ListItem(GetFieldValue("EQUAL"), CType(RuleInfo.RelationType.Equal, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CType(RuleInfo.RelationType.NotEqual, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CType(RuleInfo.RelationType.StartWith, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("END_AS"), CType(RuleInfo.RelationType.EndWith, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("MATCH_REGEX"), CType(RuleInfo.RelationType.RegularExpressions, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_MATCH_REGEX"), CType(RuleInfo.RelationType.NotRegularExpressions, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CType(RuleInfo.RelationType.UnEqual, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CType(RuleInfo.RelationType.BeginAs, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("END_AS"), CType(RuleInfo.RelationType.EndAs, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("MATCH_REGEX"), CType(RuleInfo.RelationType.IsRegex, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_MATCH_REGEX"), CType(RuleInfo.RelationType.IsNotRegex, Integer)))
             End With
             With cboBodyTextRel
                 .Items.Clear()
-                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CType(RuleInfo.RelationType.Contains, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CType(RuleInfo.RelationType.NotContains, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CType(RuleInfo.RelationType.Include, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CType(RuleInfo.RelationType.UnInclude, Integer)))
                 .Items.Add(New ListItem(GetFieldValue("EQUAL"), CType(RuleInfo.RelationType.Equal, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CType(RuleInfo.RelationType.NotEqual, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CType(RuleInfo.RelationType.StartWith, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("END_AS"), CType(RuleInfo.RelationType.EndWith, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("MATCH_REGEX"), CType(RuleInfo.RelationType.RegularExpressions, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_MATCH_REGEX"), CType(RuleInfo.RelationType.NotRegularExpressions, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CType(RuleInfo.RelationType.UnEqual, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CType(RuleInfo.RelationType.BeginAs, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("END_AS"), CType(RuleInfo.RelationType.EndAs, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("MATCH_REGEX"), CType(RuleInfo.RelationType.IsRegex, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_MATCH_REGEX"), CType(RuleInfo.RelationType.IsNotRegex, Integer)))
             End With
             With cboSenderRel
                 .Items.Clear()
-                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CType(RuleInfo.RelationType.Contains, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CType(RuleInfo.RelationType.NotContains, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CType(RuleInfo.RelationType.Include, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CType(RuleInfo.RelationType.UnInclude, Integer)))
                 .Items.Add(New ListItem(GetFieldValue("EQUAL"), CType(RuleInfo.RelationType.Equal, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CType(RuleInfo.RelationType.NotEqual, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CType(RuleInfo.RelationType.StartWith, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("END_AS"), CType(RuleInfo.RelationType.EndWith, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("MATCH_REGEX"), CType(RuleInfo.RelationType.RegularExpressions, Integer)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_MATCH_REGEX"), CType(RuleInfo.RelationType.NotRegularExpressions, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CType(RuleInfo.RelationType.UnEqual, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CType(RuleInfo.RelationType.BeginAs, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("END_AS"), CType(RuleInfo.RelationType.EndAs, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("MATCH_REGEX"), CType(RuleInfo.RelationType.IsRegex, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_MATCH_REGEX"), CType(RuleInfo.RelationType.IsNotRegex, Integer)))
+            End With
+            With cboSizeRel
+                .Items.Clear()
+                .Items.Add(New ListItem(GetFieldValue("LESS_THAN"), CType(RuleInfo.RelationType.LessThan, Integer)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_LESS_THAN"), CType(RuleInfo.RelationType.NotLessThan, Integer)))
             End With
             chkRefuse.Text = GetFieldValue("REFUSE")
             chkForwardEnabled.Text = GetFieldValue("FORWARD_TO")
@@ -210,10 +215,10 @@ Public Class filter_edit2
             lcDi = New LocalDataInterface
             With cboSaveToFolder
                 .Items.Clear()
-                ' These values are BoxEnum members, and the selected one is saved as save_to.
-                .Items.Add(New ListItem(GetFieldValue("INBOX"), [Shared].BoxEnum.InBox))
-                .Items.Add(New ListItem(GetFieldValue("DELETED"), [Shared].BoxEnum.Deleted))
-                .Items.Add(New ListItem(GetFieldValue("TRASH"), [Shared].BoxEnum.Trash))
+                ' These values are SysFolders members, and the selected one is saved as save_to.
+                .Items.Add(New ListItem(GetFieldValue("INBOX"), SysFolders.Inbox))
+                .Items.Add(New ListItem(GetFieldValue("DELETED"), SysFolders.Deleted))
+                .Items.Add(New ListItem(GetFieldValue("TRASH"), SysFolders.Trash))
             End With
             '载入数据分支
             If (Not Me.Request("id") Is Nothing) And (Me.Request("id") <> "") Then
@@ -240,7 +245,7 @@ Public Class filter_edit2
                     chkUseNext.Checked = CType(ruleTable.Rows(0).Item("use_next"), Boolean)
                     chkRefuse.Checked = CType(ruleTable.Rows(0).Item("refuse"), Boolean)
                     chkSavetoEnabled.Checked = CType(ruleTable.Rows(0).Item("enable_saveto"), Boolean)
-                    ' SelectedValue must match one of the BoxEnum values added above, or the
+                    ' SelectedValue must match one of the SysFolders values added above, or the
                     ' DropDownList rejects it. The same applies to each stored relation and the
                     ' lists filled from RelationType.
                     cboSaveToFolder.SelectedValue = CStr(ruleTable.Rows(0).Item("save_to"))
@@ -257,7 +262,7 @@ Public Class filter_edit2
                     ' row overwrites the controls. An unknown field_type is skipped.
                     Do
                         Select Case CType(ruleTable.Rows(i).Item("field_type"), Integer)
-                            Case RuleInfo.FieldTypes.MailFrom
+                            Case RuleInfo.FieldTypes.From
                                 chkFromEnabled.Checked = CType(ruleTable.Rows(i).Item("enabled2"), Boolean)
                                 txtFromValue.Text = CheckNull(ruleTable.Rows(i).Item("field_value"))
                                 cboFromRel.SelectedValue = CStr(ruleTable.Rows(i).Item("relation"))
@@ -267,7 +272,7 @@ Public Class filter_edit2
                                 txtAttachNameValue.Text = CheckNull(ruleTable.Rows(i).Item("field_value"))
                                 cboAttachNameRel.SelectedValue = CStr(ruleTable.Rows(i).Item("relation"))
                                 chkAttachnameMatch.Checked = CType(ruleTable.Rows(i).Item("must_q"), Boolean)
-                            Case RuleInfo.FieldTypes.MailTo
+                            Case RuleInfo.FieldTypes.Reciever
                                 chkReceiverEnabled.Checked = CType(ruleTable.Rows(i).Item("enabled2"), Boolean)
                                 txtReceiverValue.Text = CheckNull(ruleTable.Rows(i).Item("field_value"))
                                 cboReceiverRel.SelectedValue = CStr(ruleTable.Rows(i).Item("relation"))
@@ -281,7 +286,7 @@ Public Class filter_edit2
                                 txtSubjectValue.Text = CheckNull(ruleTable.Rows(i).Item("field_value"))
                                 cboSubjectRel.SelectedValue = CStr(ruleTable.Rows(i).Item("relation"))
                                 chkSubjectMatch.Checked = CType(ruleTable.Rows(i).Item("must_q"), Boolean)
-                            Case RuleInfo.FieldTypes.Body
+                            Case RuleInfo.FieldTypes.BodyText
                                 chkBodyTextEnabled.Checked = CType(ruleTable.Rows(i).Item("enabled2"), Boolean)
                                 txtBodyTextValue.Text = CheckNull(ruleTable.Rows(i).Item("field_value"))
                                 cboBodyTextRel.SelectedValue = CStr(ruleTable.Rows(i).Item("relation"))
@@ -335,7 +340,7 @@ Public Class filter_edit2
         Rule.Refuse = chkRefuse.Checked
         Rule.Forward = txtForward.Text.Trim()
         Rule.SaveForward = chkSaveForward.Checked
-        ' The folder value is a BoxEnum number held as text and converted back to Long for
+        ' The folder value is a SysFolders number held as text and converted back to Long for
         ' save_to.
         Rule.SaveToFolder = CType(cboSaveToFolder.SelectedValue, Long)
         Rule.Reply = txtReply.Text.Trim()
@@ -359,7 +364,7 @@ Public Class filter_edit2
         lcInfo = New ArrayList
         info.Value = Me.txtFromValue.Text.Trim
         info.Enabled = Me.chkFromEnabled.Checked
-        info.FieldType = RuleInfo.FieldTypes.MailFrom
+        info.FieldType = RuleInfo.FieldTypes.From
         info.Relation = CType(Me.cboFromRel.SelectedValue, RuleInfo.RelationType)
         ' Ignore is the inverse of the "not ignore case" box and is saved as must_q = Not Ignore.
         ' A ticked box therefore stores must_q = True, and Page_Load ticks the box again from
@@ -370,7 +375,7 @@ Public Class filter_edit2
         info = New BrisaTo.Filter.RuleInfo
         info.Value = Me.txtReceiverValue.Text.Trim
         info.Enabled = Me.chkReceiverEnabled.Checked
-        info.FieldType = RuleInfo.FieldTypes.MailTo
+        info.FieldType = RuleInfo.FieldTypes.Reciever
         info.Relation = CType(Me.cboReceiverRel.SelectedValue, RuleInfo.RelationType)
         info.Ignore = (Me.chkReceiverMatch.Checked = False)
         lcInfo.Add(info)
@@ -386,9 +391,17 @@ Public Class filter_edit2
         info = New BrisaTo.Filter.RuleInfo
         info.Value = Me.txtBodyTextValue.Text.Trim
         info.Enabled = Me.chkBodyTextEnabled.Checked
-        info.FieldType = RuleInfo.FieldTypes.Body
+        info.FieldType = RuleInfo.FieldTypes.BodyText
         info.Relation = CType(Me.cboBodyTextRel.SelectedValue, RuleInfo.RelationType)
         info.Ignore = (Me.chkBodyTextMatch.Checked = False)
+        lcInfo.Add(info)
+
+        info = New BrisaTo.Filter.RuleInfo
+        info.Value = Me.txtSenderValue.Text.Trim
+        info.Enabled = Me.chkSenderEnabled.Checked
+        info.FieldType = RuleInfo.FieldTypes.Sender
+        info.Relation = CType(Me.cboSenderRel.SelectedValue, RuleInfo.RelationType)
+        info.Ignore = (Me.chkSenderMatch.Checked = False)
         lcInfo.Add(info)
 
         info = New BrisaTo.Filter.RuleInfo
@@ -425,11 +438,11 @@ Public Class filter_edit2
             Rule.EnableSaveTo = False
             Rule.EnableForward = False
         End If
-        ' At least one of these five conditions must be enabled. Only the five boxes named here
-        ' take part in this test.
+        ' At least one of the seven conditions must be enabled.
         If (Me.chkFromEnabled.Checked = False) And (Me.chkReceiverEnabled.Checked = False) _
             And (Me.chkAttachnameEnabled.Checked = False) And (Me.chkSubjectEnabled.Checked = False) _
-            And (Me.chkSizeEnabled.Checked = False) Then
+            And (Me.chkSizeEnabled.Checked = False) And (Me.chkBodyTextEnabled.Checked = False) _
+            And (Me.chkSenderEnabled.Checked = False) Then
             EndOut(GetFieldValue("EDIT_FILTER_CHK_9"))
         ElseIf (Rule.EnableForward = False) And (Rule.Refuse = False) And (Rule.Return = False) _
             And (Rule.EnableReply = False) And (Rule.EnableSaveTo = False) Then
@@ -511,7 +524,7 @@ Public Class filter_edit2
         End If
         ' For an edit, this loop recreates the conditions deleted above. For a new rule it writes
         ' them for the id just read back. Its order follows lcInfo: from, to, subject, body,
-        ' attachment name, then size.
+        ' sender, attachment name, then size.
         For i = 0 To lcInfo.Count - 1
             info = CType(lcInfo(i), BrisaTo.Filter.RuleInfo)
             lcDi.DalCommands.ExecuteNonQuery( _

@@ -42,6 +42,7 @@ Public Class user_del
 
         dr.Close()
         dr = Nothing
+        If path = "" Then path = Globals.GetAppSetting("binPath", "") & "\mailbox\" & Me.DomainName & "\" & email.Substring(0, email.IndexOf("@"))
 
         Try
             dal.DalCommands.ExecuteNonQuery("deleteuser",CommandType.StoredProcedure,
@@ -59,10 +60,10 @@ Public Class user_del
                         End If
                     End If
                 End If
+                Globals.HintTo(Me.GetFieldValue("DELETE_OK"),Globals.VPath & "/domain/user_list.aspx")
             Catch ex As Exception
                 Globals.HintTo(Me.GetFieldValue("DELETE_USER_HALF") & ": " & path & "/" & ex.Message,Globals.VPath & "/domain/user_list.aspx")
             End Try
-            Globals.HintTo(Me.GetFieldValue("DELETE_OK"),Globals.VPath & "/domain/user_list.aspx")
         Catch ex As Exception
             Globals.EndOut(Me.GetFieldValue("DELETE_FAILED") & ": " & ex.Message)
         End Try

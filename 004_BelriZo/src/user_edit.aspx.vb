@@ -93,6 +93,7 @@ Partial Public Class User_Edit
                         txtDiskSize.Text = CStr(dt.Rows(0)("disk_size") / 1024 / 1024)
                     End If
                     txtUsername.Text = CheckNull(dt.Rows(0)("user_name"))
+                    txtDept.Text = CheckNull(dt.Rows(0)("dept"))
                     txtMaxRules.Text = CStr(dt.Rows(0)("maxRules"))
                     txtMaxAddresses.Text = CStr(dt.Rows(0)("maxAddresses"))
                     txtMaxMessages.Text = CStr(dt.Rows(0)("maxMessages"))

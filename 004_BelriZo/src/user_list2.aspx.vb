@@ -107,7 +107,7 @@ Public Class user_list2
         ltrPage.Text = String.Format(Me.GetFieldValue("USER_LIST_2_INFO"), tbl.Rows.Count, iPage, pages, 200)
         ltrPage.Text &= "&nbsp;&nbsp;<select name=""menu1"" onChange=""MM_jumpMenu('self',this,0)"">"
         For i = 1 To pages
-            ltrPage.Text &= "<option value=""" & CStr(i) & """" & IIf(i = iPage, " selected", "") & ">" & Me.GetFieldValue("PAGE") & " " & i & "</option>"
+            ltrPage.Text &= "<option value=""user_list2.aspx?page=" & CStr(i) & """" & IIf(i = iPage, " selected", "") & ">" & Me.GetFieldValue("PAGE") & " " & i & "</option>"
         Next
         ltrPage.Text &= "</select>"
         tbl = Nothing
