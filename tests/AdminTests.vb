@@ -294,9 +294,12 @@ Public Class AdminTests
     Public Sub AdministeringADomainOpensItsFrames()
         Dim domain As String = Db.NewDomain("x")
         Dim b As Browser = Admin()
+        Db.Run("insert into tblUser ([user], [domain], pass, [path]) values ('bob', @p0, 'x', '')", domain)
         b.Get("/admin/domain_admin.aspx?domain=" & domain)
         Assert.EndsWith("/domain/index.aspx", b.Url)
-        Assert.Contains("<frame name=""main""", b.Html)
+        Assert.Contains("<frame name=""top"" src=""top.aspx""", b.Html)
+        Assert.Contains("(" & domain & ")", b.Get("/domain/top.aspx"))
+        Assert.Contains("User_edit.aspx?user=bob""", b.Get("/domain/User_List.aspx"))
     End Sub
 
     ''' <summary>Lists the rule names of the filter list page in their order.</summary>
