@@ -447,7 +447,7 @@ Class Engine
                         count = r.RecordsAffected
                         Return Nothing
                     End If
-                    Return ReadTable(r, typed)
+                    Return ReadTable(r, typed, Aliases(s))
                 End Using
             Catch ex As SqliteException
                 Console.Error.WriteLine(ex.Message & ": " & sql)
@@ -473,7 +473,16 @@ Class Engine
         Return s
     End Function
 
-    Private Shared Function ReadTable(r As SqliteDataReader, typed As Boolean) As ResultTable
+    ' Names the statement gives its columns: the name after AS, or a bracketed name right after another.
+    Private Shared Function Aliases(s As List(Of Token)) As HashSet(Of String)
+        Dim r As New HashSet(Of String)
+        For i = 1 To s.Count - 1
+            If s(i - 1).IsWord("as") OrElse (s(i).Kind = TokenKind.Quoted AndAlso s(i - 1).Kind = TokenKind.Quoted) Then r.Add(s(i).Text)
+        Next
+        Return r
+    End Function
+
+    Private Shared Function ReadTable(r As SqliteDataReader, typed As Boolean, aliases As HashSet(Of String)) As ResultTable
         Dim t As New ResultTable
         Dim decl(r.FieldCount - 1) As String
         While r.Read()
@@ -487,7 +496,7 @@ Class Engine
         If Not typed Then Return t
         For i = 0 To r.FieldCount - 1
             Dim c As New ResultColumn With {.Name = r.GetName(i)}
-            If c.Name.IndexOfAny({"("c, " "c}) >= 0 Then c.Name = ""
+            If c.Name.IndexOfAny({"("c, " "c}) >= 0 AndAlso Not aliases.Contains(c.Name) Then c.Name = ""
             If decl(i) Is Nothing Then
                 Try
                     decl(i) = r.GetDataTypeName(i).ToLowerInvariant()
@@ -577,11 +586,18 @@ Class Engine
                     Dim f = Functions(name)
                     Dim e = CloseParen(t, i + 1)
                     Dim args = SplitCommas(t.GetRange(i + 2, e - i - 2))
+                    ' A bare column argument names the outer row, so it is qualified with the table of
+                    ' the statement's UPDATE or FROM: inside the body it would name the body's table.
+                    Dim outer = t.FindIndex(Function(x) x.IsWord("update", "from"))
                     Dim body As New List(Of Token) From {New Token(TokenKind.Sym, "(")}
                     For Each b In f.Body
                         Dim p = f.Params.FindIndex(Function(x) String.Equals(x, b.Text, StringComparison.OrdinalIgnoreCase))
                         If b.Kind = TokenKind.Var AndAlso p >= 0 Then
                             body.Add(New Token(TokenKind.Sym, "("))
+                            If args(p).Count = 1 AndAlso args(p)(0).Kind = TokenKind.Word AndAlso outer >= 0 AndAlso outer + 1 < t.Count Then
+                                body.Add(t(outer + 1))
+                                body.Add(New Token(TokenKind.Sym, "."))
+                            End If
                             body.AddRange(args(p))
                             body.Add(New Token(TokenKind.Sym, ")"))
                         Else
