@@ -57,7 +57,7 @@ Public Class AdminTests
         b.Get("/admin/" & links(links.Count - 1).Groups(1).Value)
         b.Get("/admin/main.aspx")
         Assert.Contains("/error.aspx", b.Url)
-        Assert.Contains("rd=/login.aspx", b.Url)
+        Assert.Contains("rd=%2flogin.aspx", b.Url)
     End Sub
 
     <Fact>
