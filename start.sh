@@ -23,6 +23,7 @@ mkdir -p "$DATA"/{mailbox,temp,queue,log,message,nginx}
 
 cat > "$DATA/nginx/nginx.conf" <<CONF
 worker_processes 1;
+user root;
 pid $DATA/nginx/nginx.pid;
 error_log $DATA/log/nginx-error.log;
 events { worker_connections 256; }
@@ -42,6 +43,7 @@ http {
       fastcgi_index default.aspx;
       fastcgi_pass 127.0.0.1:$FCGI_PORT;
       include /etc/nginx/fastcgi_params;
+      fastcgi_param HTTP_HOST \$http_host;
       fastcgi_param SCRIPT_FILENAME \$document_root\$fastcgi_script_name;
       fastcgi_param PATH_INFO "";
     }

@@ -14,9 +14,11 @@ Public Module DiskModule
         ''' <summary>
         ''' The folder of a disk path such as "\", "\a\b", "\\a" or "a\" (Nothing and "" are the root),
         ''' with no "\" at the end. A part "." or ".." would leave the disk: the request ends with an error.
+        ''' The disk root is made when it is missing.
         ''' </summary>
         Public Shared Function GetPath(ByVal Folder As String, ByVal UserPath As String) As String
             Dim p As String = PPath(UserPath)
+            If Not Directory.Exists(p) Then Directory.CreateDirectory(p)
             For Each s As String In (Folder & "").Replace("/", "\").Split("\"c)
                 If s = "." Or s = ".." Then Globals.EndOut(LangStr.GetFieldValue("INVALID_FOLDER_NAME"))
                 If s <> "" Then p &= "\" & s
@@ -43,10 +45,12 @@ Public Module DiskModule
         ''' <summary>The bytes of all files on the disk.</summary>
         Public Shared Function GetUsed(ByVal UserPath As String) As Long
             Dim d As New DirectoryInfo(PPath(UserPath))
+            Dim n As Long
             If Not d.Exists Then Return 0
             For Each f As FileInfo In d.GetFiles("*", SearchOption.AllDirectories)
-                GetUsed += f.Length
+                n += f.Length
             Next
+            Return n
         End Function
 
         Public Shared Function GetFileSize(ByVal FileName As String) As Long

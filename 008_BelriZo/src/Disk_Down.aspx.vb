@@ -41,7 +41,7 @@ Public Class Disk_Down
 
     Private Function IsInsideDisk(ByVal FPath As String) As Boolean
         Dim Root As String = System.IO.Path.GetFullPath(BelriZo.DiskModule.Disk.PPath(Path))
-        If Not Root.EndsWith("\") Then Root &= "\"
+        If Not Root.EndsWith(IO.Path.DirectorySeparatorChar) Then Root &= IO.Path.DirectorySeparatorChar
         Return System.IO.Path.GetFullPath(FPath).StartsWith(Root, StringComparison.OrdinalIgnoreCase)
     End Function
 

@@ -30,11 +30,12 @@ Public Class Disk_Folder
             If _Size = 0 Then
                 EndOut(GetFieldValue("NO_NET_DISK"))
             Else
-                _SizeText = FormatSize(_Size)
+                _SizeText = IIf(_Size = -1, GetFieldValue("NO_LIMIT"), FormatSize(_Size))
             End If
             lblIntro.Text = GetFieldValue("NET_DISK_INTRO")
             lblFigure.Text = GetFieldValue("FIGURE")
             _Used = BelriZo.DiskModule.Disk.GetUsed(Path)
+            lblFigure.Text &= ": " & FormatSize(_Used) & " / " & _SizeText
             Dim PPath As String = BelriZo.DiskModule.Disk.PPath(Path)
             If Not IO.Directory.Exists(PPath) Then
                 IO.Directory.CreateDirectory(PPath)
@@ -63,7 +64,7 @@ Public Class Disk_Folder
         Dim m As String
         For Each m In l
             Dim tnode As New Microsoft.Web.UI.WebControls.TreeNode
-            Dim Name As String = m.Substring(m.LastIndexOf("\") + 1)
+            Dim Name As String = IO.Path.GetFileName(m)
             tnode.Text = Name
             tnode.NavigateUrl = "disk_main.aspx?path=" & Server.UrlEncode(P & Name)
             tnode.ExpandedImageUrl = "../../images/file_ico/folder_open.gif"

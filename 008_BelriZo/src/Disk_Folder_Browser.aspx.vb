@@ -76,7 +76,7 @@ Public Class Disk_Folder_Browser
         Dim sName As String
         For Each sPath In Directory.GetDirectories(sDir)
             NSub = New TreeNode
-            sName = sPath.Substring(sPath.LastIndexOf("\") + 1)
+            sName = IO.Path.GetFileName(sPath)
             NSub.Text = sName
             NSub.NavigateUrl = "javascript:selectPath('" & (P & sName).Replace("\", "\\") & "');"
             NSub.ExpandedImageUrl = "../../images/file_ico/folder_open.gif"

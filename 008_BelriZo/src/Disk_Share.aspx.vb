@@ -31,11 +31,11 @@ Public Class Disk_Share
             lblName.Text = GetFieldValue("NAME")
             lblPath.Text = GetFieldValue("FILE_PATH")
             lblAct.Text = GetFieldValue("ACTION")
+ReShow:
             Dim HidConfirm As New System.Web.UI.WebControls.HiddenField
             HidConfirm.ID = "_delConfirm"
             HidConfirm.Value = GetFieldValue("DELETE_CONFIRM")
             Form1.Controls.Add(HidConfirm)
-ReShow:
             Me.ltrFile.Text = ""
             Dim oReader As SqlDataReader
             oReader = DataComponent.GetReader("select * from tblShareFile where u_id=" & UserID & _

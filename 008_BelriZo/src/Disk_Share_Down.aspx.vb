@@ -34,7 +34,8 @@ Public Class Disk_Share_Down
 #End Region
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-
+        BrisaTo.Global.BinPath = GetAppSetting("binPath", "")
+        BrisaTo.Global.ConnString = GetAppSetting("connString", "")
         Dim ldi As New LocalDataInterface
 
         Dim sID As String = Request("id")

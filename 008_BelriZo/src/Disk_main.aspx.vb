@@ -48,6 +48,7 @@ Public Class Disk_main
             lblName.Text = Me.GetFieldValue("NAME")
             lblSize.Text = Me.GetFieldValue("SIZE")
             lblType.Text = Me.GetFieldValue("FILE_TYPE")
+        End If
 
             Dim hf As System.Web.UI.WebControls.HiddenField = New System.Web.UI.WebControls.HiddenField
             hf.ID = "_NEW_FOLDER"
@@ -105,7 +106,7 @@ Public Class Disk_main
             hf.ID = "_ALERT_7"
             hf.Value = Me.GetFieldValue("DISK_MAIN_ALERT_7")
             Form1.Controls.Add(hf)
-        Else
+        If IsPostBack Then
             curFolderFullName = Request.Item("path")
             act = Request.Item("act")
         End If
@@ -154,8 +155,8 @@ Public Class Disk_main
                 '得到目标路径
                 Dim TargetPath As String
                 TargetPath = Request.Item("targetpath")
-                If Disk.ExistFolder(TargetPath, Path) Then
-                    Globals.EndOut(Me.GetFieldValue("FOLDER_EXISTED"))
+                If Not Disk.ExistFolder(TargetPath, Path) Then
+                    Globals.EndOut(Me.GetFieldValue("FOLDER_NOT_EXISTED"))
                 Else
                     TargetPath = Disk.GetPath(TargetPath, Path)
                 End If
@@ -225,6 +226,7 @@ Public Class Disk_main
                                             ErrorMsg += "<br>" & Me.GetFieldValue("NO_SPACE")
                                         Else
                                             File.Copy(FullPath & "\" & u(k), TargetPath & "\" & u(k))
+                                            FileSize += Disk.GetFileSize(TargetPath & "\" & u(k))
                                         End If
                                     Else
                                         File.Copy(FullPath & "\" & u(k), TargetPath & "\" & u(k))
@@ -236,7 +238,7 @@ Public Class Disk_main
                         End Try
                     Next
                 End If
-                If ErrorMsg <> "" Then Globals.EndTo(ErrorMsg, Me.Page.ResolveUrl("Disk_Main.aspx?path=" + Server.UrlEncode(FullPath)), False)
+                If ErrorMsg <> "" Then Globals.EndTo(ErrorMsg, Me.Page.ResolveUrl("Disk_Main.aspx?path=" + Server.UrlEncode(curFolderFullName)), False)
                 '文件夹删除
             ElseIf act = "del" Then
                 Dim FolderNames, FileNames As String

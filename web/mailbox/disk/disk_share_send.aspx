@@ -1,0 +1,2 @@
+<%@ Page Language="C#" Inherits="BelriZo.Disk_Share_Send" %>
+<form id="Form1" runat="server"></form>

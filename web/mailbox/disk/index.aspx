@@ -1,0 +1,4 @@
+<%@ Page Language="C#" Inherits="BelriZo.Index6" %>
+<html><head><title></title></head>
+<frameset cols="220,*"><frame name="disk_folder" src="disk_folder.aspx" /><frame name="disk_main" src="disk_main.aspx" /></frameset>
+</html>
