@@ -190,11 +190,7 @@ Public Class DiskTests
 
     ''' <summary>Shares a file from the file list; returns the address of compose that the send page hands over to.</summary>
     Private Function Share(ByVal File As String) As String
-        Try
-            b.Get(Disk & "Disk_Down.aspx?act=share&file=" & Enc(File))
-        Catch ex As Exception
-            ' Until the compose page is there the hand-over ends in its 404.
-        End Try
+        b.Get(Disk & "Disk_Down.aspx?act=share&file=" & Enc(File))
         Return b.Redirects.Last()
     End Function
 
@@ -208,6 +204,7 @@ Public Class DiskTests
         Dim link As String = Regex.Match(body, "<a href=""([^""]*)"">").Groups(1).Value
         Assert.StartsWith(Browser.Site & "/mailbox/disk/disk_share_down.aspx?id=", link)
         Assert.Contains("report.txt", body)
+        Assert.Contains(Web.HttpUtility.HtmlEncode(link), b.Html)
         Assert.Equal("shared text", New Browser().Get(link))
     End Sub
 
