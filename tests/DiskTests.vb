@@ -70,6 +70,7 @@ Public Class DiskTests
         SignIn(1048576)
         Place("docs/report.txt", New String("x"c, 1536))
         Assert.Matches("name=""disk_folder"" src=""disk_folder.aspx"".*name=""disk_main"" src=""disk_main.aspx""", b.Get(Disk & "index.aspx"))
+        Assert.Contains("href=""../index.aspx"" target=""_top""", b.Get(Disk & "Disk.aspx"))
         b.Get(Disk & "disk_folder.aspx")
         Assert.Contains("href=""disk_main.aspx?path=" & Enc("\docs") & """ target=""disk_main""", b.Html)
         Assert.Contains(">" & Text("FIGURE") & ": 1.50 KB / 1.00 MB<", b.Html)
