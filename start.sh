@@ -23,7 +23,7 @@ mkdir -p "$DATA"/{mailbox,temp,queue,log,message,nginx}
 
 cat > "$DATA/nginx/nginx.conf" <<CONF
 worker_processes 1;
-user root;
+user $(id -un);
 pid $DATA/nginx/nginx.pid;
 error_log $DATA/log/nginx-error.log;
 events { worker_connections 256; }
