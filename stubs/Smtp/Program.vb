@@ -1,7 +1,8 @@
 ' Stand-in for the mail system's own SMTP service (the Windows service lanusmtp, not in this code).
 ' It receives mail on 127.0.0.1 and hands each message to the BrisaTo library as that service would:
 ' local recipients through MailStore.Mailbox (filters, auto-reply, forward, return, quota, store),
-' the others to the outbound queue through MailStore.ExMail. Every two seconds it also delivers the
+' the others to the outbound queue through MailStore.ExMail; mail of a signed-in user first meets
+' the outbound rules (Filter.Filter). Every two seconds it also delivers the
 ' pending broadcast messages (DB.BrisatoMail.GetBroadcastMSG) to the enabled users of their domain
 ' and marks them finished.
 ' Settings (arguments name=value): bin (the data folder, binPath), conn (the connection string),
@@ -210,6 +211,17 @@ Class Session
                 sender.Addr = From
             End If
             Dim message As New BrisaTo.Mime.MimeParser(File)
+            If AuthUser IsNot Nothing Then
+                ' Mail a local user sends first meets the outbound system and domain rules: a
+                ' refusing rule stops it, a forwarding one adds its address (alone, if no copy is kept).
+                Dim rules As New BrisaTo.Filter.Filter(AuthUser, message, Log, False)
+                Dim kept As Boolean = rules.CheckRule() <> -65535
+                If rules.Refuse Or rules.Bounce Then Return "554 refused by rule"
+                If Not kept Then Rcpts.Clear()
+                For Each f As String In rules.Forwards
+                    Rcpts.Add(f)
+                Next
+            End If
             Dim remote As New ArrayList
             For Each rcpt As String In Rcpts
                 If Not DB.BrisatoMail.IsLocal(rcpt) Then
