@@ -49,6 +49,9 @@ Public Class DomainTests
         Assert.Contains("/Hint.aspx", b.Url)
         Assert.Equal({"0:Office closed"}, MailsSoon("ann@" & domain, 1))
         Assert.Equal({"0:Office closed"}, MailsSoon("bob@" & domain, 1))
+        Dim user As New Browser
+        SignInTests.SignIn(user, "bob@" & domain, "secret1", 3)
+        Assert.Contains("Office closed", user.Get("/mailbox/inbox.aspx"))
         For i As Integer = 1 To 20
             If Not IsDBNull(Db.Run("select finish_date from tblBroadcastMsg where [domain]=@p0", domain)) Then Exit For
             Threading.Thread.Sleep(500)
@@ -248,5 +251,17 @@ Public Class DomainTests
         Mail.Send("ann@" & domain, "secret1", "bob@" & domain, "Top secret")
         Mail.Send("ann@" & domain, "secret1", "bob@" & domain, "Lunch")
         Assert.Equal({"0:Lunch"}, Mail.Mails("bob@" & domain))
+    End Sub
+
+    <Fact>
+    Public Sub AdministratorOpensAUsersMailboxAndSendsFromIt()
+        Dim domain As String = Nothing
+        Dim b As Browser = SignedIn(domain, "ann", "bob")
+        b.Get("/domain/user_admin.aspx?user=ann")
+        Assert.EndsWith("/mailbox/index.aspx", b.Url)
+        ComposeTests.Compose(b, "act=new", "headerto=bob@" & domain, "headersubject=From the office", "htmlEditor=hi", "btnSend=Send")
+        Assert.Contains(Browser.Text("English", "SEND_MAIL_OK"), SignInTests.Message(b.Html))
+        Assert.Equal({"0:From the office"}, Mail.Mails("bob@" & domain))
+        Assert.Equal({"-2:From the office"}, Mail.Mails("ann@" & domain))
     End Sub
 End Class

@@ -23,7 +23,7 @@ Public Class domain_User_Admin
         Dim upath As String = IIf(IsDBNull(dt.Rows(0).Item("path")), "", dt.Rows(0).Item("path"))
         If upath = "" Then upath = Globals.GetAppSetting("binPath", "") & "\mailbox\" & dt.Rows(0).Item("domain") & "\" & dt.Rows(0).Item("user")
         Session.Add("admin_user_path", upath)
-        Session.Add("password", BrisaTo.DES.Decrypt(dt.Rows(0).Item("pass"), "CHANGEME", ""))
+        Session.Add("admin_user_password", BrisaTo.DES.Decrypt(dt.Rows(0).Item("pass"), "CHANGEME", ""))
         Session.Add("admin_userid", dt.Rows(0).Item("id"))
         Session.Add("admin_email", email)
         Session.Add("admin_username", IIf(IsDBNull(dt.Rows(0).Item("user_name")), "", dt.Rows(0).Item("user_name")))
