@@ -24,6 +24,9 @@ Public Class DomainTests
         Assert.Equal({"u35", "u36", "u37", "u38", "u39"}, Rows(b.Submit("__EVENTTARGET=DataGrid1$LBtnNext")))
         Assert.Equal("u10", Rows(b.Submit("DataGrid1$txtGo=1", "DataGrid1$btnGO=GO"))(0))
         Assert.Equal("u35", Rows(b.Submit("DataGrid1$txtGo=9", "DataGrid1$btnGO=GO"))(0))
+        b.Submit("Button2=Query")
+        Assert.Equal({"u10"}, Rows(b.Submit("btnFind=Query", "v_user=u10", "R_user=0", "cboOrder=user")))
+        b.Get("/domain/User_List.aspx")
         Dim csv As String = b.Submit("DataGrid1$Button1=Excel")
         Assert.Equal("application/vnd.ms-excel", b.ContentType)
         Dim lines() As String = csv.Trim().Split({vbCrLf}, StringSplitOptions.None)
@@ -263,5 +266,17 @@ Public Class DomainTests
         Assert.Contains(Browser.Text("English", "SEND_MAIL_OK"), SignInTests.Message(b.Html))
         Assert.Equal({"0:From the office"}, Mail.Mails("bob@" & domain))
         Assert.Equal({"-2:From the office"}, Mail.Mails("ann@" & domain))
+    End Sub
+
+    <Fact>
+    Public Sub RuleThatMindsCaseMatchesOnlyTheSameCase()
+        Dim domain As String = Nothing
+        Dim b As Browser = SignedIn(domain, "ann", "bob")
+        b.Get("/domain/filter_edit.aspx?inbound=1")
+        b.Submit("txtRuleName=Urgent", "chkEnabled=on", "chkSubjectEnabled=on", "cboSubjectRel=0", "txtSubjectValue=urgent", "chkSubjectMatch=on", _
+                 "chkSavetoEnabled=on", "cboSaveToFolder=-3", "Button1=OK")
+        Mail.Send("ann@" & domain, "secret1", "bob@" & domain, "URGENT news")
+        Mail.Send("ann@" & domain, "secret1", "bob@" & domain, "urgent news")
+        Assert.Equal({"-3:urgent news", "0:URGENT news"}, Mail.Mails("bob@" & domain).OrderBy(Function(m) m, StringComparer.Ordinal).ToArray())
     End Sub
 End Class

@@ -258,7 +258,7 @@ Public Class UGrid
             If .CurrentPageIndex < 0 Then
                 .CurrentPageIndex = 0
             ElseIf .CurrentPageIndex > PageCount - 1 And PageCount >= 1 Then
-                .CurrentPageIndex = DataGrid1.PageCount - 1
+                .CurrentPageIndex = PageCount - 1
             End If
         End With
 
