@@ -85,14 +85,16 @@ Public Class DomainTests
         Next
     End Sub
 
-    <Fact>
-    Public Sub UserListSearchesByNameWithASpaceAndSortsDescending()
+    <Theory>
+    <InlineData("0", "Ann Lee")>
+    <InlineData("7", "n Le")>
+    Public Sub UserListSearchesByNameWithASpaceAndSortsDescending(ByVal Relation As String, ByVal Value As String)
         Dim domain As String = Nothing
         Dim b As Browser = SignedIn(domain, "ann", "bob", "cat")
         Db.Run("update tblUser set user_name='Ann Lee' where [domain]=@p0 and [user]<>'bob'", domain)
         b.Get("/domain/User_List.aspx")
         b.Submit("Button2=Query")
-        Assert.Equal({"cat", "ann"}, Rows(b.Submit("btnFind=Query", "v_user_name=Ann Lee", "R_user_name=0", "cboOrder=user", "chkDesc=on")))
+        Assert.Equal({"cat", "ann"}, Rows(b.Submit("btnFind=Query", "v_user_name=" & Value, "R_user_name=" & Relation, "cboOrder=user", "chkDesc=on")))
         Assert.Contains("name=""_DEL_CONFIRM""", b.Html)
     End Sub
 

@@ -642,7 +642,7 @@ Class Engine
                 depth -= 1
             End If
             If k.IsWord("like") AndAlso nx.Kind = TokenKind.Str AndAlso nx.Text.Contains("[") Then
-                Dim pattern = Regex.Replace(nx.Text.Replace("\", "\\"), "\[([%_\[])\]", "\$1")
+                Dim pattern = Regex.Replace(nx.Text.Replace("\", "\\"), "\[([%_\[ ])\]", "\$1")
                 o.Add(k)
                 o.Add(New Token(TokenKind.Str, pattern))
                 o.Add(New Token(TokenKind.Word, "ESCAPE '\'"))
