@@ -8,7 +8,7 @@ dotnet build BrisaTo.slnx -v q -nologo > build.log 2>&1 || { cat build.log; exit
 
 T="$(mktemp -d)"
 cp -r web "$T/web"
-sed -i -e "s#value=\"data#value=\"$T/data#" -e "s#127.0.0.1,1433;#127.0.0.1,11433;#" "$T/web/web.config"
+sed -i -e "s#value=\"\./data#value=\"./$(realpath --relative-to="$ROOT" "$T")/data#" -e "s#127.0.0.1,1433;#127.0.0.1,11433;#" "$T/web/web.config"
 mkdir -p "$T/data" && sed 's/^port=25$/port=10025/' config/config.ini > "$T/data/config.ini"
 PORT=18080 FCGI_PORT=19000 WEB="$T/web" ./start.sh > "$T/site.log" 2>&1 &
 SITE=$!

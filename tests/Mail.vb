@@ -3,7 +3,8 @@
 ''' library's SMTP client through the SMTP stand-in of the test copy.
 ''' </summary>
 Public Class Mail
-    Public Shared ReadOnly BinPath As String = Regex.Match(IO.File.ReadAllText(IO.Path.Combine(Environment.GetEnvironmentVariable("SITE_WEB"), "web.config")), "key=""binPath"" value=""([^""]*)""").Groups(1).Value
+    ''' <summary>The test copy's data folder (binPath, which web.config names relative to the site's start folder), beside its web folder.</summary>
+    Public Shared ReadOnly BinPath As String = IO.Path.GetFullPath(IO.Path.Combine(Environment.GetEnvironmentVariable("SITE_WEB"), "..", "data"))
     Public Shared ReadOnly Port As Integer = CInt(New BrisaTo.Profile.INIFile(IO.Path.Combine(BinPath, "config.ini")).GetValue("smtp", "port"))
 
     Shared Sub New()

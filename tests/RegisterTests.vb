@@ -14,10 +14,8 @@ Public Class RegisterTests
         Assert.Contains("<option value=""" & domain & """>", b.Get("/mailbox/register.aspx"))
         Dim html As String = Register(b, domain, "bob", "secret1", "secret1")
         Assert.Equal(Browser.Text("English", "NEW_USER_OK"), SignInTests.Message(html))
-        Dim config As String = IO.File.ReadAllText(IO.Path.Combine(Environment.GetEnvironmentVariable("SITE_WEB"), "web.config"))
-        Dim binPath As String = Regex.Match(config, "key=""binPath"" value=""([^""]*)""").Groups(1).Value
         For Each folder As String In {"0", "-1", "-2", "-3"}
-            Assert.True(IO.Directory.Exists(IO.Path.Combine(binPath, "mailbox", domain, "bob", folder)), folder)
+            Assert.True(IO.Directory.Exists(IO.Path.Combine(Mail.BinPath, "mailbox", domain, "bob", folder)), folder)
         Next
         SignInTests.SignIn(New Browser(), "bob@" & domain, "secret1", 3)
     End Sub

@@ -23,7 +23,7 @@ Public Class Mail_Source
         Dim file As String = Path & "\" & CLng(Request("folder")) & "\" & CLng(Request("id")) & ".eml"
         If Not IO.File.Exists(file) Then EndOut(GetFieldValue("NOT_EXIST"))
         Response.ContentType = "text/plain"
-        Response.WriteFile(file)
+        Response.WriteFile(IO.Path.GetFullPath(file))
         Response.End()
     End Sub
 

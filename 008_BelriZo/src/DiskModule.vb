@@ -90,7 +90,7 @@ Public Module DiskModule
             r.Clear()
             r.ContentType = "application/octet-stream"
             r.AddHeader("Content-Disposition", "attachment; filename=" & HttpUtility.UrlPathEncode(FileName.Substring(FileName.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1)))
-            r.WriteFile(FileName)
+            r.WriteFile(IO.Path.GetFullPath(FileName))
             r.End()
         End Sub
     End Class
