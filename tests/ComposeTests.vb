@@ -41,6 +41,7 @@ Public Class ComposeTests
         Compose(b, "act=new", "headerto=Bob <" & bob & ">", "headercc=" & carl, "headerbcc=" & dora, "headersubject=Hello Bob", "htmlEditor=<b>hi</b>", "Priority=1", "charset=gb2312", "btnSend=Send")
         Assert.Contains("/Hint.aspx", b.Url)
         Assert.Contains(Browser.Text("English", "SEND_MAIL_OK"), SignInTests.Message(b.Html))
+        Assert.DoesNotContain("&lt;br&gt;", b.Html)
         Assert.Equal({"0:Hello Bob"}, Mail.Mails(bob))
         Assert.Equal({"0:Hello Bob"}, Mail.Mails(carl))
         Assert.Equal({"0:Hello Bob"}, Mail.Mails(dora))

@@ -9,7 +9,7 @@ Public Class SignInTests
     End Function
 
     Public Shared Function Message(ByVal Html As String) As String
-        Return Web.HttpUtility.HtmlDecode(Regex.Match(Html, "<span id=""lblMessage"">([^<]*)</span>").Groups(1).Value)
+        Return Web.HttpUtility.HtmlDecode(Regex.Match(Html, "<span id=""lblMessage"">(.*?)</span>", RegexOptions.Singleline).Groups(1).Value)
     End Function
 
     <Fact>

@@ -15,7 +15,8 @@ Public Class Hint
 
     Private Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         Dim rd As String = Request("rd") & ""
-        lblMessage.Text = Server.HtmlEncode(Message)
+        ' Callers break their message into lines with <br> (Compose's failed recipients, domain_share).
+        lblMessage.Text = Server.HtmlEncode(Message).Replace("&lt;br&gt;", "<br>")
         If rd = "" Then
             lnkNext.Text = GetFieldValue("RETURN")
             lnkNext.NavigateUrl = "javascript:history.back()"

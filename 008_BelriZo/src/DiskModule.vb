@@ -1,4 +1,3 @@
-Imports System.IO
 
 ''' <summary>
 ''' The net disk of a mailbox: the folder "files" under the user's path, the paths inside it, the

@@ -1,7 +1,6 @@
 ' Stand-in for StrConv(..., VbStrConv.TraditionalChinese), which Mono's VB runtime does not support:
 ' that one conversion (Simplified to Traditional Chinese) goes to Debian's libopencc with its
 ' s2t.json configuration; every other conversion goes to the VB runtime.
-Imports System.Runtime.InteropServices
 
 Public Module OpenCC
     <DllImport("libopencc.so.1.1")> Private Function opencc_open(ByVal ConfigFileName As String) As IntPtr

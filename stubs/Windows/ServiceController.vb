@@ -3,8 +3,6 @@
 ' HKLM\SYSTEM\CurrentControlSet\Services\<name> exists (the start script creates those of the mail
 ' services); its state is kept there as the value "Status" and is Running until it is stopped here.
 ' Only the members sc.vb calls.
-Imports Microsoft.Win32
-Imports System.ServiceProcess
 
 Public Class ServiceController
     Implements IDisposable
