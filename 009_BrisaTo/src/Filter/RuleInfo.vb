@@ -20,13 +20,6 @@ Namespace Filter
             NotLessThan = 7
             IsRegex = 8
             IsNotRegex = 9
-            NotInclude = UnInclude
-            EqualTo = Equal
-            NotEqualTo = UnEqual
-            Start = BeginAs
-            [End] = EndAs
-            RegularExpression = IsRegex
-            NotRegularExpression = IsNotRegex
         End Enum
 
         Private _FieldType As FieldTypes
