@@ -125,7 +125,7 @@ Public Class AdminTests
             d.Remove("Common_ScanAttach")
             d("Common_HostName") = "mail.admin.test"
             d("Pop3_Port") = "1110"
-            d("SMTP_LogPath") = "/tmp/admin-logs"
+            d("SMTP_LogPath") = "admin-logs"
             d("SMTP_WarningMsgSubject") = "Still trying"
             d("SMTP_ReturnTemplet") = "Line one" & vbCrLf & "Line two"
             d("SMTP_RblHost") = "rbl1.test,rbl2.test"
@@ -137,7 +137,7 @@ Public Class AdminTests
             Dim smtp As New BrisaTo.Config.SMTP(IniFile)
             Assert.Equal("mail.admin.test", smtp.HostName)
             Assert.False(smtp.ScanAttach)
-            Assert.Equal("/tmp/admin-logs", smtp.LogPath)
+            Assert.Equal("admin-logs", smtp.LogPath)
             Assert.Equal("Still trying", smtp.WarningSubject)
             Assert.Equal("Line one" & vbCrLf & "Line two", smtp.ReturnTemplet)
             Assert.Equal({"rbl1.test", "rbl2.test"}, smtp.RBLHosts)
