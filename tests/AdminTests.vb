@@ -328,6 +328,8 @@ Public Class AdminTests
         Assert.EndsWith("/admin/Filter_edit.aspx", b.Url)
         Dim first As Long = NewRule(b, "Filter_edit.aspx", "refuse-" & token, "refuse-" & token, "chkRefuse=on")
         Assert.Contains("/admin/filter.aspx?inbound=1", b.Url)
+        ' An outbound rule between the two shares the order numbers but not the inbound order.
+        Dim between As Long = NewRule(b, "Filter_edit2.aspx?inbound=0", "between-" & token, "between-" & token, "act=chkBounce")
         Dim second As Long = NewRule(b, "Filter_edit.aspx", "trash-" & token, "TRASH-" & token, "chkSavetoEnabled=on", "cboSaveToFolder=-4", "chkSubjectMatch=on")
         Assert.Equal({"refuse-" & token, "trash-" & token}, Rules(b, 1).Where(Function(r) r.EndsWith(token)).ToArray())
         Assert.DoesNotContain("refuse-" & token, Rules(b, 0))
@@ -342,12 +344,14 @@ Public Class AdminTests
         Assert.Equal({"trash-" & token, "refuse-" & token}, Rules(b, 1).Where(Function(r) r.EndsWith(token)).ToArray())
         Dim d As Dictionary(Of String, String) = Fields(b.Get("/admin/Filter_edit.aspx?id=" & first))
         Assert.Equal("refuse-" & token, d("txtSubjectValue"))
-        d("txtRuleName") = "renamed-" & token : d("Button1") = "x"
+        d("txtRuleName") = "renamed-" & token : d("cboSubjectRel") = "8" : d("Button1") = "x"
         Post(b, d)
         Assert.Contains("renamed-" & token, Rules(b, 1))
+        Assert.Contains(Browser.Text("English", "MATCH_REGEX") & " refuse-" & token, b.Html)
         Assert.Equal(True, Db.Run("select inbound from tblSysRule where id=@p0", first))
         Click(b, "act=del", "id=" & first)
         Click(b, "act=del", "id=" & second)
+        Click(b, "act=del", "id=" & between)
         Assert.Empty(Rules(b, 1).Where(Function(r) r.EndsWith(token)))
         Assert.Equal(0, CInt(Db.Run("select count(*) from tblSysRuleInfo where rule_id in (@p0, @p1)", first, second)))
     End Sub
@@ -371,6 +375,11 @@ Public Class AdminTests
         Post(b, d)
         Assert.Equal(False, Db.Run("select inbound from tblSysRule where id=@p0", id))
         Click(b, "act=del", "id=" & id)
+        ' A condition on the body alone is a condition too.
+        d = Fields(b.Get("/admin/Filter_edit2.aspx?inbound=0"))
+        d("txtRuleName") = "body-" & token : d("chkBodyTextEnabled") = "on" : d("txtBodyTextValue") = token : d("act") = "chkBounce" : d("Button1") = "x"
+        Post(b, d)
+        Assert.Contains("body-" & token, Rules(b, 0))
     End Sub
 
     <Fact>

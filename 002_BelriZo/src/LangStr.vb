@@ -70,5 +70,6 @@ Public Class LangStr
             lines(i) = StrConv(lines(i), VbStrConv.TraditionalChinese, 2052)
         Next
         File.WriteAllLines(FileName(LanguageType.ChineseBig5), lines)
+        HttpContext.Current.Application.Remove("LANG_" & LanguageType.ChineseBig5.ToString())
     End Sub
 End Class

@@ -58,11 +58,11 @@ Public Class filter3
                 Else
                     Dim i, curOrder As Long
                     curOrder = table.Rows(0)("order_no")
-                    ' Swaps order_no with the nearest neighbour, the next higher for "down" and
-                    ' the next lower for "up". For example, with orders 10, 20 and 30, moving the
+                    ' Swaps order_no with the nearest neighbour of the same direction (inbound or
+                    ' outbound), the next higher for "down" and the next lower for "up". For example, with orders 10, 20 and 30, moving the
                     ' rule at 20 down gives it 30 and the other rule 20. At either end nothing is
                     ' found and nothing changes.
-                    table = dal.GetTable("select order_no,id from tblSysRule where order_no" & IIf(act = "down", ">", "<") & table.Rows(0)("order_no") & " order by order_no " & IIf(act = "down", "asc", "desc"))
+                    table = dal.GetTable("select order_no,id from tblSysRule where order_no" & IIf(act = "down", ">", "<") & table.Rows(0)("order_no") & " and inbound=(select inbound from tblSysRule where id=" & ruleid & ") order by order_no " & IIf(act = "down", "asc", "desc"))
                     If table.Rows.Count > 0 Then
                         i = table.Rows(0)("order_no")
                         dal.DalCommands.ExecuteNonQuery("update tblSysRule set order_no=" & curOrder & " where id=" & table.Rows(0)("id"))
@@ -165,6 +165,8 @@ Public Class filter3
                     Case 7 : s2 = GetFieldValue("NOT_LESS_THAN")
                     Case 3 : s2 = GetFieldValue("NOT_EQUAL")
                     Case 1 : s2 = GetFieldValue("NOT_INCLUDE")
+                    Case 8 : s2 = GetFieldValue("MATCH_REGEX")
+                    Case 9 : s2 = GetFieldValue("NOT_MATCH_REGEX")
                     Case Else : s2 = GetFieldValue("INVALID_RELATION")
                 End Select
                 s3 = Server.HtmlEncode(table.Rows(i)("field_value"))

@@ -416,9 +416,9 @@ Partial Class filter_edit3
 
         End If
 
-        ' Only the From, receiver, attachment name, subject and size checkboxes count toward this
-        ' rule. At least one of them must be checked.
-        If Me.chkFromEnabled.Checked = False And Me.chkReceiverEnabled.Checked = False And Me.chkAttachnameEnabled.Checked = False And Me.chkSubjectEnabled.Checked = False And Me.chkSizeEnabled.Checked = False Then
+        ' At least one of the seven conditions must be checked.
+        If Me.chkFromEnabled.Checked = False And Me.chkReceiverEnabled.Checked = False And Me.chkAttachnameEnabled.Checked = False And Me.chkSubjectEnabled.Checked = False And Me.chkSizeEnabled.Checked = False _
+            And Me.chkBodyTextEnabled.Checked = False And Me.chkSenderEnabled.Checked = False Then
             Globals.EndOut(Me.GetFieldValue("EDIT_FILTER_CHK_9"))
         ElseIf mrule.EnableForward = False And mrule.Refuse = False And mrule.Return = False And mrule.EnableReply = False And mrule.EnableSaveTo = False Then
             Globals.EndOut(Me.GetFieldValue("EDIT_FILTER_CHK_10"))

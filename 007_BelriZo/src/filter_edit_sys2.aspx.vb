@@ -349,9 +349,10 @@ RePoint:
             newRule.Send = False
         End If
 
-        ' At least one of from, receiver, attachment name, subject or size must be enabled. Then
+        ' At least one of the seven conditions must be enabled. Then
         ' at least one action must be chosen among forward, refuse, send and bounce.
-        If Not Me.chkFromEnabled.Checked And Not Me.chkReceiverEnabled.Checked And Not Me.chkAttachnameEnabled.Checked And Not Me.chkSubjectEnabled.Checked And Not Me.chkSizeEnabled.Checked Then
+        If Not Me.chkFromEnabled.Checked And Not Me.chkReceiverEnabled.Checked And Not Me.chkAttachnameEnabled.Checked And Not Me.chkSubjectEnabled.Checked And Not Me.chkSizeEnabled.Checked _
+            And Not Me.chkBodyTextEnabled.Checked And Not Me.chkSenderEnabled.Checked Then
             EndOut(Me.GetFieldValue("EDIT_FILTER_CHK_9"))
         ElseIf Not newRule.EnableForward And Not newRule.Refuse And Not newRule.Refuse And Not newRule.Send And Not newRule.Bounce Then
             EndOut(Me.GetFieldValue("EDIT_FILTER_CHK_10"))
