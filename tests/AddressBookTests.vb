@@ -38,12 +38,12 @@ Public Class AddressBookTests
         Dim email As String = Nothing
         Dim b As Browser = MailboxSettingsTests.NewUser(email)
         Dim csv As String = """Name"",""Email"",""Mobile"",""Office_Tel"",""Home_Tel"",""MSN"",""QQ"",""Remark""" & vbCrLf & _
-            """Bob"",""bob@example.org"",""555"",,,,,""says """"hi""""""" & vbCrLf & "Carol,carol@example.org,,,,,," & vbCrLf
+            """Bob"",""bob@example.org"",""555"",,,,,""says """"hi""""""" & vbCrLf & "Carol,carol@example.org,,,,,,boss"
         Import(b, csv, False)
         Assert.Equal(Browser.Text("English", "IMPORT_OK"), SignInTests.Message(b.Html))
-        Assert.Equal({"Bob|bob@example.org|555|||||says ""hi""", "Carol|carol@example.org||||||"}, Rows(b))
+        Assert.Equal({"Bob|bob@example.org|555|||||says ""hi""", "Carol|carol@example.org||||||boss"}, Rows(b))
         Import(b, csv.Replace("555", "777"), True)
-        Assert.Equal({"Bob|bob@example.org|777|||||says ""hi""", "Carol|carol@example.org||||||"}, Rows(b))
+        Assert.Equal({"Bob|bob@example.org|777|||||says ""hi""", "Carol|carol@example.org||||||boss"}, Rows(b))
         Import(b, csv, False)
         Assert.Equal(4, Rows(b).Length)
 

@@ -158,6 +158,8 @@ Public Class DiskTests
         IO.Directory.CreateDirectory(IO.Path.Combine(Files, "target", "inner"))
         Act("\", "act=move", "targetpath=\target\inner", "folder=target")
         Assert.Equal(Text("SOURCE_SAME_AS_DEST") & " (target)", Message().Replace("<br>", ""))
+        Act("\", "act=copy", "targetpath=\target", "folder=target")
+        Assert.Equal(Text("SOURCE_SAME_AS_DEST") & " (target)", Message().Replace("<br>", ""))
         Assert.Equal("old", IO.File.ReadAllText(IO.Path.Combine(Files, "target", "one.txt")))
         Assert.True(IO.File.Exists(IO.Path.Combine(Files, "one.txt")))
     End Sub

@@ -19,7 +19,7 @@ Public Class SearchTests
         Db.Run("update tblUser set user_name='Bob Smith' where email=@p0", bob)
         Db.Run("update tblMail set from_name='Bob Smith' where from_address=@p0", bob)
         Dim uid As Object = Db.Run("select id from tblUser where email=@p0", email)
-        Db.Run("insert into tblMail3 (u_id, folder_id, title, from_name, from_address, size) values (@p0, -3, 'Old report', '', @p1, 100000)", uid, bob)
+        Db.Run("insert into tblMail3 (u_id, folder_id, title, from_name, from_address, size, create_date) values (@p0, -3, 'Old report', '', @p1, 100000, '2020-01-02')", uid, bob)
         Dim all As String() = {"folder_id=0,-1,-2,-3,-4"}
 
         Assert.Equal({"Monthly report", "Old report", "Report 100% done"}, Search(b, all.Concat({"cboSubjectRel=0", "txtSubject=report"}).ToArray()))
@@ -38,7 +38,7 @@ Public Class SearchTests
         Assert.Equal({"Old report"}, Search(b, all.Concat({"cboSizeRel=2", "txtSize=97"}).ToArray()))
         Dim tomorrow As Date = Today.AddDays(1)
         Dim onDate As String() = {"cboYear=" & tomorrow.Year, "cboMonth=" & tomorrow.Month, "cboDay=" & tomorrow.Day}
-        Assert.Empty(Search(b, all.Concat(onDate).ToArray()))
+        Assert.Empty(Search(b, all.Concat(onDate).Concat({"cboDateRel=2"}).ToArray()))
         Assert.Equal(4, Search(b, all.Concat(onDate).Concat({"cboDateRel=6"}).ToArray()).Length)
         Assert.Empty(Search(b, all.Concat(onDate).Concat({"cboDateRel=7"}).ToArray()))
     End Sub

@@ -190,6 +190,8 @@ Partial Class mailbox_Address_Guide
                 Exit While
             End Select
         End While
+        ' The last character of a file that ends without a line break is read but not yet taken.
+        If iState = 11 AndAlso fRead.EndOfStream AndAlso buf <> "," AndAlso buf <> vbCr AndAlso buf <> vbLf AndAlso buf <> ChrW(0) Then sReturn &= buf
 
         Return sReturn
     End Function

@@ -41,6 +41,8 @@ Partial Class mailbox_Search
 
             With cboDateRel
                 .Items.Clear()
+                ' The empty choice searches mail of any date.
+                .Items.Add(New ListItem("", ""))
                 .Items.Add(New ListItem(GetFieldValue("EQUAL"), CStr(2)))
                 .Items.Add(New ListItem(GetFieldValue("LESS_THAN"), CStr(6)))
                 .Items.Add(New ListItem(GetFieldValue("NOT_LESS_THAN"), CStr(7)))
@@ -165,7 +167,7 @@ Partial Class mailbox_Search
                 End If
             Next
             ' The date is compared by whole days and the size by whole kilobytes.
-            sqlWhere &= " and " & RangeValue(CInt(cboDateRel.SelectedValue), "create_date", "date")
+            If cboDateRel.SelectedValue <> "" Then sqlWhere &= " and " & RangeValue(CInt(cboDateRel.SelectedValue), "create_date", "date")
             If strSize <> "" Then sqlWhere &= " and " & RangeValue(CInt(cboSizeRel.SelectedValue), "[size]", "size")
             Dim dt As DataTable = New LocalDataInterface().GetTable(sql & sqlWhere & " order by create_date desc", CommandType.Text, _
                 New Pair("@date0", RevieDate), New Pair("@date1", RevieDate.AddDays(1)), New Pair("@size0", size * 1024), New Pair("@size1", (size + 1) * 1024))

@@ -230,7 +230,7 @@ Partial Public Class Inbox
                 ltrMail.Text &= n
             End If
             ltrMail.Text &= "</a></td><td>" & _
-                "<a href=""read.aspx?folder=" & _Folder & "&id=" & row.ID & "&page=" & _Page & """>" & row.Subject & "</a>"
+                "<a href=""read.aspx?folder=" & _Folder & "&id=" & row.ID & "&page=" & _Page & """>" & Server.HtmlEncode(row.Subject) & "</a>"
             ltrMail.Text &= String.Format("<td align=center>{0}</td><td align=center>{1}</td></tr>", _
             Globals.PrintDate(row.CreateDate), Globals.FormatSize(row.Size))
         Next
@@ -265,7 +265,9 @@ Partial Public Class Inbox
             sql &= " and id=@id"
             ids = Request.Form("id").Split(","c)
         End If
-        Dim target As Long = IIf(Act = "move", CLng(toFolder.SelectedValue), -3)
+        ' folder.aspx posts Empty with no folder list, so the list is read only for a move.
+        Dim target As Long = -3
+        If Act = "move" Then target = CLng(toFolder.SelectedValue)
         For Each s As String In ids
             For Each r As DataRow In db.GetTable(sql, CommandType.Text, New Pair("@u_id", UserID), New Pair("@folder_id", _Folder), New Pair("@id", CLng(s))).Rows
                 Dim eml As String = Me.Path & "\" & _Folder & "\" & r("id") & ".eml"

@@ -7,7 +7,7 @@ Public Class Read
     Inherits PageBaseMailbox
 
     Protected WithEvents lblFrom, lblTo, lblCc, lblDate, lblSubject, lblAttach As Label
-    Protected WithEvents ltrBody As Literal
+    Protected WithEvents ltrBody, ltrReply As Literal
     Protected WithEvents lnkReply, lnkForward, lnkSource, lnkBack As HyperLink
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -45,8 +45,13 @@ Public Class Read
 
         Dim from As String = ""
         If m.From.Mailboxes.Count > 0 Then from = m.From.Mailboxes(0).Address
-        lnkReply.NavigateUrl = "compose.aspx?act=reply&headerto=" & Server.UrlEncode(from) & "&headersubject=" & Server.UrlEncode(m.Subject & "") & "&useHtmlTag=" & html & "&message=" & Server.UrlEncode(body)
-        lnkForward.NavigateUrl = "compose.aspx?act=forward&headersubject=" & Server.UrlEncode(m.Subject & "") & "&useHtmlTag=" & html & "&message=" & Server.UrlEncode(body)
+        ' Reply and Forward post the message to compose (replyTo in the markup): in a link's URL a
+        ' longer message would pass the length a request line may have.
+        lnkReply.NavigateUrl = "javascript:replyTo('reply')"
+        lnkForward.NavigateUrl = "javascript:replyTo('forward')"
+        For Each f As String() In {New String() {"act", ""}, New String() {"headerto", from}, New String() {"headersubject", m.Subject & ""}, New String() {"useHtmlTag", html}, New String() {"message", body}}
+            ltrReply.Text &= "<input type=""hidden"" name=""" & f(0) & """ value=""" & Server.HtmlEncode(f(1)).Replace(vbCr, "&#13;").Replace(vbLf, "&#10;") & """ />"
+        Next
         lnkSource.NavigateUrl = "mail_source.aspx?folder=" & folder & "&id=" & id
         lnkBack.NavigateUrl = "inbox.aspx?folder=" & folder & "&page=" & Server.UrlEncode(Request("page") & "")
     End Sub

@@ -181,7 +181,7 @@ Public Class Disk_main
                         Try
                             If Directory.Exists(TargetPath + "\" + u(k)) Then
                                 ErrorMsg += ("<br>" + Me.GetFieldValue("FOLDER_EXISTED") + " (" + u(k) + ")")
-                            ElseIf (TargetPath.ToLower.IndexOf((FullPath + "\" + u(k) + "\").ToLower) = 0) Then
+                            ElseIf ((TargetPath + "\").ToLower.IndexOf((FullPath + "\" + u(k) + "\").ToLower) = 0) Then
                                 ErrorMsg += ("<br>" + Me.GetFieldValue("SOURCE_SAME_AS_DEST") + " (" + u(k) + ")")
                             ElseIf act = "move" Then
                                 Directory.Move(FullPath + "\" + u(k), TargetPath + "\" + u(k))

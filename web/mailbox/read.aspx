@@ -11,3 +11,7 @@
 </table>
 <div><asp:Literal id="ltrBody" runat="server" /></div>
 </form>
+<form name="reply" method="post" action="compose.aspx"><asp:Literal id="ltrReply" runat="server" /></form>
+<script type="text/javascript">
+function replyTo(act) { var f = document.forms['reply']; f.elements['act'].value = act; if (act == 'forward') f.elements['headerto'].value = ''; f.submit(); }
+</script>
