@@ -173,6 +173,8 @@ Public Class DiskTests
             String.Format(Text("UPLOAD_OK"), 3, "b.csv") & "<BR>" & String.Format(Text("UPLOAD_NULL"), 4) & "<BR>" & _
             String.Format(Text("UPLOAD_OK"), 5, "c.txt") & "<BR>", hint)
         Assert.Equal("x,y", IO.File.ReadAllText(IO.Path.Combine(Files, "in", "b.csv")))
+        ' Upload leads back to its folder with a trailing "\"; the list names the folder without it.
+        Assert.Contains("<span id=""lblCurPath"">\in</span>", b.Get(Disk & "disk_main.aspx?path=" & Enc("\in\")))
         Assert.Equal("first", b.Get(Disk & "Disk_Down.aspx?file=" & Enc("\in\a.txt")))
         Assert.Equal("application/octet-stream", b.ContentType)
     End Sub

@@ -111,6 +111,8 @@ Public Class Disk_main
             act = Request.Item("act")
         End If
         If curFolderFullName = "" Then curFolderFullName = "\"
+        ' Upload and the editor send their folder back with a trailing "\" (the root as "\\").
+        curFolderFullName = "\" & curFolderFullName.Trim("\"c)
         Dim FullPath As String = Disk.GetPath(curFolderFullName, Me.Path)
         lblCurPath.Text = Server.HtmlEncode(curFolderFullName)
         panel1.Visible = Not (curFolderFullName = "\")
