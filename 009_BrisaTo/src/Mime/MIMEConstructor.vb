@@ -224,11 +224,13 @@ Namespace Mime
         End Function
 
         ''' <summary>
-        ''' Email may hold a formatted "name" &lt;email&gt;; a non-empty Name replaces the parsed one.
+        ''' Email may hold a formatted "name" &lt;email&gt;; a non-empty Name, without its blanks and
+        ''' enclosing quotes, replaces the parsed one.
         ''' </summary>
         Private Shared Function ToMailbox(ByVal a As Address, ByVal enc As Encoding) As MimeKit.MailboxAddress
             Dim mb As MimeKit.MailboxAddress = MimeKit.MailboxAddress.Parse(a.Email)
-            If a.Name <> "" Then mb.Name = a.Name
+            Dim name As String = Trim(a.Name).Trim(""""c)
+            If name <> "" Then mb.Name = name
             mb.Encoding = enc
             Return mb
         End Function
