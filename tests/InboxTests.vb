@@ -38,6 +38,7 @@ Public Class InboxTests
         Next
         Assert.Contains("inbox.aspx?folder=-4", b.Get("/mailbox/menu.htm"))
         Assert.Contains("compose.aspx?act=new", b.Get("/mailbox/top.aspx"))
+        Assert.Contains("Address book", b.Get("/mailbox/" & Regex.Match(b.Html, "<a href=""([^""]*)"" target=""main"">Help</a>").Groups(1).Value))
         Assert.Contains(">" & Browser.Text("English", "INBOX") & "<", b.Get("/mailbox/inbox.aspx"))
     End Sub
 
@@ -53,6 +54,7 @@ Public Class InboxTests
         Assert.Equal(1, Regex.Matches(html, "flagnewatt.gif").Count)
         Assert.Equal({"b two"}, Subjects(b.Get("/mailbox/inbox.aspx?page=2")))
         Assert.Equal({"c three", "b two"}, Subjects(b.Get("/mailbox/inbox.aspx?orderby=title")))
+        Assert.Equal({"a &lt;one&gt;"}, Subjects(b.Get("/mailbox/" & Regex.Match(b.Html, "<a href=""([^""]*)"">&gt;</a>").Groups(1).Value)))
         Assert.Equal({"b two", "a &lt;one&gt;"}, Subjects(b.Get("/mailbox/inbox.aspx?orderby=create_date")))
         Assert.Equal("c three", Subjects(b.Get("/mailbox/inbox.aspx?orderby=size"))(0))
         b.Get("/mailbox/read.aspx?folder=0&id=" & MailId(email, "tblMail", "a <one>") & "&page=1")

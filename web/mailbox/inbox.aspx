@@ -31,7 +31,7 @@ function postAct(a) {
 <asp:Literal id="ltrMail" runat="server" />
 </table>
 <p><%= iBegin %> - <%= iEnd %> / <%= _RecordCount %> &nbsp;
-<a href="inbox.aspx?folder=<%= _Folder %>&page=<%= _Page - 1 %>">&lt;</a>
+<a href="inbox.aspx?folder=<%= _Folder %>&page=<%= _Page - 1 %>&orderby=<%= Server.UrlEncode(Request["orderby"]) %>">&lt;</a>
 <%= _Page %> / <%= _PageCount %>
-<a href="inbox.aspx?folder=<%= _Folder %>&page=<%= _Page + 1 %>">&gt;</a></p>
+<a href="inbox.aspx?folder=<%= _Folder %>&page=<%= _Page + 1 %>&orderby=<%= Server.UrlEncode(Request["orderby"]) %>">&gt;</a></p>
 </form>

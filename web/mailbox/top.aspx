@@ -6,6 +6,7 @@
 <a href="Address.aspx" target="main">Address book</a> |
 <a href="Search.aspx" target="main">Search</a> |
 <a href="setup.aspx" target="main">Settings</a> |
+<a href="help.aspx" target="main">Help</a> |
 <a href="disk/index.aspx" target="_top">Disk</a> |
 <a href="../login.aspx?act=logout" target="_top">Log out</a>
 </form>
