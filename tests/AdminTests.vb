@@ -85,7 +85,7 @@ Public Class AdminTests
         Dim b As Browser = Admin()
         b.Get("/admin/General.aspx")
         b.Submit("btnSetUserUsed=x")
-        Assert.Matches("^SYN_USER_USED_OK \([1-9][0-9]*\)$", SignInTests.Message(b.Html))
+        Assert.Matches("^" & Browser.Text("English", "SYN_USER_USED_OK") & " \([1-9][0-9]*\)$", SignInTests.Message(b.Html))
         Assert.Equal(CLng(Db.Run("select sum(m.size) from tblMail m join tblUser u on u.id=m.u_id where u.email=@p0", email)), CLng(Db.Run("select used from tblUser where email=@p0", email)))
     End Sub
 

@@ -17,7 +17,7 @@ Partial Class admin_General
             ' corrected.
             i = .DalCommands.ExecuteNonQuery("Update tblUser set used=dbo.funUserUsed(id) where used<>dbo.funUserUsed(id)")
         End With
-        Globals.HintTo("SYN_USER_USED_OK (" & i.ToString & ")", "")
+        Globals.HintTo(GetFieldValue("SYN_USER_USED_OK") & " (" & i.ToString & ")", "")
     End Sub
 
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
