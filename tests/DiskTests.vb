@@ -219,7 +219,7 @@ Public Class DiskTests
         Place("pub/report.txt", "shared text")
         Dim link As String = Regex.Match(Web.HttpUtility.ParseQueryString(New Uri(Share("\pub\report.txt")).Query)("message"), "<a href=""([^""]*)"">").Groups(1).Value
         b.Get(Disk & "disk_share.aspx")
-        Dim id As String = Regex.Match(b.Html, "<a href=disk_main.aspx\?path=[^>]*>\\pub\\report.txt</a>.*?del\('([^']*)'\)").Groups(1).Value
+        Dim id As String = Regex.Match(b.Html, "<a href=disk_main.aspx\?path=" & Enc("\pub") & ">\\pub\\report.txt</a>.*?del\('([^']*)'\)").Groups(1).Value
         Assert.NotEqual("", id)
         b.Submit("guid=" & id)
         Assert.DoesNotContain("report.txt", b.Html)

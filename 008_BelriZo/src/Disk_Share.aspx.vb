@@ -42,7 +42,7 @@ ReShow:
             " order by filepath")
             While oReader.Read
                 Me.ltrFile.Text &= "<tr><td><a href=disk_main.aspx?path=" & _
-                Me.Server.UrlEncode(System.IO.Path.GetDirectoryName(oReader("filepath"))) & ">" & _
+                Me.Server.UrlEncode(oReader("filepath").Substring(0, oReader("filepath").LastIndexOf("\"))) & ">" & _
                 oReader("filepath") & "</a></td>" & _
                 "<td>" & oReader("createdate") & "</td><td><a href=# onclick=""share('" & _
                 CType(oReader("guid"), Guid).ToString & "');"">" & GetFieldValue("SEND") & "</a>&nbsp;&nbsp;" & _
