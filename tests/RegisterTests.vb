@@ -1,10 +1,10 @@
 ''' <summary>Registering a free mailbox through register.aspx.</summary>
 Public Class RegisterTests
-    Private Shared Function Register(ByVal b As Browser, ByVal Domain As String, ByVal User As String, ByVal Password As String, ByVal Password2 As String, Optional ByVal RightCode As Boolean = True) As String
+    Private Shared Function Register(ByVal b As Browser, ByVal Domain As String, ByVal User As String, ByVal Password As String, ByVal Password2 As String, Optional ByVal RightCode As Boolean = True, Optional ByRef Code As String = Nothing) As String
         b.Get("/mailbox/register.aspx")
-        Dim code As String = b.ReadVerifyCode("/VerifyCode.aspx?t=reg")
-        If Not RightCode Then code = ((CInt(code) + 1) Mod 10000).ToString("0000")
-        Return b.Submit("user=" & User, "Domain=" & Domain, "pass=" & Password, "pass2=" & Password2, "VerifyCode=" & code)
+        Code = b.ReadVerifyCode("/VerifyCode.aspx?t=reg")
+        If Not RightCode Then Code = ((CInt(Code) + 1) Mod 10000).ToString("0000")
+        Return b.Submit("user=" & User, "Domain=" & Domain, "pass=" & Password, "pass2=" & Password2, "VerifyCode=" & Code)
     End Function
 
     <Fact>
@@ -12,8 +12,13 @@ Public Class RegisterTests
         Dim domain As String = Db.NewDomain("x", True)
         Dim b As New Browser
         Assert.Contains("<option value=""" & domain & """>", b.Get("/mailbox/register.aspx"))
-        Dim html As String = Register(b, domain, "bob", "secret1", "secret1")
+        Dim code As String = Nothing
+        Dim html As String = Register(b, domain, "bob", "secret1", "secret1", Code:=code)
         Assert.Equal(Browser.Text("English", "NEW_USER_OK"), SignInTests.Message(html))
+        ' The solved code does not register a second mailbox.
+        b.Get("/mailbox/register.aspx")
+        Assert.Equal(Browser.Text("English", "vc_session_out"), SignInTests.Message(b.Submit("user=carl", "Domain=" & domain, "pass=secret1", "pass2=secret1", "VerifyCode=" & code)))
+        Assert.Equal(1, CInt(Db.Run("select count(*) from tblUser where [domain]=@p0", domain)))
         For Each folder As String In {"0", "-1", "-2", "-3"}
             Assert.True(IO.Directory.Exists(IO.Path.Combine(Mail.BinPath, "mailbox", domain, "bob", folder)), folder)
         Next

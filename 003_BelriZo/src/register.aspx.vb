@@ -134,6 +134,8 @@ Public Class Register
                 ElseIf CStr(Me.Session("_regverifycode")).ToLower <> vcode.ToLower Then
                     Globals.EndOut(BelriZo.LangStr.GetFieldValue("verifycode_error"))
                 End If
+                ' A solved code is good for one post; the next one needs a fresh image.
+                Me.Session.Remove("_regverifycode")
 
                 Dim db As LocalDataInterface = New LocalDataInterface()
                 Dim t As DataTable = New DataTable()
