@@ -35,8 +35,10 @@ Partial Public Class Folder_X
             End If
             dr = d.DalCommands.ExecuteQuery(ReturnType.DataReader, "select * from tblUserFolder where u_id=" & UserID & " and folder_name=@folder_name", CommandType.Text, New Pair("@folder_name", fname))
             If dr.Read Then
+                dr.Close()
                 EndOut(String.Format(GetFieldValue("EXIST_FOLDER"), fname))
             End If
+            dr.Close()
             d.DalCommands.ExecuteNonQuery("insert into tblUserFolder (u_id,folder_name) values(@u_id,@folder_name)", CommandType.Text, New Pair("@u_id", UserID), New Pair("@folder_name", fname))
             ' The new id is read back by user and name, which works because the check above keeps
             ' folder names unique per user.
@@ -54,8 +56,10 @@ Partial Public Class Folder_X
             ' name is also rejected as existing.
             dr = d.DalCommands.ExecuteQuery(ReturnType.DataReader, "select * from tblUserFolder where u_id=" & UserID & " and folder_name=@folder_name", CommandType.Text, New Pair("@folder_name", fname))
             If dr.Read Then
+                dr.Close()
                 EndOut(String.Format(GetFieldValue("EXIST_FOLDER"), fname))
             End If
+            dr.Close()
             ' Matching on u_id as well means a folder id belonging to another user updates
             ' nothing.
             d.DalCommands.ExecuteNonQuery("update tblUserFolder set folder_name=@folder_name where id=" & folderID & " and u_id=" & UserID, CommandType.Text, New Pair("@folder_name", fname))
@@ -68,8 +72,10 @@ Partial Public Class Folder_X
             Else
                 dr = d.DalCommands.ExecuteQuery(ReturnType.DataReader, "select * from tblUserFolder where id=" & folderID & " and u_id=" & UserID)
                 If Not dr.Read Then
+                    dr.Close()
                     EndOut(String.Format(GetFieldValue("NO_EXIST_FOLDER"), fname))
                 End If
+                dr.Close()
                 dr = d.GetReader("select sum(size) from tblMail3 where u_id=" & UserID & " and folder_id=" & folderID)
                 If dr.Read Then
                     ' SUM gives NULL when the user has no mail rows, which counts as zero here.
@@ -77,6 +83,7 @@ Partial Public Class Folder_X
                 Else
                     used = 0
                 End If
+                dr.Close()
                 d.DalCommands.ExecuteNonQuery("delete from tblMail3 where u_id=" & UserID & " and folder_id=" & folderID)
                 d.DalCommands.ExecuteNonQuery("delete from tblMail3 where u_id=" & UserID & " and folder_id=" & folderID)
                 d.DalCommands.ExecuteNonQuery("delete from tblUserFolder where id=" & folderID)
