@@ -149,6 +149,10 @@ Public Class AdminTests
             Assert.Equal("rbl1.test,rbl2.test", d("SMTP_RblHost"))
             Assert.Equal("11", d("Smtp_SecondDelay"))
             Assert.False(d.ContainsKey("Common_ScanAttach"))
+            ' Cancel, posted back as a browser without its script does, keeps the saved values.
+            d("Common_HostName") = "cancelled.admin.test" : d("Button2") = "x"
+            Post(b, d)
+            Assert.Equal("mail.admin.test", New BrisaTo.Config.SMTP(IniFile).HostName)
         Finally
             IO.File.WriteAllText(IniFile, original)
         End Try

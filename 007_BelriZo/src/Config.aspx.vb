@@ -175,9 +175,9 @@ Partial Class admin_Config
             Button1.Text = GetFieldValue("SAVE")
             Button2.Text = GetFieldValue("CANCEL")
             LoadIni()
-        Else
-            ' Every postback, whichever button raised it, writes the whole form back to config.ini
-            ' and then shows the save hint.
+        ElseIf Not Request.Form(Button1.UniqueID) Is Nothing Then
+            ' Only the save button writes the whole form back to config.ini and then shows the
+            ' save hint; a cancel that posts back writes nothing.
             SaveIni()
             Globals.HintTo(GetFieldValue("SAVE_OK"), "")
         End If
