@@ -243,6 +243,7 @@ Public Class AdminTests
         For i As Integer = 10 To 35
             Db.Run("insert into tblDomain ([domain], pass) values (@p0, 'x')", "l" & i & token & ".test")
         Next
+        Db.Run("insert into tblDomain ([domain], pass, com_name) values (@p0, 'x', @p1)", "p" & token & ".test", "Post Office " & token)
         Dim total As Integer = CInt(Db.Run("select count(*) from tblDomain"))
         Dim names = Function(Html As String) Regex.Matches(Html, "<a href=""domain_edit.aspx\?domain=([^""]*)""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToArray()
         Dim b As Browser = Admin()
@@ -256,6 +257,8 @@ Public Class AdminTests
         b.Get("/admin/domain_list.aspx")
         Click(b, "Button1=x")
         Assert.Equal(Enumerable.Range(10, 25).Select(Function(i) "l" & i & token & ".test").ToArray(), names(Click(b, "v_domain=" & token, "R_domain=7", "cboOrder=domain", "btnFind=x")))
+        Click(b, "Button1=x")
+        Assert.Equal({"p" & token & ".test"}, names(Click(b, "v_com_name=Post Office " & token, "R_com_name=0", "cboOrder=domain", "btnFind=x")))
     End Sub
 
     <Fact>

@@ -99,9 +99,9 @@ Public Class Domains
 
     Private Function RelValue(ByVal Rel As Integer, ByVal Key As String) As String
         Dim rv() As String = "=|>|<|>=|<=|<>".Split("|"c)
-        Key = SQLKey(Key)
+        If Rel > 5 Then Key = SQLKey(Key)
         If Rel <= 5 Then
-            Return rv(Rel) & "'" & Key & "'"
+            Return rv(Rel) & "'" & Key.Replace("'", "''") & "'"
         ElseIf Rel = 7 Then
             Return "like '%" & Key & "%'"
         ElseIf Rel = 6 Then
