@@ -144,6 +144,10 @@ Public Class DiskTests
         Assert.Equal("1", IO.File.ReadAllText(IO.Path.Combine(Files, "target", "one.txt")))
         Assert.Equal("2", IO.File.ReadAllText(IO.Path.Combine(Files, "target", "two.txt")))
         Assert.Equal("3", IO.File.ReadAllText(IO.Path.Combine(Files, "target", "box", "in.txt")))
+        IO.Directory.CreateDirectory(IO.Path.Combine(Files, "Ann's"))
+        b.Get(Disk & "Disk_Folder_Browser.aspx")
+        Dim chosen As Match = Regex.Match(Web.HttpUtility.HtmlDecode(b.Html), "selectPath\('((?:[^'\\]|\\.)*Ann(?:[^'\\]|\\.)*)'\)")
+        Assert.Equal("\Ann's", Regex.Unescape(chosen.Groups(1).Value))
     End Sub
 
     <Fact>

@@ -78,7 +78,7 @@ Public Class Disk_Folder_Browser
             NSub = New TreeNode
             sName = IO.Path.GetFileName(sPath)
             NSub.Text = sName
-            NSub.NavigateUrl = "javascript:selectPath('" & (P & sName).Replace("\", "\\") & "');"
+            NSub.NavigateUrl = "javascript:selectPath('" & HttpUtility.JavaScriptStringEncode(P & sName) & "');"
             NSub.ExpandedImageUrl = "../../images/file_ico/folder_open.gif"
             NSub.ImageUrl = "../../images/file_ico/folder.gif"
             LoadPath(sPath, P & sName & "\", NSub)
