@@ -181,6 +181,10 @@ Public Class DiskTests
         Assert.Contains("<span id=""lblCurPath"">\in</span>", b.Get(Disk & "disk_main.aspx?path=" & Enc("\in\")))
         Assert.Equal("first", b.Get(Disk & "Disk_Down.aspx?file=" & Enc("\in\a.txt")))
         Assert.Equal("application/octet-stream", b.ContentType)
+        IO.Directory.CreateDirectory(IO.Path.Combine(Files, "R&D"))
+        Assert.Contains("<span id=""lblCurPath"">\R&amp;D</span>", b.Get(Disk & "disk_upload.aspx?path=" & Enc("\R&D")))
+        Upload("\R&D", "plan.txt=p")
+        Assert.Equal("p", IO.File.ReadAllText(IO.Path.Combine(Files, "R&D", "plan.txt")))
     End Sub
 
     <Fact>

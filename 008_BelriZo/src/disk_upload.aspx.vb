@@ -25,7 +25,7 @@ Public Class Disk_Upload
         tPath = ""
         oPath = Request("path")
         Dim fPath = Disk.GetPath(oPath, Path)
-        lblCurPath.Text = oPath
+        lblCurPath.Text = Server.HtmlEncode(oPath)
         If Not Page.IsPostBack Then
             lblUTo.Text = GetFieldValue("UPLOAD_FILE_TO")
             lblIntro.Text = GetFieldValue("UPLOAD_INTRO")
@@ -56,7 +56,7 @@ Public Class Disk_Upload
             cApa = Long.MaxValue
         End If
 
-        Dim aPath As String = lblCurPath.Text
+        Dim aPath As String = Server.HtmlDecode(lblCurPath.Text)
         Dim fPath = Disk.GetPath(aPath, Path)
         sx = file1.PostedFile.FileName.Split("\"c, "/"c)
         fileName = sx(UBound(sx))
