@@ -144,6 +144,10 @@ Public Class DiskTests
         Assert.Equal("1", IO.File.ReadAllText(IO.Path.Combine(Files, "target", "one.txt")))
         Assert.Equal("2", IO.File.ReadAllText(IO.Path.Combine(Files, "target", "two.txt")))
         Assert.Equal("3", IO.File.ReadAllText(IO.Path.Combine(Files, "target", "box", "in.txt")))
+        IO.Directory.CreateDirectory(IO.Path.Combine(Files, "Ann's"))
+        b.Get(Disk & "Disk_Folder_Browser.aspx")
+        Dim chosen As Match = Regex.Match(Web.HttpUtility.HtmlDecode(b.Html), "selectPath\('((?:[^'\\]|\\.)*Ann(?:[^'\\]|\\.)*)'\)")
+        Assert.Equal("\Ann's", Regex.Unescape(chosen.Groups(1).Value))
     End Sub
 
     <Fact>
@@ -177,6 +181,10 @@ Public Class DiskTests
         Assert.Contains("<span id=""lblCurPath"">\in</span>", b.Get(Disk & "disk_main.aspx?path=" & Enc("\in\")))
         Assert.Equal("first", b.Get(Disk & "Disk_Down.aspx?file=" & Enc("\in\a.txt")))
         Assert.Equal("application/octet-stream", b.ContentType)
+        IO.Directory.CreateDirectory(IO.Path.Combine(Files, "R&D"))
+        Assert.Contains("<span id=""lblCurPath"">\R&amp;D</span>", b.Get(Disk & "disk_upload.aspx?path=" & Enc("\R&D")))
+        Upload("\R&D", "plan.txt=p")
+        Assert.Equal("p", IO.File.ReadAllText(IO.Path.Combine(Files, "R&D", "plan.txt")))
     End Sub
 
     <Fact>
