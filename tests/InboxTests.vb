@@ -47,8 +47,11 @@ Public Class InboxTests
         Dim b As New Browser
         Dim email As String = UserWithMail(b, True, "b two", "a <one>", "c three")
         Db.Run("update tblUser set viewcount=2 where email=@p0", email)
+        Db.Run("update tblMail set from_name=@p0 where id=@p1", "Ann ""A"" <b>Lee</b>", MailId(email, "tblMail", "c three"))
         Dim html As String = b.Get("/mailbox/inbox.aspx")
         Assert.Equal({"c three", "a &lt;one&gt;"}, Subjects(html))
+        Assert.Contains(">Ann &quot;A&quot; &lt;b&gt;Lee&lt;/b&gt;</a>", html)
+        Assert.StartsWith("sendTo('Ann ""A"" <b>Lee</b>','", Regex.Unescape(WebUtility.HtmlDecode(Regex.Match(html, "onclick=""(sendTo[^""]*)""").Groups(1).Value)))
         Assert.Contains(Browser.Text("English", "TOTAL_MAIL_CNT") & "3", html)
         Assert.Equal(2, Regex.Matches(html, "status_5.gif").Count)
         Assert.Equal(1, Regex.Matches(html, "flagnewatt.gif").Count)

@@ -207,13 +207,13 @@ Partial Public Class Inbox
             End If
             ltrMail.Text &= "</td><td>"
             If _Folder <> -2 Then
-                ltrMail.Text &= "<a href=# title=""" & sNewMail & """ onclick=""sendTo('" & row.FromName.Replace("""", "\""").Replace("'", "\'") & "','" & row.FromAddress & "');"">"
+                ltrMail.Text &= "<a href=# title=""" & sNewMail & """ onclick=""sendTo('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(row.FromName)) & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(row.FromAddress)) & "');"">"
             End If
             If _Folder <> -2 Then
                 If row.FromName = "" Then
-                    ltrMail.Text &= row.FromAddress
+                    ltrMail.Text &= Server.HtmlEncode(row.FromAddress)
                 Else
-                    ltrMail.Text &= row.FromName
+                    ltrMail.Text &= Server.HtmlEncode(row.FromName)
                 End If
             Else
                 n = ""
@@ -221,9 +221,9 @@ Partial Public Class Inbox
                     For i = 0 To row.Rcpt.Count - 1
                         If n <> "" Then n &= "; "
                         If row.Rcpt(i).Name <> "" Then
-                            n &= row.Rcpt(i).Name & "&lt;" & row.Rcpt(i).Email & "&gt;"
+                            n &= Server.HtmlEncode(row.Rcpt(i).Name) & "&lt;" & Server.HtmlEncode(row.Rcpt(i).Email) & "&gt;"
                         Else
-                            n &= row.Rcpt(i).Email
+                            n &= Server.HtmlEncode(row.Rcpt(i).Email)
                         End If
                     Next
                 End If
