@@ -58,6 +58,12 @@ Public Class InboxTests
         Assert.Equal({"b two"}, Subjects(b.Get("/mailbox/inbox.aspx?page=2")))
         Assert.Equal({"c three", "b two"}, Subjects(b.Get("/mailbox/inbox.aspx?orderby=title")))
         Assert.Equal({"a &lt;one&gt;"}, Subjects(b.Get("/mailbox/" & Regex.Match(b.Html, "<a href=""([^""]*)"">&gt;</a>").Groups(1).Value)))
+        ' A second click on a column reverses its order, and paging keeps it.
+        Dim follow As Func(Of String, String()) = Function(link) Subjects(b.Get("/mailbox/" & Regex.Match(b.Html, "<a href=""([^""]*)"">" & link & "</a>").Groups(1).Value))
+        Assert.Equal({"a &lt;one&gt;", "b two"}, follow("Subject"))
+        Assert.Equal({"c three"}, follow("&gt;"))
+        Assert.Equal({"c three", "a &lt;one&gt;"}, follow("Date"))
+        Assert.Equal({"b two", "a &lt;one&gt;"}, follow("Date"))
         Assert.Equal({"b two", "a &lt;one&gt;"}, Subjects(b.Get("/mailbox/inbox.aspx?orderby=create_date")))
         Assert.Equal("c three", Subjects(b.Get("/mailbox/inbox.aspx?orderby=size"))(0))
         b.Get("/mailbox/read.aspx?folder=0&id=" & MailId(email, "tblMail", "a <one>") & "&page=1")

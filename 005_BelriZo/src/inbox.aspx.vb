@@ -98,6 +98,9 @@ Partial Public Class Inbox
         If Request.Form("act") <> "" Then DoAction(Request.Form("act"))
 
         If Request("orderby") <> "" Then
+            ' The column links carry the order shown now (sort, order), so a second click reverses it.
+            If Request("sort") <> "" Then _OrderBy = Request("sort")
+            If Request("order") = "Asc" Then _Order = "Asc"
             If (Request("orderby").ToLower() = _OrderBy.ToLower()) Then
                 If (_Order = "Asc") Then
                     _Order = "Desc"

@@ -24,14 +24,14 @@ function postAct(a) {
 </tr></table>
 <table width="100%">
 <tr><th></th><th></th><th></th>
-<th><a href="inbox.aspx?folder=<%= _Folder %>&orderby=from_name">From / To</a></th>
-<th><a href="inbox.aspx?folder=<%= _Folder %>&orderby=title">Subject</a></th>
-<th><a href="inbox.aspx?folder=<%= _Folder %>&orderby=create_date">Date</a></th>
-<th><a href="inbox.aspx?folder=<%= _Folder %>&orderby=size">Size</a></th></tr>
+<th><a href="inbox.aspx?folder=<%= _Folder %>&orderby=from_name&sort=<%= _OrderBy %>&order=<%= _Order %>">From / To</a></th>
+<th><a href="inbox.aspx?folder=<%= _Folder %>&orderby=title&sort=<%= _OrderBy %>&order=<%= _Order %>">Subject</a></th>
+<th><a href="inbox.aspx?folder=<%= _Folder %>&orderby=create_date&sort=<%= _OrderBy %>&order=<%= _Order %>">Date</a></th>
+<th><a href="inbox.aspx?folder=<%= _Folder %>&orderby=size&sort=<%= _OrderBy %>&order=<%= _Order %>">Size</a></th></tr>
 <asp:Literal id="ltrMail" runat="server" />
 </table>
 <p><%= iBegin %> - <%= iEnd %> / <%= _RecordCount %> &nbsp;
-<a href="inbox.aspx?folder=<%= _Folder %>&page=<%= _Page - 1 %>&orderby=<%= Server.UrlEncode(Request["orderby"]) %>">&lt;</a>
+<a href="inbox.aspx?folder=<%= _Folder %>&page=<%= _Page - 1 %>&orderby=<%= Server.UrlEncode(Request["orderby"]) %>&sort=<%= Server.UrlEncode(Request["sort"]) %>&order=<%= Server.UrlEncode(Request["order"]) %>">&lt;</a>
 <%= _Page %> / <%= _PageCount %>
-<a href="inbox.aspx?folder=<%= _Folder %>&page=<%= _Page + 1 %>&orderby=<%= Server.UrlEncode(Request["orderby"]) %>">&gt;</a></p>
+<a href="inbox.aspx?folder=<%= _Folder %>&page=<%= _Page + 1 %>&orderby=<%= Server.UrlEncode(Request["orderby"]) %>&sort=<%= Server.UrlEncode(Request["sort"]) %>&order=<%= Server.UrlEncode(Request["order"]) %>">&gt;</a></p>
 </form>
