@@ -71,6 +71,15 @@ Public Class MailboxSettingsTests
         b.Get("/mailbox/UserOption.aspx")
         b.Submit("txtViewCount=30", "txtRePrefix=AW: ", "delgo=optDelGoNext", "notice=optNotice2", "chkSaveSent=on", "chkShowAddress=on", "Button1=OK")
         Assert.EndsWith("/mailbox/setup.aspx", b.Url)
+        ' The save answers with its redirect alone, with no failure message.
+        Dim req As HttpWebRequest = WebRequest.Create(Browser.Site & "/mailbox/UserOption.aspx")
+        req.CookieContainer = b.Cookies : req.AllowAutoRedirect = False : req.Method = "POST" : req.ContentType = "application/x-www-form-urlencoded"
+        Dim form() As Byte = System.Text.Encoding.UTF8.GetBytes("__VIEWSTATE=" & WebUtility.UrlEncode(Regex.Match(b.Get("/mailbox/UserOption.aspx"), "name=""__VIEWSTATE""[^>]*value=""([^""]*)""").Groups(1).Value) & _
+            "&txtViewCount=30&txtRePrefix=AW:+&delgo=optDelGoNext&notice=optNotice2&chkSaveSent=on&chkShowAddress=on&Button1=OK")
+        req.GetRequestStream().Write(form, 0, form.Length)
+        Using res As HttpWebResponse = req.GetResponse()
+            Assert.DoesNotContain("alert(", New IO.StreamReader(res.GetResponseStream()).ReadToEnd())
+        End Using
         Assert.Equal({"30", "AW: ", "True", "2", "True", "False", "False", "True"}, _
                      {"viewcount", "reprefix", "delgonext", "noticeto", "savesent", "addorigin", "viewname", "showaddress"}.Select(Function(c) CStr(Field(email, c))).ToArray())
         Dim html As String = b.Get("/mailbox/UserOption.aspx")

@@ -119,7 +119,7 @@ Public Class UserOption
             db.DalCommands.ExecuteNonQuery("Update tblUser set viewcount=@viewcount,savesent=@savesent,showAddress=@showAddress,addorigin=@addorigin,viewname=@viewname,delgonext=@delgonext,reprefix=@reprefix,noticeto=@noticeto where id=" & UserID, CommandType.Text, p)
 
             Response.Redirect("setup.aspx")
-        Catch ex As Exception
+        Catch ex As Exception When Not TypeOf ex Is Threading.ThreadAbortException
             Call EndOut2("保存失败: " & ex.Message)
         End Try
     End Sub
