@@ -62,6 +62,9 @@ Public Class MailboxSettingsTests
         Assert.Equal(False, Field(email, "gender"))
         b.Submit("txtUsername=Ann Lee", "cboGender=1", "cboYear=1985", "cboMonth=7", "cboDay=14", "btnOK=OK")
         Assert.Equal("1", Selected(b.Get("/mailbox/user_info.aspx"), "cboGender"))
+        b.Submit("txtUsername=Someone else", "cboGender=1", "cboYear=1985", "cboMonth=7", "cboDay=14", "btnCancel=Cancel")
+        Assert.EndsWith("/mailbox/setup.aspx", b.Url)
+        Assert.Equal("Ann Lee", Field(email, "user_name"))
     End Sub
 
     <Fact>

@@ -22,8 +22,8 @@ Partial Class user_info
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         '在此处放置用户代码以初始化页面
         Dim db As New LocalDataInterface
-        ' Only the first request fills the page. Every postback, whichever control raised it,
-        ' takes the save branch below, and there is no check of which button was pressed.
+        ' Only the first request fills the page. A postback of either Cancel button leaves for
+        ' setup.aspx, as the buttons' goBack() does; every other postback takes the save branch.
         If Not Me.IsPostBack Then
             lblTitle.Text = Me.Email & ": " & Me.GetFieldValue("PERSONAL_INFO")
             lblEdit.Text = Me.GetFieldValue("EDIT")
@@ -144,6 +144,7 @@ Partial Class user_info
             Me.txtDept.Text = Globals.CheckNull(dtUser.Rows(0).Item("dept"))
 
         Else
+            If Request.Form(btnCancel.UniqueID) <> "" Or Request.Form(btnCancel2.UniqueID) <> "" Then Me.Response.Redirect("setup.aspx")
             '保存修改的数据
             Dim birthDate As Date
             ' The day list runs to 31 for every month, so an impossible date such as 2001/2/30
