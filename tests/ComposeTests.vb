@@ -38,7 +38,7 @@ Public Class ComposeTests
         Dim b As New Browser, sender As String = Nothing
         Dim bob As String = TwoUsers(b, sender)
         Dim carl As String = Db.NewMailbox("x"), dora As String = Db.NewMailbox("x")
-        Compose(b, "act=new", "headerto=""Bob & Beta"" <" & bob & ">", "headercc=" & carl, "headerbcc=" & dora, "headersubject=Hello Bob", "htmlEditor=<b>hi</b>", "Priority=1", "charset=gb2312", "btnSend=Send")
+        Compose(b, "act=new", "headerto=""Bob & Beta"" <" & bob & ">;", "headercc=" & carl & ";;", "headerbcc=" & dora, "headersubject=Hello Bob", "htmlEditor=<b>hi</b>", "Priority=1", "charset=gb2312", "btnSend=Send")
         Assert.Contains("/Hint.aspx", b.Url)
         Assert.Contains(Browser.Text("English", "SEND_MAIL_OK"), SignInTests.Message(b.Html))
         Assert.DoesNotContain("&lt;br&gt;", b.Html)
@@ -46,6 +46,7 @@ Public Class ComposeTests
         Assert.Equal({"0:Hello Bob"}, Mail.Mails(carl))
         Assert.Equal({"0:Hello Bob"}, Mail.Mails(dora))
         Assert.Equal({"-2:Hello Bob"}, Mail.Mails(sender))
+        Assert.Equal(0, CInt(Db.Run("select count(*) from tblExMail e join tblUser u on u.id=e.u_id where u.email=@p0", sender)))
         Dim raw As String = IO.File.ReadAllText(IO.Path.Combine(Mail.BinPath, "mailbox", bob.Substring(4), "bob", "0", Db.Run("select m.id from tblMail m join tblUser u on u.id=m.u_id where u.email=@p0", bob) & ".eml"))
         Assert.Contains("X-Priority: 1", raw)
         Assert.Contains("To: Bob & Beta <" & bob & ">", raw)

@@ -172,9 +172,9 @@ Partial Class Compose
 
         End If
 
-        tos = Split(i_header_to, ";")
-        ' to_nick has one slot per split entry. Blank entries, such as the one after a trailing
-        ' ";", skip validation but keep their slot, so to_nick and tos stay index-aligned.
+        tos = Array.FindAll(Split(i_header_to, ";"), Function(t) Trim(t) <> "")
+        ' Blank entries, such as the one after a trailing ";", are dropped. to_nick has one slot
+        ' per entry, so to_nick and tos stay index-aligned.
         ReDim to_nick(UBound(tos))
 
         For i = 0 To UBound(tos)
@@ -200,7 +200,7 @@ Partial Class Compose
 
         If i_header_cc <> "" Then
 
-            ccs = Split(i_header_cc, ";")
+            ccs = Array.FindAll(Split(i_header_cc, ";"), Function(t) Trim(t) <> "")
             ReDim cc_nick(UBound(ccs))
 
             For i = 0 To UBound(ccs)
@@ -226,7 +226,7 @@ Partial Class Compose
 
         If i_header_bcc <> "" Then
 
-            bccs = Split(i_header_bcc, ";")
+            bccs = Array.FindAll(Split(i_header_bcc, ";"), Function(t) Trim(t) <> "")
             ReDim bcc_nick(UBound(bccs))
 
             For i = 0 To UBound(bccs)
@@ -258,8 +258,7 @@ Partial Class Compose
 
         builder.Charset = char_set
 
-        ' Every split entry gets an Address and an envelope recipient, because the loop runs over
-        ' all slots of tos.
+        ' Every entry left after the split gets an Address and an envelope recipient.
         Dim toHeader(UBound(tos)) As Address
         For i = 0 To UBound(tos)
             toHeader(i) = New Address(to_nick(i), tos(i))
@@ -470,7 +469,7 @@ Partial Class Compose
             subject = Replace(subject, vbCrLf, " ")
         End If
 
-        tos = Split(i_header_to, ";")
+        tos = Array.FindAll(Split(i_header_to, ";"), Function(t) Trim(t) <> "")
         ReDim to_nick(UBound(tos))
 
         For i = 0 To UBound(tos)
@@ -496,7 +495,7 @@ Partial Class Compose
 
         If i_header_cc <> "" Then
 
-            ccs = Split(i_header_cc, ";")
+            ccs = Array.FindAll(Split(i_header_cc, ";"), Function(t) Trim(t) <> "")
             ReDim cc_nick(UBound(ccs))
 
             For i = 0 To UBound(ccs)
@@ -522,7 +521,7 @@ Partial Class Compose
 
         If i_header_bcc <> "" Then
 
-            bccs = Split(i_header_bcc, ";")
+            bccs = Array.FindAll(Split(i_header_bcc, ";"), Function(t) Trim(t) <> "")
             ReDim bcc_nick(UBound(bccs))
 
             For i = 0 To UBound(bccs)
