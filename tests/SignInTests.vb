@@ -66,6 +66,17 @@ Public Class SignInTests
     End Sub
 
     <Fact>
+    Public Sub ASolvedCodeServesOnePost()
+        Dim b As New Browser
+        b.Get("/login.aspx")
+        Dim code As String = b.ReadVerifyCode("/VerifyCode.aspx")
+        b.Submit("txtUser=admin", "txtPass=wrong", "cboUserType=2", "txtVerifyCode=" & code)
+        b.Get("/login.aspx")
+        Dim html As String = b.Submit("txtUser=admin", "txtPass=admin", "cboUserType=2", "txtVerifyCode=" & code)
+        Assert.Equal(Browser.Text("English", "vc_session_out"), Message(html))
+    End Sub
+
+    <Fact>
     Public Sub SignOutEndsTheSession()
         Dim b As New Browser
         SignIn(b, "admin", "admin", 2)

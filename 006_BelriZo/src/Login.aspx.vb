@@ -133,6 +133,8 @@ Public Class Login
             ElseIf CStr(Session("_verifycode")).ToLower() <> cbv.ToLower() Then
                 Globals.EndOut(LangStr.GetFieldValue("verifycode_error"))
             End If
+            ' A solved code serves one post: the next one needs a new image.
+            Session.Remove("_verifycode")
         End If
 
         sUser = sUser.Replace("'", "''").ToLower
