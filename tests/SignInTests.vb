@@ -77,6 +77,19 @@ Public Class SignInTests
     End Sub
 
     <Fact>
+    Public Sub SavedUserNameOutlivesTheBrowserUntilNotSaved()
+        Dim b As New Browser
+        Dim site As New Uri(Browser.Site)
+        b.Get("/login.aspx")
+        b.Submit("txtUser=admin", "txtPass=admin", "cboUserType=2", "chkSave=on", "txtVerifyCode=" & b.ReadVerifyCode("/VerifyCode.aspx"))
+        Assert.True(b.Cookies.GetCookies(site)("brisato_user").Expires > Now)
+        Assert.True(b.Cookies.GetCookies(site)("user_type").Expires > Now)
+        b.Get("/login.aspx")
+        b.Submit("txtUser=admin", "txtPass=admin", "cboUserType=2", "txtVerifyCode=" & b.ReadVerifyCode("/VerifyCode.aspx"))
+        Assert.Null(b.Cookies.GetCookies(site)("brisato_user"))
+    End Sub
+
+    <Fact>
     Public Sub SignOutEndsTheSession()
         Dim b As New Browser
         SignIn(b, "admin", "admin", 2)

@@ -207,9 +207,11 @@ Public Class Login
         If chkSave.Checked Then
             Response.Cookies.Add(New HttpCookie("brisato_user", sUser))
             Response.Cookies.Add(New HttpCookie("user_type", userType))
+            Response.Cookies("brisato_user").Expires = Today.AddDays(365)
+            Response.Cookies("user_type").Expires = Today.AddDays(365)
         Else
-            Response.Cookies.Remove("user_type")
-            Response.Cookies.Remove("brisato_user")
+            Response.Cookies("user_type").Expires = Today.AddDays(-1)
+            Response.Cookies("brisato_user").Expires = Today.AddDays(-1)
         End If
         Response.Redirect(strPage)
     End Sub
