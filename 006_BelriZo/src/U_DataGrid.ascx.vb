@@ -228,7 +228,8 @@ Public Class UGrid
 
         ' Every result column not named in the hidden fields becomes a bound column, in query
         ' order. The AddCol columns come after them, so ColStyle.ColIndex and merge indices count
-        ' these columns first.
+        ' these columns first. Columns left by an earlier bind in the same request are dropped.
+        DataGrid1.Columns.Clear()
         For i = 0 To ColCollection.Count - 1
             If _HiddenFields.IndexOf(ColCollection(i).ColumnName) = -1 Then
                 Dim Col As BoundColumn = New BoundColumn
