@@ -2,7 +2,7 @@ Imports System.Web
 
 Public Module Globals
     Public Function SQLFieldName(ByVal fieldName As String) As String
-        SQLFieldName = fieldName.Replace("[", "[[]").Replace("]", "[]]")
+        SQLFieldName = fieldName.Replace("]", "]]")
     End Function
     Public Function myRequest(ByVal Item As String) As String
         Dim S As String = HttpContext.Current.Request.Item(Item)
