@@ -28,9 +28,11 @@ Public Module Conn2222
         Dim Conn As New SqlConnection(GetConn)
         Dim Cmd As New SqlCommand(queryString, Conn)
         Dim Result As Integer = 0
+        Dim Value As Object
         Conn.Open()
         Try
-            Result = IIf(IsDBNull(Cmd.ExecuteScalar()), 0, Cmd.ExecuteScalar())
+            Value = Cmd.ExecuteScalar()
+            Result = IIf(IsDBNull(Value), 0, Value)
         Catch ex As Exception
             Throw (New NotSupportedException(ex.Message))
         Finally
@@ -100,9 +102,11 @@ Public Module Conn2222
         Dim Conn As New SqlConnection(GetConn)
         Dim Cmd As New SqlCommand(queryString, Conn)
         Dim Result As String = ""
+        Dim Value As Object
         Conn.Open()
         Try
-            Result = IIf(IsDBNull(Cmd.ExecuteScalar()), "", Cmd.ExecuteScalar())
+            Value = Cmd.ExecuteScalar()
+            Result = IIf(IsDBNull(Value), "", Value)
         Catch ex As Exception
             Throw (New NotSupportedException(ex.Message))
         Finally
@@ -482,8 +486,9 @@ Public Module Conn2222
     '整数型
     Public Function UpdateIntByInt(ByVal TableName As String, ByVal DataFieldName As String, ByVal DataFieldValue As Integer, ByVal Para As String, ByVal ParaValue As String) As Integer
         Dim Conn As New SqlConnection(GetConn)
-        Dim SQL_Exec As String = "UPDATE " & TableName & " SET " & DataFieldName & " = " & DataFieldValue & " WHERE " & Para & " = " & ParaValue
+        Dim SQL_Exec As String = "UPDATE " & TableName & " SET " & DataFieldName & " = " & DataFieldValue & " WHERE " & Para & " = @ParaValue"
         Dim Cmd As New SqlCommand(SQL_Exec, Conn)
+        Cmd.Parameters.AddWithValue("@ParaValue", If(ParaValue, ""))
         Dim Result As Integer = 0
         Conn.Open()
         Try
@@ -669,7 +674,7 @@ Public Module Conn2222
         Cmd.Connection = Conn
         Conn.Open()
         Try
-            TopicId = Cmd.ExecuteNonQuery()
+            TopicId = Cmd.ExecuteScalar()
         Catch ex As Exception
             Throw (New NotSupportedException(ex.Message))
         Finally
