@@ -14,6 +14,9 @@ Public Class LibraryTests
         Assert.Equal(2525, smtp.Port)
         Assert.Equal(50, smtp.MAX_CONN_PER_IP)
         Assert.Equal(1110, New BrisaTo.Config.POP3(file).Port)
+        smtp.HostName = "mx.test"
+        smtp.Save()
+        Assert.Equal("mx.test", New BrisaTo.Config.SMTP(file).HostName)
         Dim ini As New BrisaTo.Profile.INIFile(file)
         ini.SetValue("smtp", "port", "26")
         ini.SetValue("common", "charset", "gb2312")
