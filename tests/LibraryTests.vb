@@ -17,7 +17,11 @@ Public Class LibraryTests
         smtp.HostName = "mx.test"
         smtp.Save()
         Assert.Equal("mx.test", New BrisaTo.Config.SMTP(file).HostName)
+        Using other As New IO.FileStream(file, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.None)
+            Assert.ThrowsAny(Of IO.IOException)(Function() New BrisaTo.Profile.INIFile(file))
+        End Using
         Dim ini As New BrisaTo.Profile.INIFile(file)
+        Assert.Null(ini.GetValue(Nothing, "port"))
         ini.SetValue("smtp", "port", "26")
         ini.SetValue("common", "charset", "gb2312")
         ini.SaveFile()

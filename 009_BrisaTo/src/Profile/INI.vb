@@ -16,8 +16,8 @@ Namespace Profile
         End Sub
 
         ''' <summary>
-        ''' The file is loaded right away; see LoadFile for what an empty or unreadable path leaves
-        ''' behind.
+        ''' The file is loaded right away; see LoadFile for what an empty, missing or unreadable path
+        ''' leaves behind.
         ''' </summary>
         Public Sub New(ByVal FileName As String)
             LoadFile(FileName)
@@ -67,8 +67,9 @@ Namespace Profile
 
             Dim Text As String = ""
 
-            ' Any read error is swallowed and Text stays empty, so the Contents assignment below
-            ' clears all sections.
+            ' A missing file is not an error: Text stays empty, so the Contents assignment below
+            ' clears all sections. A file that exists but cannot be read throws, so a later save
+            ' cannot overwrite it with an empty structure.
             Try
                 ' SaveFile writes with the same Encoding.Default, so characters round-trip. A byte
                 ' order mark in the file still overrides this encoding when reading.
@@ -76,7 +77,7 @@ Namespace Profile
                     Text = Reader.ReadToEnd
                     Reader.Close()
                 End Using
-            Catch ex As Exception
+            Catch ex As Exception When Not File.Exists(Me.mFileName)
 
             End Try
 
@@ -134,7 +135,7 @@ Namespace Profile
             For Each Section As Section In Me.Sections
                 If Section.Name Is Nothing Then
                     If SectionName Is Nothing Then Return Section
-                ElseIf Section.Name.ToLower = SectionName.ToLower Then
+                ElseIf SectionName IsNot Nothing AndAlso Section.Name.ToLower = SectionName.ToLower Then
                     Return Section
                 End If
 
@@ -251,7 +252,7 @@ Namespace Profile
         '  ''' <param name="Value">The value to set.</param>
         '  ''' <param name="FileName">The file to load before setting the value.</param>
         Public Shared Sub SetValue(ByVal SectionName As String, ByVal KeyName As String, ByVal Value As String, ByVal FileName As String)
-            ' If FileName can't be read the structure loads empty, so the save writes a file
+            ' If FileName does not exist the structure loads empty, so the save writes a file
             ' holding only this key. An empty FileName makes SaveFile throw
             ' FileNotSpecifiedException.
             Dim Temp As New INIFile(FileName)
@@ -276,7 +277,7 @@ Namespace Profile
         '  ''' <param name="SectionName">The section to delete.</param>
         '  ''' <param name="FileName">The file to load and save.</param>
         Public Shared Sub DeleteSection(ByVal SectionName As String, ByVal FileName As String)
-            ' An unreadable file loads with no sections, so this writes an empty file.
+            ' A missing file loads with no sections, so this writes an empty file.
             Dim Temp As New INIFile(FileName)
             Temp.DeleteSection(SectionName)
             Temp.SaveFile()
