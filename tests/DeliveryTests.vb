@@ -79,6 +79,12 @@ Public Class DeliveryTests
         AddCondition("tblDomainRuleInfo", rule, 0, 2, sender)
         Mail.Send(sender, "secret1", rcpt, "Unwanted")
         Assert.Empty(Mail.Mails(rcpt))
+        Dim file As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(file, "From: " & sender & vbCrLf & "To: " & rcpt & vbCrLf & "Subject: Unwanted" & vbCrLf & vbCrLf & "hello" & vbCrLf)
+        Dim rules As New BrisaTo.Filter.Filter(New BrisaTo.BrisatoUser(rcpt), New BrisaTo.Mime.MimeParser(file), New BrisaTo.LogWriter(BrisaTo.LogWriter.LogClass.SMTP, IO.Path.GetTempPath()), True)
+        Assert.Equal(-65535, rules.CheckRule())
+        Assert.True(rules.Refuse)
+        IO.File.Delete(file)
     End Sub
 
     <Fact>

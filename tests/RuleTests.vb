@@ -23,4 +23,14 @@ Public Class RuleTests
         Dim attachments As New ArrayList From {"plan.PDF"}
         Assert.Equal(Expected, rule.isMatch(New BrisaTo.Address("Ann", "Ann@Example.org"), receivers, "Report of the monthly Report", 12, attachments, "list@example.org", "see you soon"))
     End Sub
+
+    <Theory>
+    <InlineData(BrisaTo.Filter.RuleInfo.FieldTypes.AttachName)>
+    <InlineData(BrisaTo.Filter.RuleInfo.FieldTypes.Reciever)>
+    Public Sub ConditionOnAListFailsWhenTheMessageHasNone(ByVal Field As BrisaTo.Filter.RuleInfo.FieldTypes)
+        Dim rule As New BrisaTo.Filter.Rule
+        rule.RuleInfos.Add(New BrisaTo.Filter.RuleInfo(BrisaTo.Filter.RuleInfo.FieldTypes.Subject, BrisaTo.Filter.RuleInfo.RelationType.Include, "report"))
+        rule.RuleInfos.Add(New BrisaTo.Filter.RuleInfo(Field, BrisaTo.Filter.RuleInfo.RelationType.Include, "a"))
+        Assert.False(rule.isMatch(New BrisaTo.Address("Ann", "ann@example.org"), New BrisaTo.AddressCollection, "report", 12, New ArrayList))
+    End Sub
 End Class

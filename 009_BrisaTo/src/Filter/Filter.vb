@@ -226,6 +226,7 @@ Public Class Filter
                         Exit For
                     End If
                     If Rule.Refuse Then
+                        Me.mRefuse = True
                         result = 2
                         Exit For
                     End If

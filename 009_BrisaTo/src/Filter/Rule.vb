@@ -125,6 +125,7 @@ Public Class Rule
         Dim result As Boolean
         For X = 0 To _RuleInfos.Count - 1
             RI = _RuleInfos(X)
+            result = False
             Select Case RI.FieldType
                 Case RuleInfo.FieldTypes.From
                     ' Only the email address is compared, never the display name.
