@@ -108,5 +108,8 @@ Public Class DeliveryTests
         Mail.Send(sender, "secret1", rcpt, "Are you there")
         Assert.Equal({"0:" & rcpt & "'s auto reply: Are you there"}, Mail.Mails(sender))
         Assert.Equal(1, Mail.Mails(rcpt).Count)
+        Db.Run("update tblUser set enable_forward=1, forward='away@example.org', save_forward=0 where email=@p0", sender)
+        Mail.Send(sender, "secret1", rcpt, "Still there")
+        Assert.Equal(2, Mail.Mails(sender).Count)
     End Sub
 End Class

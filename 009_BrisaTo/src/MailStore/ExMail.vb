@@ -21,7 +21,7 @@ Namespace MailStore
         Public Sub Save()
             If mFrom.UseAddress = "" Then mFrom.UseAddress = mFrom.Addr
             Dim ExID As Long = CreateExchangeMail(mFrom.Id, mFrom.UseAddress, mMessageFile)
-            If mAfterDelete Then System.IO.File.Delete(mMessageFile)
+            If mAfterDelete And ExID > 0 Then System.IO.File.Delete(mMessageFile)
 
             If ExID > 0 Then
                 For I As Integer = 0 To mRcpts.Count - 1

@@ -104,10 +104,11 @@ Namespace MailStore
                     mSaveToFolder = 0
                 End If
                 ' Account forwarding is checked for every mail type. ForwardMail sends nothing for
-                ' non-ordinary mail, but SaveForward = False still drops the local copy.
+                ' non-ordinary mail, so only ordinary mail drops the local copy when SaveForward is
+                ' False.
                 If mRCPT.Forward <> "" And mRCPT.Enable_Forward Then
                     ForwardMail(mRCPT.Forward)
-                    If Not mRCPT.SaveForward Then Return -255
+                    If Not mRCPT.SaveForward And mMailType = MailType.Noraml Then Return -255
                 Else
 
                 End If
