@@ -58,6 +58,7 @@ Public Class DeliveryTests
         Mail.Send(sender, "secret1", rcpt, "Monthly REPORT")
         Mail.Send(sender, "secret1", rcpt, "Lunch")
         Assert.Equal({"0:Lunch", folder & ":Monthly REPORT"}, Mail.Mails(rcpt).OrderBy(Function(m) m).ToArray())
+        Assert.Equal(CLng(Db.Run("select size from tblMail3 where folder_id=@p0", folder)), BrisaTo.DB.BrisatoMail.GetMailSize(CLng(UserId(rcpt)), CLng(folder)))
     End Sub
 
     <Theory>

@@ -31,6 +31,11 @@ Public Class LibraryTests
     End Sub
 
     <Fact>
+    Public Sub Md5HashesEveryCharacterOfTheText()
+        Assert.Equal("a7bac2239fcdcb3a067903d8077c4a07", BrisaTo.Fun.Global.MD5("中文"))
+    End Sub
+
+    <Fact>
     Public Sub DeliveryIsLoggedWhereTheLogPageLooks()
         Dim sender As String = Db.NewMailbox("secret1"), rcpt As String = Db.NewMailbox("secret2")
         Mail.Send(sender, "secret1", rcpt, "Logged")

@@ -101,7 +101,9 @@ Public Class MimeTests
         c.Priority = MailPriority.High
         c.Body = "你好"
         c.BodyHtml = "<b>你好</b>"
-        c.Attachments.Add(New Attachment(att))
+        Using editor As New FileStream(att, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
+            c.Attachments.Add(New Attachment(att))
+        End Using
         Dim f As String = Path.Combine(Dir, "out.eml")
         File.WriteAllText(f, "old content that is longer than nothing")
         c.Save(f)

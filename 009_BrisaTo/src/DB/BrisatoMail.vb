@@ -540,7 +540,7 @@ Namespace DB
 
         Public Function GetMailSize(ByVal UserID As Long, ByVal FolderID As Long) As Long
             ' isnull makes a folder with no mail return 0.
-            Return CLng(GetValue("select isnull(sum(Size),0) from tblMail where u_id=" & UserID & " and folder_id=" & FolderID))
+            Return CLng(GetValue("select isnull(sum(Size),0) from " & IIf(FolderID = 0, "tblMail", "tblMail3") & " where u_id=" & UserID & " and folder_id=" & FolderID))
         End Function
 
         Public Sub UpdateUserLoginTime(ByVal UserID As Long)

@@ -153,7 +153,7 @@ Public Module [Global]
         Dim I As Integer
         Dim bytSource() As Byte
         Dim HeStr As String = ""
-        bytSource = New Text.ASCIIEncoding().GetBytes(strSource)
+        bytSource = New Text.UTF8Encoding().GetBytes(strSource)
         Dim bytResult As Byte() = CType(System.Security.Cryptography.CryptoConfig.CreateFromName("MD5"), System.Security.Cryptography.HashAlgorithm).ComputeHash(bytSource)
         Dim hex As String
         Select Case Code

@@ -44,7 +44,7 @@ Namespace Mime
         Private Sub NewFileName(ByVal FileName As String)
             mFileType = "file"
             ' The whole file is read into memory. An empty file gives a zero-length array.
-            Dim fs As FileStream = IO.File.Open(FileName, IO.FileMode.Open)
+            Dim fs As FileStream = IO.File.Open(FileName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
             ReDim mFileData(CInt(fs.Length - 1))
             fs.Read(mFileData, 0, fs.Length)
             fs.Close()
