@@ -36,6 +36,19 @@ Public Class LibraryTests
     End Sub
 
     <Fact>
+    Public Sub CommandHelpersReturnTheirResultAndStoreBinaryFields()
+        Dim table As String = "tblbin" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Db.Run("create table [" & table & "] (id int identity(1,1) not null primary key, data image null)")
+        Assert.Equal(1, BrisaTo.Conn.SQLConn.InsertRowRt(table, New ArrayList From {"data"}, New ArrayList From {New Byte() {1}}))
+        Dim id As Long
+        Assert.True(BrisaTo.Conn.SQLConn.InsertRowRtID(table, New ArrayList From {"data", New Byte() {2}}, id))
+        Assert.Equal(2L, id)
+        Assert.True(BrisaTo.Conn.SQLConn.UpdateBinary(table, "data", New Byte() {7, 8, 9}, "id=1"))
+        Assert.Equal(New Byte() {7, 8, 9}, Db.Run("select data from [" & table & "] where id=1"))
+        Assert.Equal(2, BrisaTo.Conn.SQLConn.GetIdByExcuteCmd(New SqlClient.SqlCommand("update [" & table & "] set data=null")))
+    End Sub
+
+    <Fact>
     Public Sub DeliveryIsLoggedWhereTheLogPageLooks()
         Dim sender As String = Db.NewMailbox("secret1"), rcpt As String = Db.NewMailbox("secret2")
         Mail.Send(sender, "secret1", rcpt, "Logged")

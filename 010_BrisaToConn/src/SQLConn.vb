@@ -102,8 +102,7 @@ Public Module SQLConn
         Next
         Try
             objConn.Open()
-            objcmd.ExecuteNonQuery()
-            objcmd.CommandText = "SELECT IDENT_CURRENT('" & Table & "')"
+            objcmd.CommandText &= "; SELECT SCOPE_IDENTITY()"
             ID = objcmd.ExecuteScalar()
             objConn.Close()
             Return True
@@ -147,6 +146,8 @@ Public Module SQLConn
         Dim sqlconns As New SqlConnection(SQLConn.ConnString)
         Dim sqladp As New SqlDataAdapter("select [" & FieldName & "] from [" & TableName & "]" & IIf(Where <> "", " where " & Where, ""), sqlconns)
         Dim mds As New DataSet
+        sqladp.UpdateCommand = New SqlCommand("update [" & TableName & "] set [" & FieldName & "]=@value" & IIf(Where <> "", " where " & Where, ""), sqlconns)
+        sqladp.UpdateCommand.Parameters.Add("@value", SqlDbType.VarBinary, 0, FieldName)
         Try
             sqladp.Fill(mds)
             If mds.Tables(0).Rows.Count > 0 Then
@@ -763,6 +764,7 @@ Public Module SQLConn
         Finally
             connect.Close()
         End Try
+        Return CmdResult
     End Function
     Public Function ExecuteCmd(ByVal Cmd As SqlClient.SqlCommand) As Integer
         Dim connect As New SqlConnection(SQLConn.ConnString)
@@ -852,8 +854,7 @@ Public Module SQLConn
         Next
         Try
             objConn.Open()
-            objcmd.ExecuteNonQuery()
-            objcmd.CommandText = "select IDENT_CURRENT('" + TableName + "')"
+            objcmd.CommandText &= "; select SCOPE_IDENTITY()"
             Return objcmd.ExecuteScalar()
         Catch e As System.Exception
             Throw New System.NotSupportedException(e.Message)
