@@ -58,6 +58,7 @@ Public Class DeliveryTests
         Mail.Send(sender, "secret1", rcpt, "Monthly REPORT")
         Mail.Send(sender, "secret1", rcpt, "Lunch")
         Assert.Equal({"0:Lunch", folder & ":Monthly REPORT"}, Mail.Mails(rcpt).OrderBy(Function(m) m).ToArray())
+        Assert.Equal(CLng(Db.Run("select size from tblMail3 where folder_id=@p0", folder)), BrisaTo.DB.BrisatoMail.GetMailSize(CLng(UserId(rcpt)), CLng(folder)))
     End Sub
 
     <Theory>
@@ -79,6 +80,12 @@ Public Class DeliveryTests
         AddCondition("tblDomainRuleInfo", rule, 0, 2, sender)
         Mail.Send(sender, "secret1", rcpt, "Unwanted")
         Assert.Empty(Mail.Mails(rcpt))
+        Dim file As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(file, "From: " & sender & vbCrLf & "To: " & rcpt & vbCrLf & "Subject: Unwanted" & vbCrLf & vbCrLf & "hello" & vbCrLf)
+        Dim rules As New BrisaTo.Filter.Filter(New BrisaTo.BrisatoUser(rcpt), New BrisaTo.Mime.MimeParser(file), New BrisaTo.LogWriter(BrisaTo.LogWriter.LogClass.SMTP, IO.Path.GetTempPath()), True)
+        Assert.Equal(-65535, rules.CheckRule())
+        Assert.True(rules.Refuse)
+        IO.File.Delete(file)
     End Sub
 
     <Fact>
@@ -102,5 +109,8 @@ Public Class DeliveryTests
         Mail.Send(sender, "secret1", rcpt, "Are you there")
         Assert.Equal({"0:" & rcpt & "'s auto reply: Are you there"}, Mail.Mails(sender))
         Assert.Equal(1, Mail.Mails(rcpt).Count)
+        Db.Run("update tblUser set enable_forward=1, forward='away@example.org', save_forward=0 where email=@p0", sender)
+        Mail.Send(sender, "secret1", rcpt, "Still there")
+        Assert.Equal(2, Mail.Mails(sender).Count)
     End Sub
 End Class

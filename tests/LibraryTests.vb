@@ -14,13 +14,38 @@ Public Class LibraryTests
         Assert.Equal(2525, smtp.Port)
         Assert.Equal(50, smtp.MAX_CONN_PER_IP)
         Assert.Equal(1110, New BrisaTo.Config.POP3(file).Port)
+        smtp.HostName = "mx.test"
+        smtp.Save()
+        Assert.Equal("mx.test", New BrisaTo.Config.SMTP(file).HostName)
+        Using other As New IO.FileStream(file, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.None)
+            Assert.ThrowsAny(Of IO.IOException)(Function() New BrisaTo.Profile.INIFile(file))
+        End Using
         Dim ini As New BrisaTo.Profile.INIFile(file)
+        Assert.Null(ini.GetValue(Nothing, "port"))
         ini.SetValue("smtp", "port", "26")
         ini.SetValue("common", "charset", "gb2312")
         ini.SaveFile()
         Assert.Equal(26, New BrisaTo.Config.SMTP(file).Port)
         Assert.Equal("gb2312", New BrisaTo.Config.SMTP(file).Charset)
         IO.File.Delete(file)
+    End Sub
+
+    <Fact>
+    Public Sub Md5HashesEveryCharacterOfTheText()
+        Assert.Equal("a7bac2239fcdcb3a067903d8077c4a07", BrisaTo.Fun.Global.MD5("中文"))
+    End Sub
+
+    <Fact>
+    Public Sub CommandHelpersReturnTheirResultAndStoreBinaryFields()
+        Dim table As String = "tblbin" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Db.Run("create table [" & table & "] (id int identity(1,1) not null primary key, data image null)")
+        Assert.Equal(1, BrisaTo.Conn.SQLConn.InsertRowRt(table, New ArrayList From {"data"}, New ArrayList From {New Byte() {1}}))
+        Dim id As Long
+        Assert.True(BrisaTo.Conn.SQLConn.InsertRowRtID(table, New ArrayList From {"data", New Byte() {2}}, id))
+        Assert.Equal(2L, id)
+        Assert.True(BrisaTo.Conn.SQLConn.UpdateBinary(table, "data", New Byte() {7, 8, 9}, "id=1"))
+        Assert.Equal(New Byte() {7, 8, 9}, Db.Run("select data from [" & table & "] where id=1"))
+        Assert.Equal(2, BrisaTo.Conn.SQLConn.GetIdByExcuteCmd(New SqlClient.SqlCommand("update [" & table & "] set data=null")))
     End Sub
 
     <Fact>
