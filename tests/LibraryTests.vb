@@ -46,6 +46,8 @@ Public Class LibraryTests
         Assert.True(BrisaTo.Conn.SQLConn.UpdateBinary(table, "data", New Byte() {7, 8, 9}, "id=1"))
         Assert.Equal(New Byte() {7, 8, 9}, Db.Run("select data from [" & table & "] where id=1"))
         Assert.Equal(2, BrisaTo.Conn.SQLConn.GetIdByExcuteCmd(New SqlClient.SqlCommand("update [" & table & "] set data=null")))
+        Assert.Equal(3, BrisaTo.Conn.SQLConn.GetIntBySQL("insert into [" & table & "] (data) values (null); select count(*) from [" & table & "]"))
+        Assert.Equal("4", BrisaTo.Conn.SQLConn.GetStrBySQL("insert into [" & table & "] (data) values (null); select cast(count(*) as varchar(9)) from [" & table & "]"))
     End Sub
 
     <Fact>

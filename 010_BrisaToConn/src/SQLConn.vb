@@ -215,9 +215,11 @@ Public Module SQLConn
         Dim Sqlcmd As New SqlCommand(queryString, Sqlconn)
         Dim Sqlreader As SqlDataReader
         Dim Returnvalue As Integer = 0
+        Dim Value As Object
         Sqlcmd.Connection.Open()
         Try
-            Returnvalue = IIf(IsDBNull(Sqlcmd.ExecuteScalar()), 0, Sqlcmd.ExecuteScalar())
+            Value = Sqlcmd.ExecuteScalar()
+            Returnvalue = IIf(IsDBNull(Value), 0, Value)
         Catch e As System.Exception
             Throw New System.NotSupportedException(e.Message)
         Finally
@@ -294,9 +296,11 @@ Public Module SQLConn
         Dim Sqlconn As New SqlConnection(ConnString)
         Dim sqlcmd As New SqlCommand(queryString, Sqlconn)
         Dim strrtn As String = ""
+        Dim Value As Object
         sqlcmd.Connection.Open()
         Try
-            strrtn = IIf(IsDBNull(sqlcmd.ExecuteScalar()), "", sqlcmd.ExecuteScalar())
+            Value = sqlcmd.ExecuteScalar()
+            strrtn = IIf(IsDBNull(Value), "", Value)
         Catch e As System.Exception
             Throw New System.NotSupportedException(e.Message)
         Finally
