@@ -122,6 +122,7 @@ Public Class AdminTests
             Dim b As Browser = Admin()
             Dim d As Dictionary(Of String, String) = Fields(b.Get("/admin/Config.aspx"))
             Assert.True(d.ContainsKey("Common_ScanAttach"))
+            Dim defaultLog As String = d("SMTP_LogPath")
             d.Remove("Common_ScanAttach")
             d("Common_HostName") = "mail.admin.test"
             d("Pop3_Port") = "1110"
@@ -153,6 +154,10 @@ Public Class AdminTests
             d("Common_HostName") = "cancelled.admin.test" : d("Button2") = "x"
             Post(b, d)
             Assert.Equal("mail.admin.test", New BrisaTo.Config.SMTP(IniFile).HostName)
+            ' A log path set back to the default folder is saved as well.
+            d.Remove("Button2") : d("SMTP_LogPath") = defaultLog : d("Button1") = "x"
+            Post(b, d)
+            Assert.DoesNotContain("admin-logs", IO.File.ReadAllText(IniFile))
         Finally
             IO.File.WriteAllText(IniFile, original)
         End Try

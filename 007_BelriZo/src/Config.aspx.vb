@@ -115,9 +115,12 @@ Partial Class admin_Config
         INI.SetValue("POP3", "Max_Wait", Pop3_MaxWait.Text)
         INI.SetValue("POP3", "LogToText", Pop3_LogToText.Checked)
         ' The POP3 log path is written only when the path in the form differs, ignoring case and
-        ' surrounding spaces, from the log folder under binPath, which is the default.
+        ' surrounding spaces, from the log folder under binPath, which is the default; the default
+        ' removes the key, so a path set back to it is saved too.
         If Pop3_LogPath.Text.Trim.ToLower <> (AppPath & "\log").ToLower Then
             INI.SetValue("POP3", "LogPath", Pop3_LogPath.Text)
+        Else
+            INI.DeleteKey("POP3", "LogPath")
         End If
         INI.SetValue("POP3", "Max_Login_Count", Pop3_Max_Login_Count.Text)
         INI.SetValue("POP3", "Max_Conn_Per_IP", Pop3_Max_Conn_Per_IP.Text)
@@ -131,6 +134,8 @@ Partial Class admin_Config
         ' Same rule as for POP3.
         If SMTP_LogPath.Text.Trim.ToLower <> (AppPath & "\log").ToLower Then
             INI.SetValue("SMTP", "LogPath", SMTP_LogPath.Text)
+        Else
+            INI.DeleteKey("SMTP", "LogPath")
         End If
         INI.SetValue("SMTP", "Max_Login_Count", SMTP_Max_Login_Count.Text)
         INI.SetValue("SMTP", "Max_Conn_Per_IP", SMTP_Max_Conn_Per_IP.Text)
