@@ -85,7 +85,6 @@ Partial Public Class Folder_X
                 End If
                 dr.Close()
                 d.DalCommands.ExecuteNonQuery("delete from tblMail3 where u_id=" & UserID & " and folder_id=" & folderID)
-                d.DalCommands.ExecuteNonQuery("delete from tblMail3 where u_id=" & UserID & " and folder_id=" & folderID)
                 d.DalCommands.ExecuteNonQuery("delete from tblUserFolder where id=" & folderID)
                 If used > 0 Then
                     d.DalCommands.ExecuteNonQuery("update tblUser set used=used-" & used & " where id=" & UserID)
