@@ -2,8 +2,8 @@ Imports System.Web
 Imports System.Web.SessionState
 
 ''' <summary>
-''' The application class. Every event handler here is empty, so no application or session work
-''' runs through them.
+''' The application class. Only Application_BeginRequest does work: it sends a request whose path
+''' differs in case from its file to that file.
 ''' </summary>
 Public Class [Global]
     Inherits System.Web.HttpApplication

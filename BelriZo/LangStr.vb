@@ -64,7 +64,7 @@ Public Class LangStr
     ''' <summary>
     ''' Writes the Traditional Chinese table anew from the Simplified one.
     ''' </summary>
-    Public Shared Sub BgToBig5()
+    Public Shared Sub GbToBig5()
         Dim lines() As String = File.ReadAllLines(FileName(LanguageType.Chinese))
         For i As Integer = 0 To lines.Length - 1
             lines(i) = StrConv(lines(i), VbStrConv.TraditionalChinese, 2052)

@@ -76,7 +76,7 @@ Partial Class admin_General
     End Sub
 
     Protected Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click
-        LangStr.BgToBig5()
+        LangStr.GbToBig5()
         Globals.HintTo(GetFieldValue("COMPLETE"), "")
     End Sub
 

@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 Namespace DB
-Public Module Conn2222
+Public Module SQLConn
 #Region "查找"
 
     '得到一个整数返回取第一个记录的指定字段当ParaName是字符型
@@ -670,34 +670,34 @@ Public Module Conn2222
 
     Public Function GetIdByExcuteCmd(ByVal Cmd As SqlCommand) As Integer
         Dim Conn As New SqlConnection(GetConn)
-        Dim TopicId As Integer = 0
+        Dim Result As Integer = 0
         Cmd.Connection = Conn
         Conn.Open()
         Try
-            TopicId = Cmd.ExecuteScalar()
+            Result = Cmd.ExecuteScalar()
         Catch ex As Exception
             Throw (New NotSupportedException(ex.Message))
         Finally
             Conn.Close()
         End Try
 
-        Return TopicId
+        Return Result
     End Function
 
     Public Function ExecuteCmd(ByVal Cmd As SqlCommand) As Integer
         Dim Conn As New SqlConnection(GetConn)
-        Dim TopicId As Integer = 0
+        Dim Result As Integer = 0
         Cmd.Connection = Conn
         Conn.Open()
         Try
-            TopicId = Cmd.ExecuteNonQuery()
+            Result = Cmd.ExecuteNonQuery()
         Catch ex As Exception
             Throw (New Exception(ex.Message))
         Finally
             Conn.Close()
         End Try
 
-        Return TopicId
+        Return Result
     End Function
 #End Region
 
