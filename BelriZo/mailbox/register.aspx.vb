@@ -77,7 +77,7 @@ Public Class Register
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If (Not Page.IsPostBack) Then
             Dim db As LocalDataInterface = New LocalDataInterface()
-            Dim t As DataTable = New DataTable()
+            Dim t As DataTable
             Me.Button1.Text = Me.GetFieldValue("REGISTER")
             Dim i As Integer
             t = db.GetTable("select [domain] from tblDomain where reg_enable=1 and enabled=1")
@@ -138,7 +138,7 @@ Public Class Register
                 Me.Session.Remove("_regverifycode")
 
                 Dim db As LocalDataInterface = New LocalDataInterface()
-                Dim t As DataTable = New DataTable()
+                Dim t As DataTable
                 t = db.GetTable("SELECT * FROM tblDomain where domain=@domain", CommandType.Text, New Pair("@domain", sDomain))
                 If t.Rows.Count = 0 Then
                     Globals.EndOut(Me.GetFieldValue("DOMAIN_NOT_EXISTED"))
