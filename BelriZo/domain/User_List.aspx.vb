@@ -148,7 +148,6 @@ Public Class User_List
 
         '##################################
         DataGrid1.PageSize = 25
-        cs = New UGrid.ColStyle
 
         DataGrid1.Visible = True
         DataGrid1.SQLStr = SQL

@@ -234,7 +234,6 @@ Public Class filter_edit2
                         & " and a.[domain]='" & Replace(DomainName, "'", "''") & "'")
                 If ruleTable.Rows.Count > 0 Then
                     m_isEdit = True
-                    m_ruleID = m_ruleID
                     Dim i As Integer = 0
 
                     ' The rule's own columns repeat on every joined row, so the first row is

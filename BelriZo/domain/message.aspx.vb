@@ -106,8 +106,7 @@ Public Class Message
         Try
             ' A new GUID is stored as m_id so this request can read back the id of the row it just
             ' inserted.
-            Dim sdGuid As Guid = System.Guid.NewGuid
-            sId = sdGuid.ToString
+            sId = System.Guid.NewGuid.ToString
             oLocal.DalCommands.ExecuteNonQuery("Insert into tblBroadcastMsg (m_id,[domain]) values(@m_id,@domain)", _
                 CommandType.Text, New Pair("@m_id", sId), New Pair("@domain", DomainName))
             id = CType(oLocal.GetValue("select id from tblBroadcastMsg where m_id=@m_id", CommandType.Text, _
