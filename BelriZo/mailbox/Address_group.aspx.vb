@@ -25,23 +25,23 @@ Partial Class mailbox_Address_group
     ''' and the u_id condition limits the change to this user's own group.
     ''' </summary>
     Protected Sub btnModify_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnModify.Click
-        Dim password1 As String
+        Dim groupname As String
         Dim groupid As Long
         Dim iRecordCount As Integer
         If lblGroupID.Text <> "" AndAlso IsNumeric(lblGroupID.Text) Then
 
-            password1 = txtGroupName2.Text
+            groupname = txtGroupName2.Text
             groupid = CLng(lblGroupID.Text)
-            If password1 <> "" Then
+            If groupname <> "" Then
 
                 Dim brisato1 As New LocalDataInterface
 
                 ' The current row is excluded (id<>groupid), so saving a group under its unchanged
                 ' name is not counted as a duplicate.
-                iRecordCount = brisato1.GetTable("select * from tblAddressGroup where u_id=" & CType(UserID, String) & " and group_name=@group_name and id<>" & CStr(groupid), CommandType.Text, New Pair() {New Pair("@group_name", CType(password1, String))}).Rows.Count
+                iRecordCount = brisato1.GetTable("select * from tblAddressGroup where u_id=" & UserID & " and group_name=@group_name and id<>" & groupid, CommandType.Text, New Pair() {New Pair("@group_name", groupname)}).Rows.Count
 
                 If iRecordCount = 0 Then
-                    brisato1.DalCommands.ExecuteNonQuery("Update tblAddressGroup Set group_name=@group_name where u_id=" & CType(UserID, String) & " and id=" & CStr(groupid), CommandType.Text, New Pair() {New Pair("@group_name", CType(password1, String))})
+                    brisato1.DalCommands.ExecuteNonQuery("Update tblAddressGroup Set group_name=@group_name where u_id=" & UserID & " and id=" & groupid, CommandType.Text, New Pair() {New Pair("@group_name", groupname)})
                     ' Redirecting to the page with a plain GET runs the not-postback branch of
                     ' Page_Load, which rebuilds the list with the new name.
                     Response.Redirect(Request.Url.AbsolutePath)
@@ -76,9 +76,9 @@ Partial Class mailbox_Address_group
             Globals.EndOut(GetFieldValue("EMPTY_GROUP_NAME"))
         Else
             Dim brisato1 As New LocalDataInterface
-            iRecordCount = brisato1.GetTable("select * from tblAddressGroup where u_id=" & CType(UserID, String) & " and group_name=@group_name", CommandType.Text, New Pair() {New Pair("@group_name", CType(groupname, String))}).Rows.Count
+            iRecordCount = brisato1.GetTable("select * from tblAddressGroup where u_id=" & UserID & " and group_name=@group_name", CommandType.Text, New Pair() {New Pair("@group_name", groupname)}).Rows.Count
             If iRecordCount = 0 Then
-                brisato1.DalCommands.ExecuteNonQuery("Insert Into tblAddressGroup (u_id,group_name) values(" & CType(UserID, String) & ",@group_name)", CommandType.Text, New Pair() {New Pair("@group_name", CType(groupname, String))})
+                brisato1.DalCommands.ExecuteNonQuery("Insert Into tblAddressGroup (u_id,group_name) values(" & UserID & ",@group_name)", CommandType.Text, New Pair() {New Pair("@group_name", groupname)})
                 Response.Redirect(Request.Url.AbsolutePath)
             Else
                 Globals.EndOut(GetFieldValue("GROUP_NAME_EXISTED"))
@@ -100,8 +100,8 @@ Partial Class mailbox_Address_group
                 Dim i As Integer
                 .Items.Clear()
                 Dim brisato1 As New LocalDataInterface
-                Dim rsContact As New DataTable
-                rsContact = brisato1.GetTable("select * from tblAddressGroup where u_id=" & CType(UserID, String) & " order by Group_name")
+                Dim rsContact As DataTable
+                rsContact = brisato1.GetTable("select * from tblAddressGroup where u_id=" & UserID & " order by Group_name")
                 For i = 0 To rsContact.Rows.Count - 1
                     .Items.Add(New ListItem(CType(rsContact.Rows(i)("group_name"), String), CType(rsContact.Rows(i)("id"), String)))
                 Next
@@ -123,7 +123,7 @@ Partial Class mailbox_Address_group
         If lblGroupID.Text <> "" AndAlso IsNumeric(lblGroupID.Text) Then
             groupid = lblGroupID.Text
             Dim brisato1 As New LocalDataInterface
-            brisato1.DalCommands.ExecuteNonQuery("delete from tblAddressGroup where id=" & groupid & " and u_id=" & CType(UserID, String))
+            brisato1.DalCommands.ExecuteNonQuery("delete from tblAddressGroup where id=" & groupid & " and u_id=" & UserID)
             Response.Redirect(Request.Url.AbsolutePath)
         End If
     End Sub

@@ -146,7 +146,6 @@ Partial Class Compose
         Dim i, x, y As Integer
         Dim to_nick(), cc_nick(), bcc_nick(), tos(), ccs(), bccs(), char_set, body, subject As String
         Dim mailPriority As Long
-        Dim saveSent As Boolean
         Dim i_header_to As String, i_header_cc As String, i_header_bcc As String
         i_header_to = Me.headerto.Text.Trim
         i_header_cc = Me.headercc.Text.Trim
@@ -158,7 +157,6 @@ Partial Class Compose
             body = htmlEditor.Value
         End If
         mailPriority = CLng(Me.Priority.SelectedItem.Value)
-        saveSent = chkSave_sentmsg.Checked
 
 
         ' Only CR LF pairs are turned into spaces. A lone CR or LF stays.
@@ -344,7 +342,7 @@ Partial Class Compose
         message = ""
 
         Using fs As New FileStream(filepathname, FileMode.Create)
-            Dim rawdata As Byte() = CType(builder.ConstructBinaryMime(), MemoryStream).ToArray()
+            Dim rawdata As Byte() = builder.ConstructBinaryMime().ToArray()
             fs.Write(rawdata, 0, rawdata.Length)
             fs.Close()
         End Using
@@ -384,7 +382,7 @@ Partial Class Compose
                     ' This overwrites the file that was just sent, and the parser then reads the
                     ' copy that includes Bcc.
                     builder.Save(filepathname)
-                    MailStore.Mailbox.SaveMail(New BrisaTo.Mime.MimeParser(filepathname), New BrisaTo.BrisatoUser(UserID), -2L, savemsg, "")
+                    MailStore.Mailbox.SaveMail(New BrisaTo.Mime.MimeParser(filepathname), New BrisaTo.BrisatoUser(UserID), SysFolders.Outbox, savemsg, "")
                     If savemsg <> "" Then
                         message &= IIf(message <> "", "<br>", "") & savemsg
                     End If
@@ -449,7 +447,6 @@ Partial Class Compose
         Dim i, x, y As Integer
         Dim to_nick(), cc_nick(), bcc_nick(), tos(), ccs(), bccs(), char_set, body, subject As String
         Dim mailPriority As Long
-        Dim saveSent As Boolean
         Dim i_header_to As String, i_header_cc As String, i_header_bcc As String
         i_header_to = Me.headerto.Text.Trim
         i_header_cc = Me.headercc.Text.Trim
@@ -462,7 +459,6 @@ Partial Class Compose
         End If
         mailPriority = CLng(Me.Priority.SelectedValue)
         char_set = charset.SelectedValue
-        saveSent = chkSave_sentmsg.Checked
 
 
         If subject <> "" Then
@@ -546,8 +542,6 @@ Partial Class Compose
         End If
 
         Dim builder As New Mime.MIMEConstructor
-        Dim client As New SMTP.SMTP
-        Dim server As New SMTP.SMTPServer
         Dim db As New LocalDataInterface
         char_set = charset.SelectedValue
         builder.Charset = char_set
@@ -612,21 +606,19 @@ Partial Class Compose
         filepathname = Globals.GetAppSetting("binPath", "") + "\temp\" & Guid.NewGuid.ToString() + ".eml"
 
         Using fs As New FileStream(filepathname, FileMode.Create)
-            Dim rawdata As Byte() = CType(builder.ConstructBinaryMime(), MemoryStream).ToArray()
+            Dim rawdata As Byte() = builder.ConstructBinaryMime().ToArray()
             fs.Write(rawdata, 0, rawdata.Length)
             fs.Close()
         End Using
         Dim smtpConfig As New BrisaTo.Config.SMTP(System.Configuration.ConfigurationManager.AppSettings("binPath") + "\config.ini")
-        Dim sl As New BrisaTo.LogWriter
         Dim aMimeParser As New Mime.MimeParser(filepathname)
-        Dim maillst As New ArrayList
 
         Dim aUser As New BrisatoUser(Me.UserID)
         Dim message As String = ""
         Try
             Dim savemsg As String = ""
             ' Drafts are stored with folder ID -1, while the sent copy in SendMail uses -2.
-            MailStore.Mailbox.SaveMail(aMimeParser, aUser, -1L, savemsg, "")
+            MailStore.Mailbox.SaveMail(aMimeParser, aUser, SysFolders.Draft, savemsg, "")
             If savemsg <> "" Then
                 message &= savemsg & "<br>"
             End If

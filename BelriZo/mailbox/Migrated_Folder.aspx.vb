@@ -81,7 +81,7 @@ Public Class Migrated_Folder
         ' Built-in folders use the fixed ids -1 to -4 and the inbox uses 0, so they are never
         ' confused with tblUserFolder ids.
         Dim f As Folder
-        f = GetFolderInfo(-1)
+        f = GetFolderInfo(BrisaTo.SysFolders.Draft)
         ' GetFolderInfo returns Name empty, so it must be set after the call.
         f.Name = GetFieldValue("DRAFT")
         _Folders = _Folders & String.Format("<tr align=center class=bgcolor1>" & vbCrLf & _
@@ -94,7 +94,7 @@ Public Class Migrated_Folder
         nTotalNewMail = nTotalNewMail + f.NewMail
         nTotalUsed = nTotalUsed + f.Size
 
-        f = GetFolderInfo(-2)
+        f = GetFolderInfo(BrisaTo.SysFolders.Outbox)
         f.Name = GetFieldValue("OUTBOX")
         _Folders = _Folders & String.Format("<tr align=center class=bgcolor1>" & vbCrLf & _
             "<td><a href=inbox.aspx?folder={0}>{1}</a></td>" & vbCrLf & _
@@ -106,7 +106,7 @@ Public Class Migrated_Folder
         nTotalNewMail = nTotalNewMail + f.NewMail
         nTotalUsed = nTotalUsed + f.Size
 
-        f = GetFolderInfo(-3)
+        f = GetFolderInfo(BrisaTo.SysFolders.Deleted)
         f.Name = GetFieldValue("DELETED")
         _Folders = _Folders & String.Format("<tr align=center class=bgcolor1>" & vbCrLf & _
             "<td><a href=inbox.aspx?folder={0}>{1}</a></td>" & vbCrLf & _
@@ -118,7 +118,7 @@ Public Class Migrated_Folder
         nTotalNewMail = nTotalNewMail + f.NewMail
         nTotalUsed = nTotalUsed + f.Size
 
-        f = GetFolderInfo(-4)
+        f = GetFolderInfo(BrisaTo.SysFolders.Trash)
         f.Name = GetFieldValue("TRASH")
         _Folders = _Folders & String.Format("<tr align=center class=bgcolor1>" & vbCrLf & _
             "<td><a href=inbox.aspx?folder={0}>{1}</a></td>" & vbCrLf & _

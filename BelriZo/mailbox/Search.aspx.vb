@@ -11,48 +11,48 @@ Partial Class mailbox_Search
         If Not IsPostBack Then
             With cboFromRel
                 .Items.Clear()
-                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CStr(0)))     '包含
-                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CStr(1)))     '不包含
-                .Items.Add(New ListItem(GetFieldValue("EQUAL"), CStr(2)))           '等于
-                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CStr(3)))           '不等于
-                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CStr(4)))           '开头是
-                .Items.Add(New ListItem(GetFieldValue("END_AS"), CStr(5)))                 '结尾是
+                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CStr(RelationType.Include)))     '包含
+                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CStr(RelationType.UnInclude)))     '不包含
+                .Items.Add(New ListItem(GetFieldValue("EQUAL"), CStr(RelationType.Equal)))           '等于
+                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CStr(RelationType.UnEqual)))           '不等于
+                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CStr(RelationType.BeginAs)))           '开头是
+                .Items.Add(New ListItem(GetFieldValue("END_AS"), CStr(RelationType.EndAs)))                 '结尾是
             End With
 
             With cboFromNameRel
                 .Items.Clear()
-                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CStr(0)))     '包含
-                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CStr(1)))     '不包含
-                .Items.Add(New ListItem(GetFieldValue("EQUAL"), CStr(2)))           '等于
-                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CStr(3)))           '不等于
-                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CStr(4)))           '开头是
-                .Items.Add(New ListItem(GetFieldValue("END_AS"), CStr(5)))                 '结尾是
+                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CStr(RelationType.Include)))     '包含
+                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CStr(RelationType.UnInclude)))     '不包含
+                .Items.Add(New ListItem(GetFieldValue("EQUAL"), CStr(RelationType.Equal)))           '等于
+                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CStr(RelationType.UnEqual)))           '不等于
+                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CStr(RelationType.BeginAs)))           '开头是
+                .Items.Add(New ListItem(GetFieldValue("END_AS"), CStr(RelationType.EndAs)))                 '结尾是
             End With
 
             With cboSubjectRel
                 .Items.Clear()
-                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CStr(0)))     '包含
-                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CStr(1)))     '不包含
-                .Items.Add(New ListItem(GetFieldValue("EQUAL"), CStr(2)))           '等于
-                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CStr(3)))           '不等于
-                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CStr(4)))           '开头是
-                .Items.Add(New ListItem(GetFieldValue("END_AS"), CStr(5)))                 '结尾是
+                .Items.Add(New ListItem(GetFieldValue("INCLUDE"), CStr(RelationType.Include)))     '包含
+                .Items.Add(New ListItem(GetFieldValue("NOT_INCLUDE"), CStr(RelationType.UnInclude)))     '不包含
+                .Items.Add(New ListItem(GetFieldValue("EQUAL"), CStr(RelationType.Equal)))           '等于
+                .Items.Add(New ListItem(GetFieldValue("NOT_EQUAL"), CStr(RelationType.UnEqual)))           '不等于
+                .Items.Add(New ListItem(GetFieldValue("BEGIN_AS"), CStr(RelationType.BeginAs)))           '开头是
+                .Items.Add(New ListItem(GetFieldValue("END_AS"), CStr(RelationType.EndAs)))                 '结尾是
             End With
 
             With cboDateRel
                 .Items.Clear()
                 ' The empty choice searches mail of any date.
                 .Items.Add(New ListItem("", ""))
-                .Items.Add(New ListItem(GetFieldValue("EQUAL"), CStr(2)))
-                .Items.Add(New ListItem(GetFieldValue("LESS_THAN"), CStr(6)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_LESS_THAN"), CStr(7)))
+                .Items.Add(New ListItem(GetFieldValue("EQUAL"), CStr(RelationType.Equal)))
+                .Items.Add(New ListItem(GetFieldValue("LESS_THAN"), CStr(RelationType.LessThan)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_LESS_THAN"), CStr(RelationType.NotLessThan)))
             End With
 
             With cboSizeRel
                 .Items.Clear()
-                .Items.Add(New ListItem(GetFieldValue("EQUAL"), CStr(2)))
-                .Items.Add(New ListItem(GetFieldValue("LESS_THAN"), CStr(6)))
-                .Items.Add(New ListItem(GetFieldValue("NOT_LESS_THAN"), CStr(7)))
+                .Items.Add(New ListItem(GetFieldValue("EQUAL"), CStr(RelationType.Equal)))
+                .Items.Add(New ListItem(GetFieldValue("LESS_THAN"), CStr(RelationType.LessThan)))
+                .Items.Add(New ListItem(GetFieldValue("NOT_LESS_THAN"), CStr(RelationType.NotLessThan)))
             End With
 
             With cboYear

@@ -28,11 +28,11 @@ Public Class address_list
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim dtg As SqlDataReader
         Dim IsPerson As Boolean
-        Dim objDal As New LocalDataInterface, url As String, ShowCommon As Boolean
+        Dim objDal As New LocalDataInterface, act As String, ShowCommon As Boolean
         ShowCommon = CType(objDal.GetValue("select show_common_list from tblDomain where domain='" & Email.Substring(Email.IndexOf("@") + 1).Replace("'", "''") & "'"), Boolean)
 
-        url = Trim(Request("act"))
-        If url = "p" Then
+        act = Trim(Request("act"))
+        If act = "p" Then
             IsPerson = False
         Else
             IsPerson = True

@@ -101,18 +101,18 @@ Partial Class filter_edit
             chkSavetoEnabled.Text = GetFieldValue("SAVE_TO")
             chkReplyEnabled.Text = GetFieldValue("AUTO_REPLY")
             Me.RangeValidator1.Text = GetFieldValue("EDIT_FILER_CHK_1")
-            Dim pi As New LocalDataInterface
+            Dim db As New LocalDataInterface
 
             'saveto folder
             With cboSaveToFolder
                 .Items.Clear()
-                .Items.Add(New ListItem(GetFieldValue("INBOX"), 0))
-                .Items.Add(New ListItem(GetFieldValue("DELETED"), -3))
-                .Items.Add(New ListItem(GetFieldValue("TRASH"), -4))
+                .Items.Add(New ListItem(GetFieldValue("INBOX"), SysFolders.Inbox))
+                .Items.Add(New ListItem(GetFieldValue("DELETED"), SysFolders.Deleted))
+                .Items.Add(New ListItem(GetFieldValue("TRASH"), SysFolders.Trash))
             End With
             ' The user's own folders come after the fixed entries 0, -3 and -4, and save_to holds
             ' either kind of value.
-            Dim dt As DataTable = pi.GetTable("select id,folder_name from tblUserFolder where u_id=" & UserID)
+            Dim dt As DataTable = db.GetTable("select id,folder_name from tblUserFolder where u_id=" & UserID)
             For i As Integer = 0 To dt.Rows.Count - 1
                 cboSaveToFolder.Items.Add(New ListItem(dt.Rows(i)("folder_name"), dt.Rows(i)("id")))
             Next
@@ -124,11 +124,10 @@ Partial Class filter_edit
                 ' The join yields one row per condition, with the rule columns repeated on each
                 ' row. A rule with no condition rows, or one owned by another user, returns
                 ' nothing and takes the ID_NOT_EXIST branch.
-                dt = pi.GetTable("select a.*,b.field_type,b.field_value,b.relation,b.enabled as enabled2,b.must_q from tblrule as a inner join tblRuleinfo as b on a.id=b.rule_id where a.id=" & ruleid & " and a.u_id=" & UserID)
+                dt = db.GetTable("select a.*,b.field_type,b.field_value,b.relation,b.enabled as enabled2,b.must_q from tblrule as a inner join tblRuleinfo as b on a.id=b.rule_id where a.id=" & ruleid & " and a.u_id=" & UserID)
 
                 If dt.Rows.Count > 0 Then
                     edit = True
-                    ruleid = ruleid
                     Dim i As Integer = 0
                     txtRuleName.Text = dt.Rows(0)("name")
                     chkEnabled.Checked = dt.Rows(0)("enabled")
@@ -186,7 +185,7 @@ Partial Class filter_edit
             End If
             dt = Nothing
 
-            pi = Nothing
+            db = Nothing
             ' The edit flag and rule id travel in view state to Button1_Click, which does not read
             ' the query string again.
             ViewState.Add("edit", edit)
@@ -200,7 +199,7 @@ Partial Class filter_edit
     ''' the list.
     ''' </summary>
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
-        Dim pi As LocalDataInterface
+        Dim db As LocalDataInterface
         Dim i As Integer
         Dim edit As Boolean
         Dim rule As New Rule
@@ -293,11 +292,11 @@ Partial Class filter_edit
         ElseIf Not rule.EnableForward And Not rule.Refuse And Not rule.Return And Not rule.EnableReply And Not rule.EnableSaveTo Then
             EndOut(GetFieldValue("EDIT_FILTER_CHK_10")) '请至少选择一种措施
         End If
-        pi = New LocalDataInterface
+        db = New LocalDataInterface
         ' The forwarding right is checked whenever an address is typed, even when forwarding is
         ' unticked or cleared by refuse, because the address is still stored.
         If rule.Forward <> "" Then
-            If pi.GetValue("select enable_setForward from tblUser where id=" & UserID) = False Then
+            If db.GetValue("select enable_setForward from tblUser where id=" & UserID) = False Then
                 EndOut(GetFieldValue("NO_RIGHTS")) '抱歉,您没有使用该功能的授权
             End If
         End If
@@ -308,18 +307,18 @@ Partial Class filter_edit
             ruleid = ViewState("ruleid")
             ' Ownership is checked again at submit time, since the rule may have been removed
             ' after the page was loaded.
-            If pi.GetValue("select count(*) from tblRule where u_id=" & UserID & " and id=" & ruleid) = 0 Then
+            If db.GetValue("select count(*) from tblRule where u_id=" & UserID & " and id=" & ruleid) = 0 Then
                 EndOut(GetFieldValue("ID_NOT_EXIST")) '该ID不存在
             End If
-            pi.DalCommands.ExecuteNonQuery("Update [tblrule] Set [name]=@name,[enabled]=@enabled,[use_next]=@use_next,[refuse]=@refuse,[enable_forward]=@enable_forward,[forward]=@forward,[save_forward]=@save_forward,[save_to]=@save_to,[Enable_SaveTo]=@Enable_SaveTo,[reply]=@reply,[Enable_Reply]=@Enable_Reply,[return]=@return,returnMessage=@returnMessage where id=@rule_id and u_id=@u_id", CommandType.Text, New Pair("@u_id", UserID), New Pair("@name", rule.Name), New Pair("@enabled", rule.Enabled), New Pair("@use_next", rule.UseNext), New Pair("@refuse", rule.Refuse), New Pair("@enable_forward", rule.EnableForward), New Pair("@forward", rule.Forward), New Pair("@save_forward", rule.SaveForward), New Pair("@save_to", rule.SaveToFolder), New Pair("@Enable_SaveTo", rule.EnableSaveTo), New Pair("@reply", rule.Reply), New Pair("@Enable_Reply", rule.EnableReply), New Pair("@return", rule.Return), New Pair("@returnMessage", rule.ReturnMessage), New Pair("@rule_id", ruleid))
+            db.DalCommands.ExecuteNonQuery("Update [tblrule] Set [name]=@name,[enabled]=@enabled,[use_next]=@use_next,[refuse]=@refuse,[enable_forward]=@enable_forward,[forward]=@forward,[save_forward]=@save_forward,[save_to]=@save_to,[Enable_SaveTo]=@Enable_SaveTo,[reply]=@reply,[Enable_Reply]=@Enable_Reply,[return]=@return,returnMessage=@returnMessage where id=@rule_id and u_id=@u_id", CommandType.Text, New Pair("@u_id", UserID), New Pair("@name", rule.Name), New Pair("@enabled", rule.Enabled), New Pair("@use_next", rule.UseNext), New Pair("@refuse", rule.Refuse), New Pair("@enable_forward", rule.EnableForward), New Pair("@forward", rule.Forward), New Pair("@save_forward", rule.SaveForward), New Pair("@save_to", rule.SaveToFolder), New Pair("@Enable_SaveTo", rule.EnableSaveTo), New Pair("@reply", rule.Reply), New Pair("@Enable_Reply", rule.EnableReply), New Pair("@return", rule.Return), New Pair("@returnMessage", rule.ReturnMessage), New Pair("@rule_id", ruleid))
             ' All conditions of the rule are deleted here and written again from rulelist below,
             ' so an edit always replaces the whole set.
-            pi.DalCommands.ExecuteNonQuery("delete from tblRuleInfo where rule_id=" & ruleid)
+            db.DalCommands.ExecuteNonQuery("delete from tblRuleInfo where rule_id=" & ruleid)
         Else
             Dim userMaxRule As Long
             Dim domainMaxRule As Long
-            userMaxRule = pi.GetValue("select MaxRules from tblUser where id=" & UserID)
-            domainMaxRule = pi.GetValue("select UserMaxRules from tblDomain where domain='" & Replace(DomainName, "'", "''") & "'")
+            userMaxRule = db.GetValue("select MaxRules from tblUser where id=" & UserID)
+            domainMaxRule = db.GetValue("select UserMaxRules from tblDomain where domain='" & Replace(DomainName, "'", "''") & "'")
             ' A limit of -1 means no limit. The effective limit is the smaller of the user and
             ' domain limits, ignoring -1. For example, user -1 and domain 10 give 10, user 20 and
             ' domain 10 give 10, user 5 and domain -1 give 5, and both -1 leave no limit.
@@ -333,21 +332,21 @@ Partial Class filter_edit
             If userMaxRule <> -1 Then
                 ' The count includes every rule of the user, so with a limit of 10 and 10 rules
                 ' saved the eleventh is refused, and a limit of 0 refuses every new rule.
-                If pi.GetValue("select count(*) from tblRule where u_id=" & UserID) >= userMaxRule Then
+                If db.GetValue("select count(*) from tblRule where u_id=" & UserID) >= userMaxRule Then
                     EndOut(String.Format(GetFieldValue("EDIT_FILTER_CHK_11"), userMaxRule)) '抱歉,您最多只可以设置{0}个过滤器
                 End If
             End If
-            pi.DalCommands.ExecuteNonQuery("Insert into [tblrule] ([u_id],[name],[enabled],[use_next],[refuse],[enable_forward],[forward],[save_forward],[save_to],[Enable_SaveTo],[reply],[Enable_Reply],[return],returnMessage) values(@u_id,@name,@enabled,@use_next,@refuse,@enable_forward,@forward,@save_forward,@save_to,@Enable_SaveTo,@reply,@Enable_Reply,@return,@returnMessage)", CommandType.Text, New Pair("@u_id", UserID), New Pair("@name", rule.Name), New Pair("@enabled", rule.Enabled), New Pair("@use_next", rule.UseNext), New Pair("@refuse", rule.Refuse), New Pair("@enable_forward", rule.EnableForward), New Pair("@forward", rule.Forward), New Pair("@save_forward", rule.SaveForward), New Pair("@save_to", rule.SaveToFolder), New Pair("@Enable_SaveTo", rule.EnableSaveTo), New Pair("@reply", rule.Reply), New Pair("@return", rule.Return), New Pair("@returnMessage", rule.ReturnMessage), New Pair("@Enable_Reply", rule.EnableReply))
+            db.DalCommands.ExecuteNonQuery("Insert into [tblrule] ([u_id],[name],[enabled],[use_next],[refuse],[enable_forward],[forward],[save_forward],[save_to],[Enable_SaveTo],[reply],[Enable_Reply],[return],returnMessage) values(@u_id,@name,@enabled,@use_next,@refuse,@enable_forward,@forward,@save_forward,@save_to,@Enable_SaveTo,@reply,@Enable_Reply,@return,@returnMessage)", CommandType.Text, New Pair("@u_id", UserID), New Pair("@name", rule.Name), New Pair("@enabled", rule.Enabled), New Pair("@use_next", rule.UseNext), New Pair("@refuse", rule.Refuse), New Pair("@enable_forward", rule.EnableForward), New Pair("@forward", rule.Forward), New Pair("@save_forward", rule.SaveForward), New Pair("@save_to", rule.SaveToFolder), New Pair("@Enable_SaveTo", rule.EnableSaveTo), New Pair("@reply", rule.Reply), New Pair("@return", rule.Return), New Pair("@returnMessage", rule.ReturnMessage), New Pair("@Enable_Reply", rule.EnableReply))
             ' The user's highest rule id is taken as the id of the new rule.
-            ruleid = pi.GetValue("select top 1 id from tblRule where u_id=" & UserID & " order by id desc")
+            ruleid = db.GetValue("select top 1 id from tblRule where u_id=" & UserID & " order by id desc")
             ' The new rule's order_no starts equal to its id.
-            pi.DalCommands.ExecuteNonQuery("update tblRule set order_no=id where id=" & ruleid)
+            db.DalCommands.ExecuteNonQuery("update tblRule set order_no=id where id=" & ruleid)
         End If
         ' Disabled conditions are stored too, with their text, so they come back filled in on the
         ' next edit. The size condition is in the list only when a numeric value was given.
         For i = 0 To rulelist.Count - 1
             ri = CType(rulelist.Item(i), RuleInfo)
-            pi.DalCommands.ExecuteNonQuery("Insert into [tblruleinfo] ([rule_id],[Field_type],[relation],[field_value],[must_q],[Enabled]) values(@rule_id,@Field_type,@relation,@field_value,@must_q,@Enabled)", CommandType.Text, New Pair("@rule_id", ruleid), New Pair("@Field_type", ri.FieldType), New Pair("@relation", ri.Relation), New Pair("@field_value", ri.Value), New Pair("@must_q", Not ri.Ignore), New Pair("@Enabled", ri.Enabled))
+            db.DalCommands.ExecuteNonQuery("Insert into [tblruleinfo] ([rule_id],[Field_type],[relation],[field_value],[must_q],[Enabled]) values(@rule_id,@Field_type,@relation,@field_value,@must_q,@Enabled)", CommandType.Text, New Pair("@rule_id", ruleid), New Pair("@Field_type", ri.FieldType), New Pair("@relation", ri.Relation), New Pair("@field_value", ri.Value), New Pair("@must_q", Not ri.Ignore), New Pair("@Enabled", ri.Enabled))
         Next
         rulelist = Nothing
         Response.Redirect("filter.aspx")

@@ -71,18 +71,18 @@ Partial Public Class Inbox
         End If
 
         Dim sSql As String
-        If _Folder = 0 Then
+        If _Folder = BrisaTo.SysFolders.Inbox Then
             Me.lblForldName.Text = Me.GetFieldValue("INBOX")
 
             sSql = "select * from tblMail where u_id=" & UserID
         Else
-            If _Folder = -1 Then
+            If _Folder = BrisaTo.SysFolders.Draft Then
                 Me.lblForldName.Text = Me.GetFieldValue("DRAFT")
-            ElseIf (_Folder = -2) Then
+            ElseIf (_Folder = BrisaTo.SysFolders.Outbox) Then
                 Me.lblForldName.Text = Me.GetFieldValue("OUTBOX")
-            ElseIf (_Folder = -3) Then
+            ElseIf (_Folder = BrisaTo.SysFolders.Deleted) Then
                 Me.lblForldName.Text = Me.GetFieldValue("DELETED")
-            ElseIf (_Folder = -4) Then
+            ElseIf (_Folder = BrisaTo.SysFolders.Trash) Then
                 Me.lblForldName.Text = Me.GetFieldValue("TRASH")
             Else
                 dt = db.GetTable("select folder_name from tblUserFolder where id=" & _Folder & " and u_id=" & UserID)
@@ -209,10 +209,10 @@ Partial Public Class Inbox
                 ltrMail.Text &= "&nbsp;"
             End If
             ltrMail.Text &= "</td><td>"
-            If _Folder <> -2 Then
+            If _Folder <> BrisaTo.SysFolders.Outbox Then
                 ltrMail.Text &= "<a href=# title=""" & sNewMail & """ onclick=""sendTo('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(row.FromName)) & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(row.FromAddress)) & "');"">"
             End If
-            If _Folder <> -2 Then
+            If _Folder <> BrisaTo.SysFolders.Outbox Then
                 If row.FromName = "" Then
                     ltrMail.Text &= Server.HtmlEncode(row.FromAddress)
                 Else
@@ -269,7 +269,7 @@ Partial Public Class Inbox
             ids = Request.Form("id").Split(","c)
         End If
         ' folder.aspx posts Empty with no folder list, so the list is read only for a move.
-        Dim target As Long = -3
+        Dim target As Long = BrisaTo.SysFolders.Deleted
         If Act = "move" Then target = CLng(toFolder.SelectedValue)
         For Each s As String In ids
             For Each r As DataRow In db.GetTable(sql, CommandType.Text, New Pair("@u_id", UserID), New Pair("@folder_id", _Folder), New Pair("@id", CLng(s))).Rows
@@ -351,7 +351,7 @@ Partial Public Class Inbox
             p.FromAddress = "none"
             p.Size = 0
             dr.Delete()
-        ElseIf Not IsDBNull(dr("title")) And _Folder <> -2 Then
+        ElseIf Not IsDBNull(dr("title")) And _Folder <> BrisaTo.SysFolders.Outbox Then
             p.Subject = dr("title")
             If p.Subject.Trim = "" Then
                 p.Subject = Me.GetFieldValue("NO_SUBJECT")
@@ -422,7 +422,7 @@ Partial Public Class Inbox
             p.FromName = "none"
             p.FromAddress = "none"
             p.Size = 0
-        ElseIf Not IsDBNull(dr("title")) And _Folder <> -2 Then
+        ElseIf Not IsDBNull(dr("title")) And _Folder <> BrisaTo.SysFolders.Outbox Then
             p.Subject = dr("title")
             If p.Subject.Trim = "" Then
                 p.Subject = Me.GetFieldValue("NO_SUBJECT")
