@@ -77,7 +77,7 @@ Public Class Login
             .Items.Add(New ListItem(LangStr.GetFieldValue("system_admin"), 2))
         End With
 
-        If CBool(Not Request.Cookies("brisato_user") Is Nothing) Then
+        If Not Request.Cookies("brisato_user") Is Nothing Then
             Me.txtUser.Text = Request.Cookies("brisato_user").Value
             Try
                 cboUserType.SelectedValue = Request.Cookies("user_type").Value
@@ -99,7 +99,7 @@ Public Class Login
     Private Sub PostData()
         ' Put user code to initialize the page here
         Dim sUser As String = Globals.myRequest("txtuser")
-        Dim cbv As String
+        Dim vcode As String
         Dim strPass As String
         Dim strPage As String
         Dim rsTmp As DataTable
@@ -122,15 +122,15 @@ Public Class Login
             Exit Sub
         End If
         If Globals.GetAppSetting("enable_verifycode", "1") = "1" Then
-            cbv = Globals.myRequest("txtVerifyCode")
+            vcode = Globals.myRequest("txtVerifyCode")
 
-            If cbv = "" Then
+            If vcode = "" Then
                 Globals.EndOut(LangStr.GetFieldValue("verifycode_req"))
 
             ElseIf Session("_verifycode") = "" Then
                 Globals.EndOut(LangStr.GetFieldValue("vc_session_out"))
 
-            ElseIf CStr(Session("_verifycode")).ToLower() <> cbv.ToLower() Then
+            ElseIf CStr(Session("_verifycode")).ToLower() <> vcode.ToLower() Then
                 Globals.EndOut(LangStr.GetFieldValue("verifycode_error"))
             End If
             ' A solved code serves one post: the next one needs a new image.

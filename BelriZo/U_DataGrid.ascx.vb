@@ -169,7 +169,7 @@ Public Class UGrid
             ' Collection is one-based, so the extra columns are stored as cols_1 to cols_n. The
             ' restore loop counts the same way.
             For i = 1 To _Cols.Count
-                Me.ViewState.Add("cols_" & i, DirectCast(_Cols.Item(i), DataGridColumn))
+                Me.ViewState.Add("cols_" & i, _Cols.Item(i))
             Next
 
             Me.ViewState.Add("colstyle_cnt", _ColStyles.Count)
@@ -179,11 +179,8 @@ Public Class UGrid
             For i = 0 To _ColStyles.Count - 1
                 ColStyle = _ColStyles(i)
                 Me.ViewState.Add("colstyle_" & i & "_colindex", ColStyle.ColIndex)
-                ColStyle = _ColStyles(i)
                 Me.ViewState.Add("colstyle_" & i & "_colname", ColStyle.ColName)
-                ColStyle = _ColStyles(i)
                 Me.ViewState.Add("colstyle_" & i & "_FormatFieldsIndex", ColStyle.FormatFieldsIndex)
-                ColStyle = _ColStyles(i)
                 Me.ViewState.Add("colstyle_" & i & "_FormatString", ColStyle.FormatString)
             Next
 
@@ -249,7 +246,7 @@ Public Class UGrid
 
         iRecordCount = ds.Tables(0).Rows.Count
         ' For example, 45 rows with PageSize 20 give 3 pages. No rows give 0 pages.
-        PageCount = Math.Ceiling(iRecordCount * 1 / PageSize)
+        PageCount = Math.Ceiling(iRecordCount / PageSize)
 
         DataGrid1.VirtualItemCount = ds.Tables(0).Rows.Count
 
@@ -473,8 +470,7 @@ Public Class UGrid
                 Next
 
                 ' ColIndex counts all cells of the row, including the automatic columns.
-                Cell = e.Item.Cells(_ColStyles(i).colindex)
-                ColStyle = _ColStyles(i)
+                Cell = e.Item.Cells(ColStyle.ColIndex)
                 Cell.Text = String.Format(ColStyle.FormatString, Values)
             Next
         End If
