@@ -71,7 +71,6 @@ Public Class Domains
         End With
 
         DataGrid1.PageSize = 25
-        cs = New UGrid.ColStyle
         DataGrid1.Visible = True
         DataGrid1.SQLStr = sql
         If Page.IsPostBack Then DataGrid1.BindData()

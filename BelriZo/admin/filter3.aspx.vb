@@ -1,3 +1,4 @@
+Imports BrisaTo.Filter
 Public Class filter3
     Inherits BelriZo.PageBaseAdmin
 
@@ -147,36 +148,36 @@ Public Class filter3
             If table.Rows(i)("info_enabled") Then
                 Dim s1, s2, s3 As String
                 Select Case CInt(table.Rows(i)("field_type"))
-                    Case 0 : s1 = GetFieldValue("MAIL_FROM")
-                    Case 1 : s1 = GetFieldValue("MAIL_TO")
-                    Case 3 : s1 = GetFieldValue("MAIL_SIZE")
-                    Case 2 : s1 = GetFieldValue("MAIL_SUBJECT")
-                    Case 4 : s1 = GetFieldValue("ATTACHMENT_NAME")
-                    Case 6 : s1 = GetFieldValue("MAIL_BODY")
-                    Case 5 : s1 = GetFieldValue("MAIL_SENDER")
+                    Case RuleInfo.FieldTypes.From : s1 = GetFieldValue("MAIL_FROM")
+                    Case RuleInfo.FieldTypes.Reciever : s1 = GetFieldValue("MAIL_TO")
+                    Case RuleInfo.FieldTypes.Size : s1 = GetFieldValue("MAIL_SIZE")
+                    Case RuleInfo.FieldTypes.Subject : s1 = GetFieldValue("MAIL_SUBJECT")
+                    Case RuleInfo.FieldTypes.AttachName : s1 = GetFieldValue("ATTACHMENT_NAME")
+                    Case RuleInfo.FieldTypes.BodyText : s1 = GetFieldValue("MAIL_BODY")
+                    Case RuleInfo.FieldTypes.Sender : s1 = GetFieldValue("MAIL_SENDER")
                     Case Else : s1 = GetFieldValue("INVALID_CONDITION")
                 End Select
                 Select Case CInt(table.Rows(i)("relation"))
-                    Case 4 : s2 = GetFieldValue("BEGIN_AS")
-                    Case 5 : s2 = GetFieldValue("END_AS")
-                    Case 2 : s2 = GetFieldValue("EQUAL")
-                    Case 0 : s2 = GetFieldValue("INCLUDE")
-                    Case 6 : s2 = GetFieldValue("LESS_THAN")
-                    Case 7 : s2 = GetFieldValue("NOT_LESS_THAN")
-                    Case 3 : s2 = GetFieldValue("NOT_EQUAL")
-                    Case 1 : s2 = GetFieldValue("NOT_INCLUDE")
-                    Case 8 : s2 = GetFieldValue("MATCH_REGEX")
-                    Case 9 : s2 = GetFieldValue("NOT_MATCH_REGEX")
+                    Case RuleInfo.RelationType.BeginAs : s2 = GetFieldValue("BEGIN_AS")
+                    Case RuleInfo.RelationType.EndAs : s2 = GetFieldValue("END_AS")
+                    Case RuleInfo.RelationType.Equal : s2 = GetFieldValue("EQUAL")
+                    Case RuleInfo.RelationType.Include : s2 = GetFieldValue("INCLUDE")
+                    Case RuleInfo.RelationType.LessThan : s2 = GetFieldValue("LESS_THAN")
+                    Case RuleInfo.RelationType.NotLessThan : s2 = GetFieldValue("NOT_LESS_THAN")
+                    Case RuleInfo.RelationType.UnEqual : s2 = GetFieldValue("NOT_EQUAL")
+                    Case RuleInfo.RelationType.UnInclude : s2 = GetFieldValue("NOT_INCLUDE")
+                    Case RuleInfo.RelationType.IsRegex : s2 = GetFieldValue("MATCH_REGEX")
+                    Case RuleInfo.RelationType.IsNotRegex : s2 = GetFieldValue("NOT_MATCH_REGEX")
                     Case Else : s2 = GetFieldValue("INVALID_RELATION")
                 End Select
                 s3 = Server.HtmlEncode(table.Rows(i)("field_value"))
                 ' Conditions are joined with AND. The first one gets only indentation.
                 condition = condition & IIf(Not condition = "", "<br>&nbsp;&nbsp;" & GetFieldValue("AND") & " ", "&nbsp;&nbsp;") & s1 & " " & s2 & " " & s3
                 Select Case CInt(table.Rows(i)("field_type"))
-                    Case 0, 1, 2
+                    Case RuleInfo.FieldTypes.From, RuleInfo.FieldTypes.Reciever, RuleInfo.FieldTypes.Subject
                         ' When must_q is false, the case note is prefixed with NOT.
                         condition = condition & " (" & IIf(table.Rows(i)("must_q"), "", GetFieldValue("NOT") & " ") & GetFieldValue("NOT_IGNORE_CASE") & ")"
-                    Case 3 'Size
+                    Case RuleInfo.FieldTypes.Size
                         condition &= "K"
                     Case Else
 

@@ -78,75 +78,75 @@ Partial Class filter_edit3
                 ' Relation values are 0 to 5, then 8 and 9. Button1_Click saves the selected value
                 ' as the relation, and Page_Load selects it again on load, so the six condition
                 ' lists must keep the same values.
-                .Items.Add(New ListItem(Me.GetFieldValue("INCLUDE"), 0))
-                .Items.Add(New ListItem(Me.GetFieldValue("NOT_INCLUDE"), 1))
-                .Items.Add(New ListItem(Me.GetFieldValue("EQUAL"), 2))
-                .Items.Add(New ListItem(Me.GetFieldValue("NOT_EQUAL"), 3))
-                .Items.Add(New ListItem(Me.GetFieldValue("BEGIN_AS"), 4))
-                .Items.Add(New ListItem(Me.GetFieldValue("END_AS"), 5))
-                .Items.Add(New ListItem(Me.GetFieldValue("MATCH_REGEX"), 8))
-                .Items.Add(New ListItem(Me.GetFieldValue("NOT_MATCH_REGEX"), 9))
+                .Items.Add(New ListItem(Me.GetFieldValue("INCLUDE"), Filter.RuleInfo.RelationType.Include))
+                .Items.Add(New ListItem(Me.GetFieldValue("NOT_INCLUDE"), Filter.RuleInfo.RelationType.UnInclude))
+                .Items.Add(New ListItem(Me.GetFieldValue("EQUAL"), Filter.RuleInfo.RelationType.Equal))
+                .Items.Add(New ListItem(Me.GetFieldValue("NOT_EQUAL"), Filter.RuleInfo.RelationType.UnEqual))
+                .Items.Add(New ListItem(Me.GetFieldValue("BEGIN_AS"), Filter.RuleInfo.RelationType.BeginAs))
+                .Items.Add(New ListItem(Me.GetFieldValue("END_AS"), Filter.RuleInfo.RelationType.EndAs))
+                .Items.Add(New ListItem(Me.GetFieldValue("MATCH_REGEX"), Filter.RuleInfo.RelationType.IsRegex))
+                .Items.Add(New ListItem(Me.GetFieldValue("NOT_MATCH_REGEX"), Filter.RuleInfo.RelationType.IsNotRegex))
             End With
 
             With Me.cboReceiverRel
                 .Items.Clear()
-                .Items.Add(New ListItem(Me.GetFieldValue("INCLUDE"), 0))
-                .Items.Add(New ListItem(Me.GetFieldValue("NOT_INCLUDE"), 1))
-                .Items.Add(New ListItem(Me.GetFieldValue("EQUAL"), 2))
-                .Items.Add(New ListItem(Me.GetFieldValue("NOT_EQUAL"), 3))
-                .Items.Add(New ListItem(Me.GetFieldValue("BEGIN_AS"), 4))
-                .Items.Add(New ListItem(Me.GetFieldValue("END_AS"), 5))
-                .Items.Add(New ListItem(Me.GetFieldValue("MATCH_REGEX"), 8))
-                .Items.Add(New ListItem(Me.GetFieldValue("NOT_MATCH_REGEX"), 9))
+                .Items.Add(New ListItem(Me.GetFieldValue("INCLUDE"), Filter.RuleInfo.RelationType.Include))
+                .Items.Add(New ListItem(Me.GetFieldValue("NOT_INCLUDE"), Filter.RuleInfo.RelationType.UnInclude))
+                .Items.Add(New ListItem(Me.GetFieldValue("EQUAL"), Filter.RuleInfo.RelationType.Equal))
+                .Items.Add(New ListItem(Me.GetFieldValue("NOT_EQUAL"), Filter.RuleInfo.RelationType.UnEqual))
+                .Items.Add(New ListItem(Me.GetFieldValue("BEGIN_AS"), Filter.RuleInfo.RelationType.BeginAs))
+                .Items.Add(New ListItem(Me.GetFieldValue("END_AS"), Filter.RuleInfo.RelationType.EndAs))
+                .Items.Add(New ListItem(Me.GetFieldValue("MATCH_REGEX"), Filter.RuleInfo.RelationType.IsRegex))
+                .Items.Add(New ListItem(Me.GetFieldValue("NOT_MATCH_REGEX"), Filter.RuleInfo.RelationType.IsNotRegex))
 
             End With
 
             With Me.cboSubjectRel
                 .Items.Clear()
-                .Items.Add(New ListItem(Me.GetFieldValue("INCLUDE"), 0))
-                .Items.Add(New ListItem(Me.GetFieldValue("NOT_INCLUDE"), 1))
-                .Items.Add(New ListItem(Me.GetFieldValue("EQUAL"), 2))
-                .Items.Add(New ListItem(Me.GetFieldValue("NOT_EQUAL"), 3))
-                .Items.Add(New ListItem(Me.GetFieldValue("BEGIN_AS"), 4))
-                .Items.Add(New ListItem(Me.GetFieldValue("END_AS"), 5))
-                .Items.Add(New ListItem(Me.GetFieldValue("MATCH_REGEX"), 8))
-                .Items.Add(New ListItem(Me.GetFieldValue("NOT_MATCH_REGEX"), 9))
+                .Items.Add(New ListItem(Me.GetFieldValue("INCLUDE"), Filter.RuleInfo.RelationType.Include))
+                .Items.Add(New ListItem(Me.GetFieldValue("NOT_INCLUDE"), Filter.RuleInfo.RelationType.UnInclude))
+                .Items.Add(New ListItem(Me.GetFieldValue("EQUAL"), Filter.RuleInfo.RelationType.Equal))
+                .Items.Add(New ListItem(Me.GetFieldValue("NOT_EQUAL"), Filter.RuleInfo.RelationType.UnEqual))
+                .Items.Add(New ListItem(Me.GetFieldValue("BEGIN_AS"), Filter.RuleInfo.RelationType.BeginAs))
+                .Items.Add(New ListItem(Me.GetFieldValue("END_AS"), Filter.RuleInfo.RelationType.EndAs))
+                .Items.Add(New ListItem(Me.GetFieldValue("MATCH_REGEX"), Filter.RuleInfo.RelationType.IsRegex))
+                .Items.Add(New ListItem(Me.GetFieldValue("NOT_MATCH_REGEX"), Filter.RuleInfo.RelationType.IsNotRegex))
             End With
 
             With Me.cboAttachNameRel
                 .Items.Clear()
-                .Items.Add(New ListItem(Me.GetFieldValue("INCLUDE"), 0))
-                .Items.Add(New ListItem(Me.GetFieldValue("NOT_INCLUDE"), 1))
-                .Items.Add(New ListItem(Me.GetFieldValue("EQUAL"), 2))
-                .Items.Add(New ListItem(Me.GetFieldValue("NOT_EQUAL"), 3))
-                .Items.Add(New ListItem(Me.GetFieldValue("BEGIN_AS"), 4))
-                .Items.Add(New ListItem(Me.GetFieldValue("END_AS"), 5))
-                .Items.Add(New ListItem(Me.GetFieldValue("MATCH_REGEX"), 8))
-                .Items.Add(New ListItem(Me.GetFieldValue("NOT_MATCH_REGEX"), 9))
+                .Items.Add(New ListItem(Me.GetFieldValue("INCLUDE"), Filter.RuleInfo.RelationType.Include))
+                .Items.Add(New ListItem(Me.GetFieldValue("NOT_INCLUDE"), Filter.RuleInfo.RelationType.UnInclude))
+                .Items.Add(New ListItem(Me.GetFieldValue("EQUAL"), Filter.RuleInfo.RelationType.Equal))
+                .Items.Add(New ListItem(Me.GetFieldValue("NOT_EQUAL"), Filter.RuleInfo.RelationType.UnEqual))
+                .Items.Add(New ListItem(Me.GetFieldValue("BEGIN_AS"), Filter.RuleInfo.RelationType.BeginAs))
+                .Items.Add(New ListItem(Me.GetFieldValue("END_AS"), Filter.RuleInfo.RelationType.EndAs))
+                .Items.Add(New ListItem(Me.GetFieldValue("MATCH_REGEX"), Filter.RuleInfo.RelationType.IsRegex))
+                .Items.Add(New ListItem(Me.GetFieldValue("NOT_MATCH_REGEX"), Filter.RuleInfo.RelationType.IsNotRegex))
             End With
 
             With Me.cboBodyTextRel
                 .Items.Clear()
-                .Items.Add(New ListItem(Me.GetFieldValue("INCLUDE"), 0))
-                .Items.Add(New ListItem(Me.GetFieldValue("NOT_INCLUDE"), 1))
-                .Items.Add(New ListItem(Me.GetFieldValue("EQUAL"), 2))
-                .Items.Add(New ListItem(Me.GetFieldValue("NOT_EQUAL"), 3))
-                .Items.Add(New ListItem(Me.GetFieldValue("BEGIN_AS"), 4))
-                .Items.Add(New ListItem(Me.GetFieldValue("END_AS"), 5))
-                .Items.Add(New ListItem(Me.GetFieldValue("MATCH_REGEX"), 8))
-                .Items.Add(New ListItem(Me.GetFieldValue("NOT_MATCH_REGEX"), 9))
+                .Items.Add(New ListItem(Me.GetFieldValue("INCLUDE"), Filter.RuleInfo.RelationType.Include))
+                .Items.Add(New ListItem(Me.GetFieldValue("NOT_INCLUDE"), Filter.RuleInfo.RelationType.UnInclude))
+                .Items.Add(New ListItem(Me.GetFieldValue("EQUAL"), Filter.RuleInfo.RelationType.Equal))
+                .Items.Add(New ListItem(Me.GetFieldValue("NOT_EQUAL"), Filter.RuleInfo.RelationType.UnEqual))
+                .Items.Add(New ListItem(Me.GetFieldValue("BEGIN_AS"), Filter.RuleInfo.RelationType.BeginAs))
+                .Items.Add(New ListItem(Me.GetFieldValue("END_AS"), Filter.RuleInfo.RelationType.EndAs))
+                .Items.Add(New ListItem(Me.GetFieldValue("MATCH_REGEX"), Filter.RuleInfo.RelationType.IsRegex))
+                .Items.Add(New ListItem(Me.GetFieldValue("NOT_MATCH_REGEX"), Filter.RuleInfo.RelationType.IsNotRegex))
             End With
 
             With Me.cboSenderRel
                 .Items.Clear()
-                .Items.Add(New ListItem(Me.GetFieldValue("INCLUDE"), 0))
-                .Items.Add(New ListItem(Me.GetFieldValue("NOT_INCLUDE"), 1))
-                .Items.Add(New ListItem(Me.GetFieldValue("EQUAL"), 2))
-                .Items.Add(New ListItem(Me.GetFieldValue("NOT_EQUAL"), 3))
-                .Items.Add(New ListItem(Me.GetFieldValue("BEGIN_AS"), 4))
-                .Items.Add(New ListItem(Me.GetFieldValue("END_AS"), 5))
-                .Items.Add(New ListItem(Me.GetFieldValue("MATCH_REGEX"), 8))
-                .Items.Add(New ListItem(Me.GetFieldValue("NOT_MATCH_REGEX"), 9))
+                .Items.Add(New ListItem(Me.GetFieldValue("INCLUDE"), Filter.RuleInfo.RelationType.Include))
+                .Items.Add(New ListItem(Me.GetFieldValue("NOT_INCLUDE"), Filter.RuleInfo.RelationType.UnInclude))
+                .Items.Add(New ListItem(Me.GetFieldValue("EQUAL"), Filter.RuleInfo.RelationType.Equal))
+                .Items.Add(New ListItem(Me.GetFieldValue("NOT_EQUAL"), Filter.RuleInfo.RelationType.UnEqual))
+                .Items.Add(New ListItem(Me.GetFieldValue("BEGIN_AS"), Filter.RuleInfo.RelationType.BeginAs))
+                .Items.Add(New ListItem(Me.GetFieldValue("END_AS"), Filter.RuleInfo.RelationType.EndAs))
+                .Items.Add(New ListItem(Me.GetFieldValue("MATCH_REGEX"), Filter.RuleInfo.RelationType.IsRegex))
+                .Items.Add(New ListItem(Me.GetFieldValue("NOT_MATCH_REGEX"), Filter.RuleInfo.RelationType.IsNotRegex))
             End With
 
             ''控制
@@ -161,10 +161,10 @@ Partial Class filter_edit3
             ''保存（文件夹）
             With Me.cboSaveToFolder
                 .Items.Clear()
-                .Items.Add(New ListItem(Me.GetFieldValue("INBOX"), 0))
+                .Items.Add(New ListItem(Me.GetFieldValue("INBOX"), SysFolders.Inbox))
                 ' 0, -3 and -4 are the only folder values this page offers and saves.
-                .Items.Add(New ListItem(Me.GetFieldValue("DELETED"), -3))
-                .Items.Add(New ListItem(Me.GetFieldValue("TRASH"), -4))
+                .Items.Add(New ListItem(Me.GetFieldValue("DELETED"), SysFolders.Deleted))
+                .Items.Add(New ListItem(Me.GetFieldValue("TRASH"), SysFolders.Trash))
             End With
 
             ''不是新增，修改的话.................
@@ -180,7 +180,6 @@ Partial Class filter_edit3
                 If dt.Rows.Count > 0 Then ''首先读入基本信息
 
                     mblnIsEdit = True
-                    mlngRuleID = mlngRuleID
                     Dim mintCount As Integer = 0
 
                     ' The boolean columns are assigned directly to Checked, so they are expected
@@ -213,7 +212,7 @@ Partial Class filter_edit3
                         ' Button1_Click writes into Field_type. Otherwise a saved condition will
                         ' not come back into its own controls.
                         Select Case CInt(dt.Rows(mintCount).Item("field_type"))
-                            Case 0 ''发件人......
+                            Case Filter.RuleInfo.FieldTypes.From ''发件人......
                                 Me.chkFromEnabled.Checked = dt.Rows(mintCount)("enabled2")
                                 Me.txtFromValue.Text = Globals.CheckNull(dt.Rows(mintCount)("field_value"))
                                 ' The stored relation must be one of the values added to the list
@@ -222,13 +221,13 @@ Partial Class filter_edit3
                                 Me.cboFromRel.SelectedValue = dt.Rows(mintCount)("relation")
                                 Me.chkFromMatch.Checked = dt.Rows(mintCount)("must_q")
 
-                            Case 4 ''附件名
+                            Case Filter.RuleInfo.FieldTypes.AttachName ''附件名
                                 Me.chkAttachnameEnabled.Checked = dt.Rows(mintCount)("enabled2")
                                 Me.txtAttachNameValue.Text = Globals.CheckNull(dt.Rows(mintCount)("field_value"))
                                 Me.cboAttachNameRel.SelectedValue = dt.Rows(mintCount)("relation")
                                 Me.chkAttachnameMatch.Checked = dt.Rows(mintCount)("must_q")
 
-                            Case 1 ''收件人
+                            Case Filter.RuleInfo.FieldTypes.Reciever ''收件人
                                 Me.chkReceiverEnabled.Checked = dt.Rows(mintCount)("enabled2")
                                 Me.txtReceiverValue.Text = Globals.CheckNull(dt.Rows(mintCount)("field_value"))
                                 Me.cboReceiverRel.SelectedValue = dt.Rows(mintCount)("relation")
@@ -236,24 +235,24 @@ Partial Class filter_edit3
 
                             ' The size row sets no match checkbox, because its must_q value is
                             ' never read back.
-                            Case 3  ''大小                                  
+                            Case Filter.RuleInfo.FieldTypes.Size  ''大小                                  
                                 Me.chkSizeEnabled.Checked = dt.Rows(mintCount)("enabled2")
                                 Me.txtSizeValue.Text = Globals.CheckNull(dt.Rows(mintCount)("field_value"))
                                 Me.cboSizeRel.SelectedValue = dt.Rows(mintCount)("relation")
 
-                            Case 2  ''主题
+                            Case Filter.RuleInfo.FieldTypes.Subject  ''主题
                                 Me.chkSubjectEnabled.Checked = dt.Rows(mintCount)("enabled2")
                                 Me.txtSubjectValue.Text = Globals.CheckNull(dt.Rows(mintCount)("field_value"))
                                 Me.cboSubjectRel.SelectedValue = dt.Rows(mintCount)("relation")
                                 Me.chkSubjectMatch.Checked = dt.Rows(mintCount)("must_q")
 
-                            Case 6  ''内容文本
+                            Case Filter.RuleInfo.FieldTypes.BodyText  ''内容文本
                                 Me.chkBodyTextEnabled.Checked = dt.Rows(mintCount)("enabled2")
                                 Me.txtBodyTextValue.Text = Globals.CheckNull(dt.Rows(mintCount)("field_value"))
                                 Me.cboBodyTextRel.SelectedValue = dt.Rows(mintCount)("relation")
                                 Me.chkBodyTextMatch.Checked = dt.Rows(mintCount)("must_q")
 
-                            Case 5 ''发件人（sender）
+                            Case Filter.RuleInfo.FieldTypes.Sender ''发件人（sender）
                                 Me.chkSenderEnabled.Checked = dt.Rows(mintCount)("enabled2")
                                 Me.txtSenderValue.Text = Globals.CheckNull(dt.Rows(mintCount)("field_value"))
                                 Me.cboSenderRel.SelectedValue = dt.Rows(mintCount)("relation")

@@ -148,7 +148,6 @@ Partial Class filter_edit_sys2
 
                 If dt.Rows.Count > 0 Then
                     isEditRule = True
-                    ruleID = ruleID
                     With dt
                         Dim i As Integer = 0
                         ' Rule-level settings are read once from the first row, since every row
@@ -169,38 +168,38 @@ Partial Class filter_edit_sys2
 ' body. Unknown codes are skipped. A later row with the same code overwrites the earlier one.
 RePoint:
                         Select Case CInt(.Rows(i).Item("field_type"))
-                            Case 0 'fromrule
+                            Case RuleInfo.FieldTypes.From 'fromrule
                                 Me.chkFromEnabled.Checked = CBool(.Rows(i).Item("enabled2"))
                                 Me.txtFromValue.Text = CheckNull(.Rows(i).Item("field_value"))
                                 Me.cboFromRel.SelectedValue = .Rows(i).Item("relation")
                                 Me.chkFromMatch.Checked = CBool(.Rows(i).Item("must_q"))
-                            Case 4 'attchmentname
+                            Case RuleInfo.FieldTypes.AttachName 'attchmentname
                                 Me.chkAttachnameEnabled.Checked = CBool(.Rows(i).Item("enabled2"))
                                 Me.txtAttachNameValue.Text = CheckNull(.Rows(i).Item("field_value"))
                                 Me.cboAttachNameRel.SelectedValue = .Rows(i).Item("relation")
                                 Me.chkAttachnameMatch.Checked = CBool(.Rows(i).Item("must_q"))
-                            Case 1 'receiver 
+                            Case RuleInfo.FieldTypes.Reciever 'receiver 
                                 Me.chkReceiverEnabled.Checked = CBool(.Rows(i).Item("enabled2"))
                                 Me.txtReceiverValue.Text = CheckNull(.Rows(i).Item("field_value"))
                                 Me.cboReceiverRel.SelectedValue = .Rows(i).Item("relation")
                                 Me.chkReceiverMatch.Checked = CBool(.Rows(i).Item("must_q"))
-                            Case 3 'size
+                            Case RuleInfo.FieldTypes.Size 'size
                                 Me.chkSizeEnabled.Checked = CBool(.Rows(i).Item("enabled2"))
                                 Me.txtSizeValue.Text = CheckNull(.Rows(i).Item("field_value"))
                                 ' Size has no match checkbox, so must_q is not read for it.
                                 Me.cboSizeRel.SelectedValue = .Rows(i).Item("relation")
-                            Case 2 'subject
+                            Case RuleInfo.FieldTypes.Subject 'subject
                                 Me.chkSubjectEnabled.Checked = CBool(.Rows(i).Item("enabled2"))
                                 Me.txtSubjectValue.Text = CheckNull(.Rows(i).Item("field_value"))
                                 Me.cboSubjectRel.SelectedValue = .Rows(i).Item("relation")
                                 Me.chkSubjectMatch.Checked = CBool(.Rows(i).Item("must_q"))
-                            Case 6 '"正文"
+                            Case RuleInfo.FieldTypes.BodyText '"正文"
                                 'bodytext
                                 Me.chkBodyTextEnabled.Checked = CBool(.Rows(i).Item("enabled2"))
                                 Me.txtBodyTextValue.Text = CheckNull(.Rows(i).Item("field_value"))
                                 Me.cboBodyTextRel.SelectedValue = .Rows(i).Item("relation")
                                 Me.chkBodyTextMatch.Checked = CBool(.Rows(i).Item("must_q"))
-                            Case 5 'sender
+                            Case RuleInfo.FieldTypes.Sender 'sender
                                 Me.chkSenderEnabled.Checked = CBool(.Rows(i).Item("enabled2"))
                                 Me.txtSenderValue.Text = CheckNull(.Rows(i).Item("field_value"))
                                 Me.cboSenderRel.SelectedValue = .Rows(i).Item("relation")
@@ -269,7 +268,7 @@ RePoint:
         'From
         info.Value = Me.txtFromValue.Text.Trim
         info.Enabled = Me.chkFromEnabled.Checked
-        info.FieldType = 0
+        info.FieldType = RuleInfo.FieldTypes.From
         info.Relation = Me.cboFromRel.SelectedValue
         ' Ignore is the inverse of the match checkbox. It is inverted again into must_q on insert,
         ' so the checkbox round-trips unchanged.
@@ -280,7 +279,7 @@ RePoint:
         info = New BrisaTo.Filter.RuleInfo
         info.Value = Me.txtReceiverValue.Text.Trim
         info.Enabled = Me.chkReceiverEnabled.Checked
-        info.FieldType = 1
+        info.FieldType = RuleInfo.FieldTypes.Reciever
         info.Relation = Me.cboReceiverRel.SelectedValue
         info.Ignore = Not Me.chkReceiverMatch.Checked
         infoes.Add(info)
@@ -289,7 +288,7 @@ RePoint:
         info = New BrisaTo.Filter.RuleInfo
         info.Value = Me.txtSubjectValue.Text.Trim
         info.Enabled = Me.chkSubjectEnabled.Checked
-        info.FieldType = 2
+        info.FieldType = RuleInfo.FieldTypes.Subject
         info.Relation = Me.cboSubjectRel.SelectedValue
         info.Ignore = Not Me.chkSubjectMatch.Checked
         infoes.Add(info)
@@ -298,7 +297,7 @@ RePoint:
         info = New BrisaTo.Filter.RuleInfo
         info.Value = Me.txtSenderValue.Text.Trim
         info.Enabled = Me.chkSenderEnabled.Checked
-        info.FieldType = 5
+        info.FieldType = RuleInfo.FieldTypes.Sender
         info.Relation = Me.cboSenderRel.SelectedValue
         info.Ignore = Not Me.chkSenderMatch.Checked
         infoes.Add(info)
@@ -307,7 +306,7 @@ RePoint:
         info = New BrisaTo.Filter.RuleInfo
         info.Value = Me.txtBodyTextValue.Text.Trim
         info.Enabled = Me.chkBodyTextEnabled.Checked
-        info.FieldType = 6
+        info.FieldType = RuleInfo.FieldTypes.BodyText
         info.Relation = Me.cboBodyTextRel.SelectedValue
         info.Ignore = Not Me.chkBodyTextMatch.Checked
         infoes.Add(info)
@@ -316,7 +315,7 @@ RePoint:
         info = New BrisaTo.Filter.RuleInfo
         info.Value = Me.txtAttachNameValue.Text.Trim
         info.Enabled = Me.chkAttachnameEnabled.Checked
-        info.FieldType = 4
+        info.FieldType = RuleInfo.FieldTypes.AttachName
         info.Relation = Me.cboAttachNameRel.SelectedValue
         info.Ignore = Not Me.chkAttachnameMatch.Checked
         infoes.Add(info)
@@ -335,7 +334,7 @@ RePoint:
             If Not IsNumeric(info.Value) Then
                 EndOut(GetFieldValue("EDIT_FILTER_CHK_1"))
             Else
-                info.FieldType = 3
+                info.FieldType = RuleInfo.FieldTypes.Size
                 info.Relation = Me.cboSizeRel.SelectedValue
                 info.Ignore = Not Me.chkFromMatch.Checked
                 infoes.Add(info)

@@ -55,7 +55,7 @@ Partial Class Log
             ' Only entries whose third space-separated field equals the LogType name,
             ' case-insensitively, are kept, and their message, the fields after it, is output.
             If d.Length > 2 AndAlso d(2).ToLower = LogType.ToString.ToLower Then
-                sb.Append(String.Join(" ", d, 3, d.Length - 3) + Chr(13) + Chr(10))
+                sb.Append(String.Join(" ", d, 3, d.Length - 3) + vbCrLf)
             End If
             l = sr.ReadLine()
         End While
