@@ -69,10 +69,10 @@ Public Class Disk_Share_Down
         If Not Globals.isFolderName(sUpath) Then
             Globals.EndOut("非法文件名！" & sUpath)
         End If
-        Dim scon As BrisaTo.BrisatoUser
-        scon = New BrisaTo.BrisatoUser(CLng(dstbl.Rows(0)("u_id")))
-        sFpath = scon.Path & "\files\" & sPath & "\" & sUpath
-        scon = Nothing
+        Dim aUser As BrisaTo.BrisatoUser
+        aUser = New BrisaTo.BrisatoUser(CLng(dstbl.Rows(0)("u_id")))
+        sFpath = aUser.Path & "\files\" & sPath & "\" & sUpath
+        aUser = Nothing
 
         sFpath = sFpath.Replace("\\", "\")
         If Not File.Exists(sFpath) Then

@@ -21,8 +21,8 @@ Public Class Disk_main
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim i, j, k As Integer
         Dim act As String
-        Dim FileCopy As Boolean
-        Dim FileSize As Long
+        Dim RefreshFolders As Boolean
+        Dim DiskUsed As Long
         Dim UserSize As Long
         UserSize = Disk.GetSize(UserID)
         If UserSize = 0 Then
@@ -129,7 +129,7 @@ Public Class Disk_main
                     Globals.EndOut(Me.GetFieldValue("FOLDER_EXISTED"))
                 Else
                     Directory.CreateDirectory(FullPath & "\" & NewFolder)
-                    FileCopy = True
+                    RefreshFolders = True
                 End If
                 '新建文本文件
             ElseIf act = "newfile" Then
@@ -150,7 +150,7 @@ Public Class Disk_main
                 Else
                     Dim stream As System.IO.FileStream = File.Create(FullPath & "\" & NewFile)
                     stream.Close()
-                    FileCopy = True
+                    RefreshFolders = True
                 End If
                 '文件夹复制/移动
             ElseIf act = "copy" Or act = "move" Then
@@ -167,7 +167,7 @@ Public Class Disk_main
                 FolderNames = Request.Item("folder")
                 FileNames = Request.Item("file")
                 If act = "copy" And UserSize <> -1 Then
-                    FileSize = Disk.GetUsed(Path)
+                    DiskUsed = Disk.GetUsed(Path)
                 End If
                 If FolderNames <> "" Then
                     Dim u() As String = Split(FolderNames, ",")
@@ -190,13 +190,13 @@ Public Class Disk_main
                             Else
                                 If UserSize <> -1 Then
                                     Try
-                                        Disk.CopyFolder(FullPath + "\" + u(k), TargetPath, UserSize, FileSize)
+                                        Disk.CopyFolder(FullPath + "\" + u(k), TargetPath, UserSize, DiskUsed)
                                     Catch err As Exception
                                         ErrorMsg += "<br>" & err.Message
                                     End Try
                                 Else
                                     Try
-                                        Disk.CopyFolder(FullPath + "\" + u(k), TargetPath, UserSize, FileSize)
+                                        Disk.CopyFolder(FullPath + "\" + u(k), TargetPath, UserSize, DiskUsed)
                                     Catch err As Exception
                                         ErrorMsg += "<br>" & err.Message
                                     End Try
@@ -205,7 +205,7 @@ Public Class Disk_main
                         Catch err As Exception
                             ErrorMsg += "<br>" + Me.GetFieldValue("COPY_MOVE_FOLDER_FAILED") & "(" & u(k) & "): " & err.Message
                         End Try
-                        FileCopy = True
+                        RefreshFolders = True
                     Next
                 End If
                 If FileNames <> "" Then
@@ -224,11 +224,11 @@ Public Class Disk_main
                                     File.Move(FullPath & "\" & u(k), TargetPath & "\" & u(k))
                                 Else
                                     If UserSize <> -1 Then
-                                        If UserSize < FileSize + Disk.GetFileSize(FullPath & "\" & u(k)) Then
+                                        If UserSize < DiskUsed + Disk.GetFileSize(FullPath & "\" & u(k)) Then
                                             ErrorMsg += "<br>" & Me.GetFieldValue("NO_SPACE")
                                         Else
                                             File.Copy(FullPath & "\" & u(k), TargetPath & "\" & u(k))
-                                            FileSize += Disk.GetFileSize(TargetPath & "\" & u(k))
+                                            DiskUsed += Disk.GetFileSize(TargetPath & "\" & u(k))
                                         End If
                                     Else
                                         File.Copy(FullPath & "\" & u(k), TargetPath & "\" & u(k))
@@ -253,7 +253,7 @@ Public Class Disk_main
                         If Globals.isFolderName(u(k)) Then
                             If Directory.Exists(FullPath & "\" & u(k)) Then
                                 Directory.Delete(FullPath & "\" & u(k), True)
-                                FileCopy = True
+                                RefreshFolders = True
                             End If
                         End If
                     Next
@@ -285,7 +285,7 @@ Public Class Disk_main
                             Dim di As New DirectoryInfo(FullPath & "\" & OldFolder)
                             di.MoveTo(FullPath & "\" & NewFolder)
                             di = Nothing
-                            FileCopy = True
+                            RefreshFolders = True
                         Else
                             Globals.EndOut(Me.GetFieldValue("FOLDER_NOT_EXISTED") & "(" & OldFolder & ")")
                         End If
@@ -353,7 +353,7 @@ Public Class Disk_main
         ltrWriter.Text = String.Format(Me.GetFieldValue("DISK_MAIN_INFO"), i, j, Globals.FormatSize(UsedSize)) + "<BR>" + vbCrLf
         ltrWriter.Text += "<script>" + vbCrLf
         ltrWriter.Text += "document.Form1.path.value=""" + ScriptString(curFolderFullName) + """;" + vbCrLf
-        If FileCopy Then ltrWriter.Text += "parent.disk_folder.location.reload();" + vbCrLf
+        If RefreshFolders Then ltrWriter.Text += "parent.disk_folder.location.reload();" + vbCrLf
         ltrWriter.Text += "</script>"
         oDir = Nothing
     End Sub

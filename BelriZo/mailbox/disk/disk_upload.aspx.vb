@@ -21,10 +21,9 @@ Public Class Disk_Upload
 #End Region
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim tPath, oPath As String
-        tPath = ""
+        Dim oPath As String
         oPath = Request("path")
-        Dim fPath = Disk.GetPath(oPath, Path)
+        Disk.GetPath(oPath, Path)
         lblCurPath.Text = Server.HtmlEncode(oPath)
         If Not Page.IsPostBack Then
             lblUTo.Text = GetFieldValue("UPLOAD_FILE_TO")
