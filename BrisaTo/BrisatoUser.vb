@@ -535,17 +535,17 @@ Public Class BrisatoUser
             Dt = SQLConn.GetTable("select [domain],[enabled],[returnerror] from tblDomainCName where CName=@cname", CommandType.Text, New Pair() {New Pair("@cname", Domain)})
             If Dt.Rows.Count > 0 Then
                 Dim Enabled As Boolean = True
-                Dim Error1 As String = ""
+                Dim CNameError As String = ""
                 Domain = Dt.Rows(0).Item("domain")
                 If Dt.Rows(0).Item("Enabled") = False Then
                     Enabled = False
-                    Error1 = Fun.CheckNull(Dt.Rows(0).Item("returnError"))
+                    CNameError = Fun.CheckNull(Dt.Rows(0).Item("returnError"))
                 End If
                 Dt = SQLConn.GetTable("select * from tblUser where email=@email", CommandType.Text, New Pair() {New Pair("@email", TUser & "@" & Domain)})
                 LoadUser(Dt)
                 If _Enabled And Not Enabled Then
                     _Enabled = False
-                    _ReturnError = Error1
+                    _ReturnError = CNameError
                 End If
             Else
                 Throw New Exception("user is not existed")

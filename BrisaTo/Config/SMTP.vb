@@ -286,7 +286,6 @@ Public Class SMTP
             _DNS = Value
         End Set
     End Property
-    Private _II As Integer
     ''' <summary>
     ''' A missing file is not reported here. Load returns False and this result is dropped, so every
     ''' setting keeps its type default (0, False, Nothing, an empty DNS list) rather than the

@@ -48,17 +48,13 @@ Namespace DB
 
         Public Function GetRuleTable(ByVal User As BrisatoUser, ByVal RType As Rule.RuleType) As DataTable
             Dim T As DataTable
-            Dim TableInfo As String
             Select Case RType
                 Case Rule.RuleType.System
                     T = GetTable("select * from tblSysRule where enabled<>0")
-                    TableInfo = "tblSysRuleInfo"
                 Case Rule.RuleType.Domain
-                    TableInfo = "tblDomainRuleInfo"
                     T = GetTable("select * from tblDomainRule where enabled<>0 and domain=@domain", CommandType.Text, New Pair("@domain", User.Domain))
                 Case Rule.RuleType.User
                     T = GetTable("select * from tblRule where enabled<>0 and u_id=" & User.Id)
-                    TableInfo = "tblRuleInfo"
                 Case Else
                     ' Any other rule type is rejected.
                     Throw New Exception("unknow rule type")
@@ -118,10 +114,10 @@ Namespace DB
 
 #Region "New mail"
 
-        Public Sub DeleteMail(ByVal Id As Long, ByVal FolderID As Boolean)
+        Public Sub DeleteMail(ByVal Id As Long, ByVal IsInbox As Boolean)
 
             ' True selects tblmail and False selects tblMail3.
-            ExcuteNonQuery("delete from " & IIf(FolderID, "tblmail", "tblMail3") & " where id=" & Id)
+            ExcuteNonQuery("delete from " & IIf(IsInbox, "tblmail", "tblMail3") & " where id=" & Id)
         End Sub
         Public Function NewMail(ByVal UserID As Long, ByVal Size As Long, ByVal FolderID As Long, ByVal Subject As String, ByVal FromName As String, ByVal FromEmail As String, ByVal Attach As Boolean) As Long
 

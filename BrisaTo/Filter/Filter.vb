@@ -113,38 +113,38 @@ Public Class Filter
         _MessageBodytext = mMessage.BodyText
         _MessageSender = mMessage.Sender
 
-        Dim sre As Short
-        sre = CheckRule2(BrisaTo.Filter.Rule.RuleType.System)
-        If Not sre = 0 Then
+        Dim passResult As Short
+        passResult = CheckRules(BrisaTo.Filter.Rule.RuleType.System)
+        If Not passResult = 0 Then
             mLogWriter.AddLog(Log.LogType.APP, "filtered by system")
             Return -65535
         End If
-        Dim userSaveTo As Long
-        ' CheckRule2 resets mSaveToFolder to -255, so the system pass folder must be saved before
-        ' the domain pass runs. userSaveTo holds the system pass folder here.
-        userSaveTo = mSaveToFolder
-        sre = CheckRule2(BrisaTo.Filter.Rule.RuleType.Domain)
-        If Not sre = 0 Then
+        Dim systemPassFolder As Long
+        ' CheckRules resets mSaveToFolder to -255, so the system pass folder must be saved before
+        ' the domain pass runs.
+        systemPassFolder = mSaveToFolder
+        passResult = CheckRules(BrisaTo.Filter.Rule.RuleType.Domain)
+        If Not passResult = 0 Then
             mLogWriter.AddLog(Log.LogType.APP, "filtered by domain")
             Return -65535
         End If
         ' A system folder beats a domain folder. Example: system -255 and domain -3 gives -3;
         ' system -4 and domain -3 gives -4.
-        If userSaveTo = -255 Then
+        If systemPassFolder = -255 Then
             SysSaveTo = mSaveToFolder
 
         Else
-            SysSaveTo = userSaveTo
+            SysSaveTo = systemPassFolder
         End If
 
         ' Outbound mail skips user rules, so mSaveToFolder keeps the domain pass value.
         If Not mInbound Then
-            sre = 0
+            passResult = 0
         Else
-            sre = CheckRule2(BrisaTo.Filter.Rule.RuleType.User)
+            passResult = CheckRules(BrisaTo.Filter.Rule.RuleType.User)
         End If
 
-        If Not sre = 0 Then
+        If Not passResult = 0 Then
             mLogWriter.AddLog(Log.LogType.APP, "filtered by user")
             Return -65535
 
@@ -160,12 +160,11 @@ Public Class Filter
         Return mSaveToFolder
     End Function
 
-    Private Function CheckRule2(ByVal RType As Rule.RuleType) As Short
+    Private Function CheckRules(ByVal RType As Rule.RuleType) As Short
         Dim DT As DataTable
         Dim Rule As Rule
         Dim RT As DataTable
         Dim X As Integer, Y As Integer
-        Dim CM As New ArrayList
         Dim result As Short = 0
         ' -255 marks that no rule in this pass set a folder.
         mSaveToFolder = -255
@@ -242,7 +241,7 @@ Public Class Filter
                         ' Folders 0, -3 and -4 are accepted from any pass. Any other folder is
                         ' accepted only in a user pass and only if the user owns it; otherwise the
                         ' message goes to 0.
-                        If Rule.SaveToFolder = 0 Or Rule.SaveToFolder = -3 Or Rule.SaveToFolder = -4 Then
+                        If Rule.SaveToFolder = SysFolders.Inbox Or Rule.SaveToFolder = SysFolders.Deleted Or Rule.SaveToFolder = SysFolders.Trash Then
                             mSaveToFolder = Rule.SaveToFolder
                         ElseIf RType = BrisaTo.Filter.Rule.RuleType.User And BrisaTo.DB.BrisatoMail.ExistUserFolder(mUser.Id, Rule.SaveToFolder) Then
                             mSaveToFolder = Rule.SaveToFolder

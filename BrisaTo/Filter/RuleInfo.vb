@@ -94,28 +94,27 @@ Namespace Filter
             Select Case _FieldType
                 Case FieldTypes.AttachName, FieldTypes.BodyText, FieldTypes.From, FieldTypes.Reciever, FieldTypes.Sender, FieldTypes.Subject
                     Dim Pos As Integer
-                    Dim S1 As String = Des
                     If _Ignore Then
-                        Pos = S1.ToLower.IndexOf(StringValue.ToLower)
+                        Pos = Des.ToLower.IndexOf(StringValue.ToLower)
                     Else
-                        Pos = S1.IndexOf(StringValue)
+                        Pos = Des.IndexOf(StringValue)
                     End If
                     Select Case _Relation
                         Case RelationType.BeginAs
                             Return (Pos = 0)
                         Case RelationType.EndAs
-                            Return If(_Ignore, S1.ToLower, S1).EndsWith(If(_Ignore, StringValue.ToLower, StringValue))
+                            Return If(_Ignore, Des.ToLower, Des).EndsWith(If(_Ignore, StringValue.ToLower, StringValue))
                         Case RelationType.Include
                             Return Not (Pos = -1)
                         Case RelationType.UnInclude
                             Return (Pos = -1)
                         Case RelationType.Equal
-                            Return (Pos = 0) And (StringValue.Length = S1.Length)
+                            Return (Pos = 0) And (StringValue.Length = Des.Length)
                         Case RelationType.UnEqual
-                            Return (Pos = -1) Or ((Pos >= 0) And Not (StringValue.Length = S1.Length))
+                            Return (Pos = -1) Or ((Pos >= 0) And Not (StringValue.Length = Des.Length))
                         Case RelationType.IsRegex, RelationType.IsNotRegex
                             Dim R As New Text.RegularExpressions.Regex(StringValue)
-                            If R.IsMatch(S1) Then
+                            If R.IsMatch(Des) Then
                                 Return _Relation = RelationType.IsRegex
                             Else
                                 Return _Relation = RelationType.IsNotRegex

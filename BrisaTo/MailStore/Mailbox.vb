@@ -79,7 +79,7 @@ Namespace MailStore
             End If
             Dim i As Integer
             If mIsTrash Then
-                mSaveToFolder = -4
+                mSaveToFolder = SysFolders.Trash
             Else
                 ' Only ordinary mail runs the recipient's rules. Forwarded, replied and returned
                 ' mail goes to folder 0, so it cannot trigger further rules.
@@ -259,13 +259,13 @@ Namespace MailStore
             End Try
         End Sub
         ''' <summary>
-        ''' Folder 0 is passed to DeleteMail as "no DB". Returns 0 ok, 1 when the record could not
+        ''' For folder 0, DeleteMail is told IsInbox (tblMail). Returns 0 ok, 1 when the record could not
         ''' be created, 2 when the write reported failure (the record is then removed), 3 when the
         ''' user folder is missing, and 5 when writing threw.
         ''' </summary>
         Public Shared Function SaveMail(ByVal Message As BrisaTo.Mime.MimeParser, ByVal Rcpt As BrisatoUser, ByVal Folder As Long, ByRef Err As String, Optional ByVal Header As String = "") As Integer
-            Dim NoDB As Boolean
-            NoDB = (Folder = 0)
+            Dim IsInbox As Boolean
+            IsInbox = (Folder = 0)
             If Not System.IO.Directory.Exists(Rcpt.Path) Then
                 Err = "user folder is not existed/" & Rcpt.Path
                 Return 3
@@ -291,7 +291,7 @@ Namespace MailStore
                     UpdateUserSize(Rcpt.Id, lngMailSize)
                     Return 0
                 Else
-                    DeleteMail(MailID, NoDB)
+                    DeleteMail(MailID, IsInbox)
                     Return 2
                 End If
             Catch ex As Exception

@@ -262,9 +262,8 @@ End Class
 
             Dim _counter As Integer
             Dim TotalSent As Long
-            Dim bytes(255) As Byte
             Dim myBytes(511) As Byte
-            Dim CounterBytes As Integer = 0
+            Dim ServerIndex As Integer = 0
             ' An empty File keeps the MessageFile already set.
             If File <> "" Then
                 _MessageFile = File
@@ -274,9 +273,9 @@ End Class
             Dim Response As String
             _RcptOk = 0
 ReSend:
-            ' CounterBytes is the index of the server being tried. An empty server list throws
+            ' ServerIndex is the index of the server being tried. An empty server list throws
             ' here, outside the handlers below, and Send only logs it.
-            Dim currentServer As SMTPServer = _SMTPServers(CounterBytes)
+            Dim currentServer As SMTPServer = _SMTPServers(ServerIndex)
 
             _sckMail = New System.Net.Sockets.TcpClient
 
@@ -287,8 +286,8 @@ ReSend:
             Catch er As Exception
                 ' Only a failed connect moves on to the next server. Errors after connecting never
                 ' try another server.
-                If CounterBytes < _SMTPServers.Count - 1 Then
-                    CounterBytes += 1
+                If ServerIndex < _SMTPServers.Count - 1 Then
+                    ServerIndex += 1
                     GoTo ReSend
                 Else
                     errMsg = "Connect to " + currentServer.Name + " failed"
@@ -476,7 +475,7 @@ ReSend:
                                                 ' The file is sent as the message body, with a dot
                                                 ' doubled at the start of each line. It must already
                                                 ' be a complete message.
-                                                Using fs As Object = New System.IO.FileStream(_MessageFile, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read)
+                                                Using fs As System.IO.FileStream = New System.IO.FileStream(_MessageFile, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read)
                                                     Dim buffer(_SendBuffer - 1) As Byte
                                                     Dim StartTime As DateTime = Now
                                                     Dim ReadLen As Integer
@@ -635,8 +634,7 @@ Finally1:
         ''' Appends CrLf and encodes with the system default code page.
         ''' </summary>
         Private Sub SendCommand(ByVal Cmd As String)
-            Dim bytes(100) As Byte
-            bytes = System.Text.Encoding.Default.GetBytes(Cmd + ControlChars.CrLf)
+            Dim bytes() As Byte = System.Text.Encoding.Default.GetBytes(Cmd + ControlChars.CrLf)
             _sckMail.GetStream().Write(bytes, 0, bytes.Length)
             WriteLog("C: " + Cmd)
             RaiseEvent ProtocolLog(Cmd)
