@@ -213,7 +213,6 @@ Public Module SQLConn
     Public Function GetIntBySQL(ByVal queryString As String) As Integer
         Dim Sqlconn As New SqlConnection(ConnString)
         Dim Sqlcmd As New SqlCommand(queryString, Sqlconn)
-        Dim Sqlreader As SqlDataReader
         Dim Returnvalue As Integer = 0
         Dim Value As Object
         Sqlcmd.Connection.Open()
@@ -344,16 +343,16 @@ Public Module SQLConn
         Dim Sqlcmd As New SqlCommand(Strsql, New SqlConnection(SQLConn.ConnString))
         Sqlcmd.Parameters.AddWithValue("@paravalue", If(ParaValue, ""))
         If ParaName2 <> "" Then Sqlcmd.Parameters.AddWithValue("@paravalue2", If(ParaValue2, ""))
-        Dim Rtnstr As Boolean = False
+        Dim boolrtn As Boolean = False
         Sqlcmd.Connection.Open()
         Try
-            Rtnstr = IIf(IsDBNull(Sqlcmd.ExecuteScalar()), False, Sqlcmd.ExecuteScalar())
+            boolrtn = IIf(IsDBNull(Sqlcmd.ExecuteScalar()), False, Sqlcmd.ExecuteScalar())
         Catch e As System.Exception
             Throw New System.NotSupportedException(e.Message)
         Finally
             Sqlcmd.Connection.Close()
         End Try
-        Return Rtnstr
+        Return boolrtn
     End Function
     Public Function GetBitByInt(ByVal FieldName As String, ByVal TableName As String, ByVal ParaName As String, ByVal ParaValue As Integer) As Boolean
         Dim Strsql As String = "select Top 1 [" & FieldName & "] from [" & TableName & "] where  [" & ParaName & "]=" & ParaValue & ""
@@ -736,8 +735,7 @@ Public Module SQLConn
     End Function
     Public Function ExecuteNoQueryBySQL(ByVal SQL As String) As Integer
         Dim Sqlconn As New SqlConnection(ConnString)
-        Dim Sqlstr As String = SQL
-        Dim Sqlcmd As New SqlCommand(Sqlstr, Sqlconn)
+        Dim Sqlcmd As New SqlCommand(SQL, Sqlconn)
         Dim Rtnvalue As Integer = 0
         Sqlcmd.Connection.Open()
         Try
